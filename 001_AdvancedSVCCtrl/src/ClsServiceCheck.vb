@@ -17,6 +17,7 @@ Public Class ClsServiceCheck
     ' sc's error codes
     Private Const ERROR_SERVICE_DOES_NOT_EXIST As Integer = 1060
     Private Const ERROR_SERVICE_NOT_ACTIVE As Integer = 1062
+    Private Const RPC_S_SERVER_UNAVAILABLE As Integer = 1722
 
     ''' <summary>
     ''' Seconds StopService waits for the service to reach Stopped.
@@ -37,7 +38,11 @@ Public Class ClsServiceCheck
     ''' </summary>
     Public ReadOnly Property ConnError As Boolean
         Get
-            Return fkt_RunSC("query", "") <> 0
+            Try
+                Return fkt_RunSC("query", "") <> 0
+            Catch ex As InvalidOperationException
+                Return True
+            End Try
         End Get
     End Property
 
@@ -93,10 +98,10 @@ Public Class ClsServiceCheck
         End If
         If ServiceInstalled(sName) Then
             If sPathExe.Length > 0 Then dy_sArgs &= " binPath= """ & sPathExe & """"
-            Return fkt_RunSC("config", sName & dy_sArgs) = 0
+            Return fkt_RunSC("config", sName, , dy_sArgs) = 0
         End If
         If sPathExe.Length = 0 Then sPathExe = gl_sPathApplication & "\" & sName & ".exe"
-        Return fkt_RunSC("create", sName & dy_sArgs & " type= own binPath= """ & sPathExe & """") = 0
+        Return fkt_RunSC("create", sName, , dy_sArgs & " type= own binPath= """ & sPathExe & """") = 0
     End Function
 
     Public Function UninstallService(ByVal sName As String) As Boolean
@@ -126,11 +131,12 @@ Public Class ClsServiceCheck
     End Function
 
     ''' <summary>
-    ''' Runs "sc [\\host] sCommand sArgs" and returns 0, or the error code it reports; sOutput gets
-    ''' what it printed.
+    ''' Runs "sc [\\host] sCommand ["sName"] sOptions" and returns 0, or the error code it reports;
+    ''' sOutput gets what it printed. Throws when the host cannot be reached.
     ''' </summary>
-    Private Function fkt_RunSC(ByVal sCommand As String, ByVal sArgs As String, Optional ByRef sOutput As String = "") As Integer
-        Dim dy_psi As New ProcessStartInfo("sc", m_sHost & sCommand & " " & sArgs) With {
+    Private Function fkt_RunSC(ByVal sCommand As String, ByVal sName As String, Optional ByRef sOutput As String = "", Optional ByVal sOptions As String = "") As Integer
+        Dim dy_sName As String = If(sName.Length > 0, " """ & sName & """", "")
+        Dim dy_psi As New ProcessStartInfo("sc", m_sHost & sCommand & dy_sName & sOptions) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .CreateNoWindow = True}
         Using dy_pProcess As Process = Process.Start(dy_psi)
             sOutput = dy_pProcess.StandardOutput.ReadToEnd()
@@ -139,6 +145,7 @@ Public Class ClsServiceCheck
         End Using
         ' sc names the Windows error code in its text ("FAILED 1060:").
         Dim dy_mError As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(sOutput, "FAILED (\d+)")
+        If dy_mError.Success AndAlso CInt(dy_mError.Groups(1).Value) = RPC_S_SERVER_UNAVAILABLE Then Throw New InvalidOperationException(sOutput)
         Return If(dy_mError.Success, CInt(dy_mError.Groups(1).Value), -1)
     End Function
 

@@ -43,7 +43,8 @@ Module mod_function
     ''' <summary>
     ''' Reads the switches of the command line (item 0, the program itself, is skipped). Prefixes
     ''' match without regard to case; a value may be wrapped in double quotes. Unknown arguments
-    ''' are ignored. Returns True only when at least one switch was recognised.
+    ''' are ignored. Returns True only when at least one switch was recognised besides the two folder
+    ''' options, which need no service name.
     ''' </summary>
     Friend Function ProcessCommandArgs(cmdArgs As String()) As Boolean
         Dim dy_bFound As Boolean = False
@@ -65,6 +66,7 @@ Module mod_function
                         gl_sCommandPasswort = fkt_CommandValue(dy_sArg)
                     Case dy_sArg.ToUpper.StartsWith("/CREATEPATH:")
                         gl_sCommandCreatePath = fkt_CommandValue(dy_sArg)
+                        Continue For
                     Case dy_sArg.ToUpper.StartsWith("/INSTALL")
                         gl_bCommandInstall = True
                     Case dy_sArg.ToUpper.StartsWith("/UNINSTALL")
@@ -77,6 +79,7 @@ Module mod_function
                         gl_bCommandRestart = True
                     Case dy_sArg.ToUpper.StartsWith("/CREATESYSTEMDESKTOP")
                         gl_bCommandCreateSystemDesktop = True
+                        Continue For
                     Case dy_sArg.ToUpper.StartsWith("/DEBUG")
                         gl_bCommandDebug = True
                     Case Else

@@ -8,6 +8,11 @@
 ''' </summary>
 Module mod_main
     ''' <summary>
+    ''' The command line that main reads, item 0 being the program; a test hands in its own.
+    ''' </summary>
+    Friend gl_sCommandLine As String() = Environment.GetCommandLineArgs()
+
+    ''' <summary>
     ''' Startup Main Sub of Programm
     ''' </summary>
     <STAThread()> Public Sub main()
@@ -34,7 +39,7 @@ Module mod_main
             ' To avoid that the Database value overwrite the Commands!
 
 60:         dy_bStart = True
-70:         If ProcessCommandArgs(Environment.GetCommandLineArgs()) Then
+70:         If ProcessCommandArgs(gl_sCommandLine) Then
 80:             If gl_sCommandServiceName.Length > 0 Then
 90:                 gl_sServiceName = gl_sCommandServiceName
 100:                dy_sFlowMessage.Append("Servicename: " & gl_sServiceName).AppendLine()

@@ -82,7 +82,7 @@ Module mod_restart
 
             ''''Now wait for the Service Started!
             dy_cCheck.StartService(mod_function.gl_sServiceName)
-300:        Do While dy_cCheck.GetServiceState(mod_function.gl_sServiceName) = ServiceProcess.ServiceControllerStatus.Running
+300:        Do While dy_cCheck.GetServiceState(mod_function.gl_sServiceName) <> ServiceProcess.ServiceControllerStatus.Running
 310:            If dy_bTimerElapsed = True Then
                     ' Once the 30-second window passes, the start is sent one more time and the
                     ' wait ends.
