@@ -423,9 +423,8 @@ Partial Module DLLGXFileAccessFkt
 580:
       End Try
 590:  If lhandle = 0 Then
-        ' Closes only a handle opened in this routine. The close status replaces any earlier one
-        ' in dy_iErrStatus.
-        dy_iErrStatus = DLLGXFileAccess.DllGXFACloseFile(lhandle1)
+        ' Closes only a handle opened in this routine.
+        DLLGXFileAccess.DllGXFACloseFile(lhandle1)
       End If
 
 600:  Return liEventItemList

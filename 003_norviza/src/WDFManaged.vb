@@ -20,6 +20,15 @@ Friend Enum WDFVDataType
 End Enum
 
 ''' <summary>
+''' The WDF data types by the names the DL850 reader compares WdfGetVDataType's answer with.
+''' </summary>
+Friend Enum DataType
+    DataTypeUINT16 = WDFVDataType.wdfDataTypeUINT16
+    DataTypeSINT16 = WDFVDataType.wdfDataTypeSINT16
+    DataTypeLOGIC16 = WDFVDataType.wdfDataTypeLOGIC16
+End Enum
+
+''' <summary>
 ''' wdfOpenModeNormal is 0, the value an unassigned field of this type holds.
 ''' </summary>
 Friend Enum WDFOpenModeKind

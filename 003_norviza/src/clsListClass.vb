@@ -97,3 +97,143 @@ Public Class cls_ListBatchData
     End Function
 
 End Class
+
+''' <summary>
+''' One measured sample of one channel, as the readers' GetMeasDataEx lists return it. All fields
+''' are numbers, dates or strings, so MemberwiseClone gives an independent copy.
+''' </summary>
+Public Class cls_ListMeasurementValues
+    Implements System.ICloneable
+    Public MeasurementIndex As Integer
+    Public Channel As Integer
+    Public ChannelIndex As Integer
+    Public AlarmStatus As Integer
+    Public DecPoint As Integer
+    Public ValueMin As Double
+    Public ValueMax As Double
+    Public ValueMinObj As Object
+    Public ValueMaxObj As Object
+    Public lTimeInSec As Long
+    Public lTimeInMSec As Long
+    Public lTimeInSecMsec As Long
+    Public sDate As String
+    Public sTime As String
+    Public sTimeEasy As String
+    Public sTimeMsec As String
+    Public sDateTime As String
+    Public dtDateTime As Date
+    Public sChannelName As String
+    Public sChannelTAG As String
+    Public sChannelTAGComment As String
+    Public sChannelUnit As String
+    Public sChannelTyp As String
+    Public lChannelTyp As Integer
+    Public lSerial As Long
+    Public lEventMessageNo As Integer
+    Public lEventUserInfo As Integer
+    Public sEventStr As String
+    Public sEventUser As String
+    Public sEventActDataType As String
+
+    Public Function Clone() As Object Implements System.ICloneable.Clone
+        Return Me.MemberwiseClone()
+    End Function
+
+End Class
+
+Public Class cls_ListMeasurementChannelInfo
+    Public iChannelIndex As Integer
+    Public iChannelNo As Integer
+    Public iChannelTyp As Integer
+    ''' <summary>The factor 10 ^ decimal places, e.g. 100 for 2 decimals.</summary>
+    Public iDecPoint As Integer
+    Public ilinScale As Integer
+    Public iScaleMin As Double
+    Public iScaleMax As Double
+    Public iLogMin As Integer
+    Public iLogMax As Integer
+    Public iyAxis As Integer
+    Public sChannelName As String
+    Public sChannelTAG As String
+    Public sChannelTAGComment As String
+    Public sChannelUnit As String
+End Class
+
+Public Class cls_ListEvents
+    Public EventNo As Integer
+    Public lEventScanNo As Integer
+    Public lEventMessageNo As Integer
+    Public lEventMsgSerial As Integer
+    Public lEventUserInfo As Integer
+    Public lEventGroupID As Integer
+    Public lTimeInSec As Long
+    Public lTimeInMSec As Long
+    Public lActTimeInMSec As Long
+    Public sEventStr As String
+    Public sEventUser As String
+    Public sEventActDataType As String
+    Public sEventDate As String
+    Public sEventTime As String
+    Public sEventTimeWithMsec As String
+    Public sEventActDate As String
+    Public sEventActTime As String
+    Public sEventActTimeWithMsec As String
+    Public sEventGroupName As String
+End Class
+
+''' <summary>
+''' A display group: sGroupChannelList holds its channel numbers ("1,2,5"), sGroupChannelListName
+''' their names in the same order.
+''' </summary>
+Public Class cls_ListGroups
+    Implements System.ICloneable
+    Public lGroupNo As Integer
+    Public sGroupName As String
+    Public lGroupChannelCount As Integer
+    Public sGroupChannelList As String
+    Public sGroupChannelListName As String
+
+    Public Function Clone() As Object Implements System.ICloneable.Clone
+        Return Me.MemberwiseClone()
+    End Function
+
+End Class
+
+Public Class cls_ListChannelInfo
+    Public iChannelNo As Integer
+    Public iChannelType As Integer
+    Public iChannelDataType As Integer
+    Public iChannelDecPoint As Integer
+    Public iChannelColor As Integer
+    Public dChannelMin As Double
+    Public dChannelMax As Double
+    Public iChannellinScl As Integer
+    Public iChannellogMin As Integer
+    Public iChannellogMax As Integer
+    Public iChannelyAxis As Integer
+    Public sChannelName As String
+    Public sChannelTag As String
+    Public sChannelTagComment As String
+    Public sChannelUnit As String
+End Class
+
+Public Class cls_ListSign
+    Public SignNo As Integer
+    Public lSignStatus As Integer
+    Public sSignStatus As String
+    Public sSignComment As String
+    Public sSignUser As String
+    Public sSignDate As String
+    Public sSignTime As String
+    Public sSignTimeWithMsec As String
+    Public lTimeInSec As Long
+    Public lTimeInMSec As Long
+End Class
+
+''' <summary>An audit-log record; its fields come with the readers that fill it.</summary>
+Public Class cls_ListLog
+End Class
+
+''' <summary>A CC1 data record; its fields come with the readers that fill it.</summary>
+Public Class cls_ListCC1Data
+End Class

@@ -180,7 +180,20 @@ ByVal nShowCmd As Integer) As Integer
 
     Public Function GetFileExtension(ByVal mPath As String) As String
         Dim info As FileInfo = My.Computer.FileSystem.GetFileInfo(mPath)
-        Return info.Extension.Substring(1, info.Extension.Length - 1)
+        Return info.Extension.TrimStart("."c)
+    End Function
+
+    ''' <summary>
+    ''' True when no one else holds the file open: it can be opened for writing without sharing.
+    ''' </summary>
+    Public Function FileNotInUse(ByVal mPath As String) As Boolean
+        Try
+            Using fs As New FileStream(mPath, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            End Using
+            Return True
+        Catch ex As IOException
+            Return False
+        End Try
     End Function
 
     Public Function FolderExists(ByVal mPath As String) As Boolean
@@ -486,7 +499,7 @@ ByVal nShowCmd As Integer) As Integer
         Dim asm As Assembly = Assembly.GetExecutingAssembly()
         ResFileName = asm.GetName().Name & "." & ResFileName
         Dim resStream As Stream = asm.GetManifestResourceStream(ResFileName)
-        result = Image.FromStream(resStream)
+        result = System.Drawing.Image.FromStream(resStream)
         resStream.Close()
         Return result
     End Function
@@ -571,7 +584,7 @@ ByVal nShowCmd As Integer) As Integer
         If mBytes.Length <> 0 Then
             Dim ms As New MemoryStream(mBytes)
             Try
-                result = Image.FromStream(ms)
+                result = System.Drawing.Image.FromStream(ms)
             Catch ex As Exception
             End Try
         End If

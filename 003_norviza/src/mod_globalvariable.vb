@@ -82,6 +82,7 @@ Module mod_globalvariable
 
     Friend dy_sErrorMessage As String = ""
     Friend dy_sErrorProzedure As String = ""
+    Friend dy_sFileType As String = ""                  'file type of the last DXADV file read (hex)
 
 #Region "Measurement data arrays"
     ''' <summary>
