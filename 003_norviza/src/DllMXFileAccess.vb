@@ -272,26 +272,28 @@ Module DllMXFileAccess
 
 #Region "   'functions"
     ''' <summary>
-    ''' A Declare without Ansi, Unicode or Auto passes strings as ANSI. Output strings are ByRef so
-    ''' the native side can write into them. Callers pass FixedLengthString.Value, which VB copies
-    ''' to a temporary and writes back through the setter after the call.
+    ''' A Declare without Ansi, Unicode or Auto passes strings as ANSI. A ByVal String goes to the
+    ''' native side as a char buffer of the string's length, which the native side may fill and
+    ''' VB copies back (Mono cannot marshal a ByRef String here). Callers pass
+    ''' FixedLengthString.Value, which VB copies to a temporary and writes back through the setter
+    ''' after the call.
     ''' </summary>
-    Friend Declare Function DllMXOpenReadFile Lib "DllMXFileAccess" (ByRef FileName As String, ByRef handle As Integer) As Integer
+    Friend Declare Function DllMXOpenReadFile Lib "DllMXFileAccess" (ByVal FileName As String, ByRef handle As Integer) As Integer
     Friend Declare Sub DllMXCloseReadFile Lib "DllMXFileAccess" (ByRef handle As Integer)
     ''' <summary>
     ''' Byte arrays are passed by their first element, GUID(0) and refGUID(0), so the native side
     ''' writes the buffer starting there.
     ''' </summary>
     Friend Declare Function DllMXGetFileHeader Lib "DllMXFileAccess" (ByVal handle As Integer, ByRef fileType As Short, ByRef fileStatus As Short, ByRef dst As Integer, ByRef timezonesec As Integer, ByRef post As Integer, ByRef creator As Integer, ByRef GUID As Byte, ByRef FileNo As MXInt64, ByRef startReason As Integer, ByRef stopReason As Integer, ByRef startPCTime As MXInt64, ByRef endPCTime As MXInt64, ByRef startTime As Integer, ByRef startmsec As Integer, ByRef endTime As Integer, ByRef endmsec As Integer, ByRef timeChg As Integer, ByRef commentSize As Integer, ByRef channelNum As Integer, ByRef alarmPerCh As Integer, ByRef groupNum As Integer, ByRef dispChPerGroup As Integer, ByRef markNum As Integer, ByRef refGUID As Byte, ByRef refFileNum As Integer, ByRef unitNum As Integer) As Integer
-    Friend Declare Function DllMXGetFileComment Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal size As Integer, ByRef comment As String) As Integer
-    Friend Declare Function DllMXGetFileGroupName Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal index As Integer, ByRef groupName As String) As Integer
+    Friend Declare Function DllMXGetFileComment Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal size As Integer, ByVal comment As String) As Integer
+    Friend Declare Function DllMXGetFileGroupName Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal index As Integer, ByVal groupName As String) As Integer
     Friend Declare Function DllMXGetFileGroupChInfo Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal groupIndex As Integer, ByVal channelIndex As Integer, ByRef show As Integer, ByRef channelNo As Integer, ByRef yaxisShow As Integer, ByRef yaxisType As Integer, ByRef dispFormat As Integer, ByRef meterType As Integer, ByRef min As Double, ByRef max As Double, ByRef minPos As Integer, ByRef maxPos As Integer, ByRef tripAShow As Integer, ByRef tripBShow As Integer, ByRef tripA As Double, ByRef tripB As Double, ByRef Color As Integer) As Integer
-    Friend Declare Function DllMXGetFileMarkData Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal index As Integer, ByRef markType As Short, ByRef group As Short, ByRef Color As Integer, ByRef pctime As MXInt64, ByRef label As String) As Integer
+    Friend Declare Function DllMXGetFileMarkData Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal index As Integer, ByRef markType As Short, ByRef group As Short, ByRef Color As Integer, ByRef pctime As MXInt64, ByVal label As String) As Integer
     Friend Declare Function DllMXGetFileRefFileNo Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal index As Integer, ByRef FileNo As MXInt64) As Integer
-    Friend Declare Function DllMXGetFileChannelInfo Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal chIndex As Integer, ByRef chType As Integer, ByRef channelNo As Integer, ByRef tagNo As String, ByRef tagComment As String, ByRef Unit As String, ByRef unitNo As Integer, ByRef fifoNo As Integer, ByRef fifoChNo As Integer, ByRef decimalPoint As Integer, ByRef originMin As Double, ByRef originMax As Double, ByRef min As Double, ByRef max As Double, ByRef rangeMin As Double, ByRef rangeMax As Double) As Integer
+    Friend Declare Function DllMXGetFileChannelInfo Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal chIndex As Integer, ByRef chType As Integer, ByRef channelNo As Integer, ByVal tagNo As String, ByVal tagComment As String, ByVal Unit As String, ByRef unitNo As Integer, ByRef fifoNo As Integer, ByRef fifoChNo As Integer, ByRef decimalPoint As Integer, ByRef originMin As Double, ByRef originMax As Double, ByRef min As Double, ByRef max As Double, ByRef rangeMin As Double, ByRef rangeMax As Double) As Integer
     Friend Declare Function DllMXGetFileAlarmInfo Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal chIndex As Integer, ByVal alarmIndex As Integer, ByRef alarmType As Integer, ByRef onValue As Double, ByRef offValue As Double) As Integer
     Friend Declare Function DllMXGetFileUnitHeader Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal unitIndex As Integer, ByRef unitType As Integer, ByRef serialNo As MXInt64, ByRef sessionNo As Integer, ByRef fifoNum As Integer) As Integer
-    Friend Declare Sub DllMXSerialToString Lib "DllMXFileAccess" (ByRef serialNo As MXInt64, ByRef strSerial As String)
+    Friend Declare Sub DllMXSerialToString Lib "DllMXFileAccess" (ByRef serialNo As MXInt64, ByVal strSerial As String)
     Friend Declare Function DllMXGetFileFifoHeader Lib "DllMXFileAccess" (ByVal handle As Integer, ByVal unitIndex As Integer, ByVal fifoIndex As Integer, ByRef FIFOType As Integer, ByRef Status As Integer, ByRef interval As Integer, ByRef recordStep As Integer, ByRef dataNum As Integer, ByRef startTime As Integer, ByRef startmsec As Integer, ByRef endTime As Integer, ByRef endmsec As Integer, ByRef channelNum As Integer) As Integer
     ''' <summary>
     ''' The data readers take the first element of each output array together with dataNum. Callers
@@ -344,8 +346,9 @@ Module DllMXFileAccess
     ''' Fills one entry per group. The arrays grow with ReDim Preserve to groupNum entries; with
     ''' groupNum 0 they stay as passed. The name buffer is reset to spaces before each read so a
     ''' shorter name keeps no characters of the one before. Twenty slots are read for every group
-    ''' whatever dispChNumPerGroup says. arGroupChannel(j) receives each channel number followed by
-    ''' a comma, e.g. "0,1,2,".
+    ''' whatever dispChNumPerGroup says; a slot that names no channel (index below 0) is skipped.
+    ''' arGroupChannel(j) receives the channel number of each channel the slots name followed by a
+    ''' comma, e.g. "0,1,4,", and arGroupChannelCount(j) their count.
     ''' </summary>
     Friend Sub MXGetGroupInfo(ByVal lhandle As Long, _
                               ByVal sFileName As String, _
@@ -402,13 +405,14 @@ Module DllMXFileAccess
                 ' CShort(channelNo) throws an OverflowException above 32767, which ends the whole
                 ' read through the Catch.
                 For k As Integer = 0 To 19
-340:                localChIndex = k
-350:                DllMXGetFileGroupChInfo(i, groupIndex, localChIndex, show, channelNo, yaxisShow, yaxisType, dispFormat, meterType, min, max, minPos, maxPos, tripAShow, tripBShow, tripA, tripB, lColor)
+340:                DllMXGetFileGroupChInfo(i, groupIndex, k, show, channelNo, yaxisShow, yaxisType, dispFormat, meterType, min, max, minPos, maxPos, tripAShow, tripBShow, tripA, tripB, lColor)
+350:                localChIndex = channelNo
 360:                If localChIndex >= 0 Then
 370:                    chIndex = localChIndex
 380:                    DllMXGetFileChannelInfo(i, chIndex, chType, channelNo, tagNo.Value, tagComment.Value, Unit.Value, unitNo, fifoNo, fifoChNo, decimalPoint, originMin, originMax, min, max, rangeMin, rangeMax)
 390:                    shortChNo = CShort(channelNo)
 400:                    arGroupChannel(j) &= shortChNo & ","
+                        arGroupChannelCount(j) += 1
 410:
                     End If
 420:
@@ -1157,8 +1161,8 @@ Module DllMXFileAccess
 1020:       lMsecTime = Convert.ToInt32(sMsecArray(0))
 1030:
 1040:
-1050:       mxTimeSec = Convert.ToInt32(lMsecTime / 1000)
-1060:       mxTimeMSec = Convert.ToInt32(Right(lMsecTime.ToString, 3))
+1050:       mxTimeSec = lMsecTime \ 1000
+1060:       mxTimeMSec = lMsecTime Mod 1000
 1070:       PCTime = Convert.ToInt32(sTime(0))
 1080:       PCTimeEasy = Convert.ToInt32(sTimeEasy(0))
 1090:       iDummy = 0
@@ -1170,6 +1174,10 @@ Module DllMXFileAccess
 1150:       For iDummy = 1 To iValidNum - 1
 1160:           PCTime = PCTime + mxTimeSec
 1170:           PCTimeEasy = PCTimeEasy + mxTimeMSec
+                If PCTimeEasy >= 1000 Then
+                    PCTime = PCTime + 1
+                    PCTimeEasy = PCTimeEasy - 1000
+                End If
 1180:           Dim d2 As Date = DisplayTimeMX(CInt(PCTime), CInt(PCTimeEasy))
 1190:           sDate(iDummy) = d2.ToShortDateString
 1200:           sTimeEasy(iDummy) = d2.ToLongTimeString
@@ -1492,6 +1500,8 @@ Module DllMXFileAccess
     ''' scratch, so only the exclude filter takes effect. bDemoVersion defaults to True, and then
     ''' every fifth record (k = 0, 5, 10 ...) gets zero values, alarm status 0, the text "DEMO" in
     ''' its date and time fields and no dtDateTime. Callers that want all values must pass False.
+    ''' Each record names its channel: the 1-based channel number as sChannelName, and the tag, tag
+    ''' comment and unit.
     ''' </summary>
     Friend Function MXGetMeasDataEx(ByVal lhandle As Long, _
                                     ByVal sFileName As String, _
@@ -1701,9 +1711,13 @@ Module DllMXFileAccess
 1530:       sTimeMsec(0) = lRecordTimeInMSec.ToString("000")
 1540:       sTime(0) = sTimeEasy(0) & "." & lRecordTimeInMSec.ToString("000")
 1550:       For i = 1 To dataNums - 1
-1560:           arlTimeInSec(i) = CLng(lStartTimeInSec.ToString & lStartTimeInMSec.ToString("000"))
 1570:           lRecordTimeInSec = lRecordTimeInSec + lTimeInSecStep
 1580:           lRecordTimeInMSec = lRecordTimeInMSec + lTimeInMSecStep
+                If lRecordTimeInMSec >= 1000 Then
+                    lRecordTimeInSec = lRecordTimeInSec + 1
+                    lRecordTimeInMSec = lRecordTimeInMSec - 1000
+                End If
+1560:           arlTimeInSec(i) = CLng(lRecordTimeInSec.ToString & lRecordTimeInMSec.ToString("000"))
 1590:           dtRecord = DisplayTimeMX(CInt(lRecordTimeInSec), CInt(lRecordTimeInMSec))
 1600:           sDate(i) = dtRecord.ToShortDateString
 1610:           sTimeEasy(i) = dtRecord.ToLongTimeString
@@ -1716,19 +1730,19 @@ Module DllMXFileAccess
 1670:       Dim iDataType As Integer = 0
             'read the data of every selected channel
 1680:       For i = 0 To shortChCount - 1
-1690:           Dim shChIndex As Short = CShort(i)
+1690:           Dim shChIndex As Short = CShort(sChIndex(i))
 1700:           DllMXGetFileChannelInfo(mxHandle, shChIndex, chType, channelNo, tagNo.Value, tagComment.Value, Unit.Value, unitNo, fifoNo, fifoChNo, decimalPoint, originMin, originMax, min, max, rangeMin, rangeMax)
 1710:           If (lChDataType(i) And DllMX_MXCHTYPE_SizeMask) = DllMX_MXCHTYPE_Short Then
-1720:               DllMXGetFileFifoShortData(mxHandle, unitNo, fifoNo, shChIndex, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), shortData(0))
+1720:               DllMXGetFileFifoShortData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), shortData(0))
 1730:               iDataType = 0
 1740:
                 ElseIf (lChDataType(i) And DllMX_MXCHTYPE_SizeMask) = DllMX_MXCHTYPE_Long Then
 1750:               If (lChDataType(i) And DllMX_MXCHTYPE_FloatMask) <> DllMX_MXCHTYPE_FloatMask Then
-1760:                   DllMXGetFileFifoLongData(mxHandle, unitNo, fifoNo, shChIndex, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), intData(0))
+1760:                   DllMXGetFileFifoLongData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), intData(0))
 1770:                   iDataType = 1
 1780:
                     Else
-1790:                   DllMXGetFileFifoFloatData(mxHandle, unitNo, fifoNo, shChIndex, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), floatData(0))
+1790:                   DllMXGetFileFifoFloatData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), floatData(0))
 1800:                   iDataType = 2
 1810:
                     End If
@@ -1824,6 +1838,10 @@ Module DllMXFileAccess
 2460:               measValue.sTimeEasy = sTimeEasy(k)
 2470:               measValue.sTimeMsec = sTimeMsec(k)
 2480:               measValue.MeasurementIndex = k
+                    measValue.sChannelName = arShChNo(i).ToString
+                    measValue.sChannelTAG = fkt_StrFilter(tagNo.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    measValue.sChannelTAGComment = fkt_StrFilter(tagComment.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    measValue.sChannelUnit = fkt_StrFilter(Unit.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
 2490:               dMeasDataList.Add(measValue)
 2500:
                 Next

@@ -76,7 +76,7 @@ Public Class CoreTests
     Public Sub PleaseWaitShowsStatusAndCloses()
         Dim dy_frm As New frm_waiting
         Dim dy_pw As New PleaseWait(dy_frm)
-        Assert.True(WaitFor(Function() dy_frm.Visible))
+        Assert.True(WaitFor(Function() dy_frm.Visible AndAlso dy_frm.IsHandleCreated))
         dy_pw.WriteStatus("reading run.MXD")
         Assert.Equal("reading run.MXD", dy_frm.lbl_status.Text)
         dy_pw.Dispose()
