@@ -142,7 +142,10 @@ Public Class StartTests
         Sc("start AdvancedSmartMoveSVC")
         Dim dy_sSeen As String = ""
         WithWindow(Sub(dy_frm)
-                       Pump(500)
+                       Dim dy_dEnd As Date = Now.AddSeconds(5)
+                       Do While dy_frm.lbl_StatusService.Text <> "Running" AndAlso Now < dy_dEnd
+                           Pump(100)
+                       Loop
                        dy_sSeen = String.Join("|", dy_frm.tslbl_Service.Text, dy_frm.lbl_servicenameset.Text, dy_frm.lbl_thisPC.Text,
                                               dy_frm.tslbl_Version.Text, dy_frm.lbl_StatusService.Text, dy_frm.lbl_serviceusernameset.Text,
                                               dy_frm.cmd_installservice.Enabled, dy_frm.cmd_svcstart.Enabled, dy_frm.cmd_svcstop.Enabled,
