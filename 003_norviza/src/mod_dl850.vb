@@ -381,7 +381,7 @@ Module mod_dl850
 350:        ti_16 = "" ' - Status, Einsatz sichernt setzen
 360:        ti_17 = "" ' - Status, Einsatz sichernt setzen
 370:        ti_18 = "" ' - Status, Einsatz sichernt setzen
-380:        ti_11 = "" ' - Status, Einsatz sichernt setzen
+380:        ti_19 = "" ' - Status, Einsatz sichernt setzen
 390:        ti_20 = "" ' - Status, Einsatz sichernt setzen
 400:        ti_21 = "" ' - Status, Einsatz sichernt setzen
 410:        ti_22 = "" ' - Status, Einsatz sichernt setzen
