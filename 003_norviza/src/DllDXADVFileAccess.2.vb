@@ -139,13 +139,13 @@ Partial Module DllDXADVFileAccess
 320:
 330:
 340:
-                ListAlarmValue.lAlarmStartTimeInSec = ConvertRecorderTimeInSecToDateTime(alarmTime, alarmmsec, dtDatetime, _
-                                                                                 0, timeChangeCnt, ListAlarmValue.sAlarmStartDate, ListAlarmValue.sAlarmStartTimeWithMsec, ListAlarmValue.sAlarmStartTime, "", "", 0)
+                ConvertRecorderTimeInSecToDateTime(alarmTime, alarmmsec, dtDatetime, _
+                                                   0, timeChangeCnt, ListAlarmValue.sAlarmStartDate, ListAlarmValue.sAlarmStartTimeWithMsec, ListAlarmValue.sAlarmStartTime, "", "", ListAlarmValue.lAlarmStartTimeInSec)
 350:
                 ' Start and end are both derived from the same alarmTime and alarmmsec, so the end
                 ' fields always equal the start fields.
-                ListAlarmValue.lAlarmEndTimeInSec = ConvertRecorderTimeInSecToDateTime(alarmTime, alarmmsec, dtDatetime, _
-                                                                                 0, timeChangeCnt, ListAlarmValue.sAlarmEndDate, ListAlarmValue.sAlarmEndTimeWithMsec, ListAlarmValue.sAlarmEndTime, "", "", 0)
+                ConvertRecorderTimeInSecToDateTime(alarmTime, alarmmsec, dtDatetime, _
+                                                   0, timeChangeCnt, ListAlarmValue.sAlarmEndDate, ListAlarmValue.sAlarmEndTimeWithMsec, ListAlarmValue.sAlarmEndTime, "", "", ListAlarmValue.lAlarmEndTimeInSec)
 
 360:
                 ' An unlisted type code leaves both strings empty rather than raising an error.
@@ -353,13 +353,13 @@ Partial Module DllDXADVFileAccess
 
 250:
 260:
-            ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtDatetime, 0, timeChangeCnt, sEventDate, sSeconds, sMilliseconds, _
-                                                              sEventTime, "", 0)
+            ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtDatetime, 0, timeChangeCnt, sEventDate, sSeconds, sEventTime, _
+                                                              sMilliseconds, "", 0)
 
 270:
 280:
-            ConvertRecorderTimeInSecToDateTime(actTime, actmsec, dtDatetime, 0, timeChangeCnt, sEventActDate, sEventActTimeMS, sEventActDateMS, _
-                                                              sEventActTime, "", 0)
+            ConvertRecorderTimeInSecToDateTime(actTime, actmsec, dtDatetime, 0, timeChangeCnt, sEventActDate, sEventActTime, sEventActDateMS, _
+                                                              sEventActTimeMS, "", 0)
 
 290:
 
@@ -478,7 +478,7 @@ Partial Module DllDXADVFileAccess
                                                                   EventListObject.sEventTime, "", "", 0)
 
 350:
-                EventListObject.lTimeInSec = msgmsec.ToString & msgmsec.ToString("000")
+                EventListObject.lTimeInSec = msgTime
 360:
                 ' The seconds value and the milliseconds padded to three digits are joined as
                 ' text. For example, msgTime 1000 and msgmsec 5 give "1000005", which is the time

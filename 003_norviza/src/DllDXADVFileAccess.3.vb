@@ -183,7 +183,7 @@ Partial Module DllDXADVFileAccess
 640:
                         loc_vControllErrorCode = DllDXADVGetShortData(loc_hnd, loc_vReadOffset, 0, loc_vminmax, iValidNum, loc_sData(0), loc_vStartTime, loc_vStartmsec)
 650:
-                        If linScl = 4 Or linScl = 5 Then
+                        If lArrayLinearScaleFlag(loc_CH_IDX) = 4 Or lArrayLinearScaleFlag(loc_CH_IDX) = 5 Then
 660:
                             For intI = 0 To iValidNum - 1 Step 1
 670:

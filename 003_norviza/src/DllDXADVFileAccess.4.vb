@@ -831,7 +831,7 @@ Partial Module DllDXADVFileAccess
 3370:
                     oData.sDateTime = sDateTime(i)
 3380:
-                    oData.dtDateTime = Date.Parse(sDateTime(i))
+                    If sDateTime(i) <> "DEMO" Then oData.dtDateTime = Date.Parse(sDateTime(i))
 3390:
                     oData.sTime = sTime(i)
 3400:

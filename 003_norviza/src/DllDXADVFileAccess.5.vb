@@ -44,6 +44,38 @@ Partial Module DllDXADVFileAccess
 	Friend Declare Function DllDXADVGetSignatureNum Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByRef num As Integer) As Integer
 	Friend Declare Function DllDXADVGetSignatureInfo Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, ByRef status As Integer, ByVal userName As String, ByVal comment As String, ByRef signTime As Integer, ByRef signmsec As Integer) As Integer
 
+	''' <summary>
+	''' Text outputs are ByVal Strings like those above: a char buffer of the string's length that
+	''' the library fills and VB copies back (callers pass FixedLengthString.Value). Data outputs
+	''' take the first element of the caller's array; the library writes num values from there.
+	''' </summary>
+	Friend Declare Function DllDXADVGetSampleDataInfo Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByRef trigIdx As Integer, ByRef trigTime As Integer, ByRef trigmsec As Integer, ByRef interval As Integer, ByRef dataNum As Integer, ByRef channelNum As Integer, ByRef alarmEventNum As Integer, ByRef alarmLevelNum As Integer) As Integer
+	Friend Declare Function DllDXADVGetChannelNumInfo Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByRef totalNum As Integer, ByRef measChNum As Integer, ByRef mathChNum As Integer, ByRef extChNum As Integer) As Integer
+	Friend Declare Function DllDXADVGetChannelInfo Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal chIndex As Integer, ByRef chType As Integer, ByRef dataType As Integer, ByVal chname As String, ByVal tag As String, ByVal unit As String, ByRef decPnt As Integer, ByRef min As Double, ByRef max As Double, ByRef color As Integer, ByRef yAxis As Integer, ByRef linScl As Integer, ByRef logMin As Integer, ByRef logMax As Integer) As Integer
+	Friend Declare Function DllDXADVGetShortData Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal chIndex As Integer, ByVal startIdx As Integer, ByVal minMax As Integer, ByVal num As Integer, ByRef data As Short, ByRef startTime As Integer, ByRef startmsec As Integer) As Integer
+	Friend Declare Function DllDXADVGetLongData Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal chIndex As Integer, ByVal startIdx As Integer, ByVal minMax As Integer, ByVal num As Integer, ByRef data As Integer, ByRef startTime As Integer, ByRef startmsec As Integer) As Integer
+	Friend Declare Function DllDXADVGetAlarmData Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal chIndex As Integer, ByVal startIdx As Integer, ByVal num As Integer, ByRef data As Byte) As Integer
+	Friend Declare Function DllDXADVGetAlarmEventData Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, ByRef chIndex As Integer, ByRef scanDataNo As Integer, ByRef alarmTime As Integer, ByRef alarmmsec As Integer, ByRef level As Integer, ByRef alarmType As Integer, ByRef action As Integer) As Integer
+	Friend Declare Function DllDXADVGetMessageNum Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByRef num As Integer) As Integer
+	Friend Declare Function DllDXADVGetMessage Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, ByRef dataIdx As Integer, ByVal userName As String, ByRef msgNo As Integer, ByVal msgStr As String, ByRef action As Integer, ByRef writeGroup As DXADVInt64, ByRef msgTime As Integer, ByRef msgmsec As Integer, ByRef actTime As Integer, ByRef actmsec As Integer) As Integer
+	Friend Declare Function DllDXADVGetBatchInfo Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByRef startAction As Integer, ByRef stopAction As Integer, ByVal startUser As String, ByVal stopUser As String, ByRef batchValidFlag As Integer) As Integer
+	Friend Declare Function DllDXADVGetBatchNames Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal batchName As String, ByRef lotNo As Integer, ByRef lotNoDigit As Integer) As Integer
+	Friend Declare Function DllDXADVGetBatchComment Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, ByRef cmtTime As Integer, ByRef cmtmsec As Integer, ByVal userName As String, ByVal comment As String) As Integer
+	Friend Declare Function DllDXADVGetBatchDescriptionNum Lib "DllDXADVFileAccess" (ByVal Handle As Integer) As Integer
+	Friend Declare Function DllDXADVGetBatchDescription Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, ByVal title As String, ByVal text As String) As Integer
+	Friend Declare Function DllDXADVGetFileInfo Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal deviceType As String, ByVal fileMessage As String, ByRef crcStatus As Integer, ByRef blockNum As Integer) As Integer
+	Friend Declare Function DllDXADVGetGroupNum Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByRef num As Integer) As Integer
+	Friend Declare Function DllDXADVGetGroupInfo Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, ByVal groupName As String, ByRef chNum As Integer) As Integer
+	Friend Declare Function DllDXADVGetGroupChannel Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal groupIndex As Integer, ByVal chIdxInGrp As Integer, ByRef chIndex As Integer) As Integer
+	Friend Declare Function DllDXADVGetUserNum Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByRef num As Integer) As Integer
+	Friend Declare Function DllDXADVGetUserInfo Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, ByVal userName As String, ByVal userID As String, ByVal userPW As String) As Integer
+	Friend Declare Function DllDXADVGetLogNum Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByRef num As Integer) As Integer
+	Friend Declare Function DllDXADVGetLogInfo Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, ByRef factor As Integer, ByVal userName As String, ByVal detail As String, ByRef logTime As Integer, ByRef logmsec As Integer) As Integer
+	Friend Declare Function DllDXADVGetChannelCalibInfo Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal chIndex As Integer, ByRef calibMode As Integer, ByRef calibPointNum As Integer) As Integer
+	Friend Declare Function DllDXADVGetChannelCalibValue Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal chIndex As Integer, ByVal calibPtIdx As Integer, ByRef inputCalibValue As Integer, ByRef outputCalibValue As Integer) As Integer
+	Friend Declare Function DllDXADVGetSettingNum Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByRef num As Integer) As Integer
+	Friend Declare Function DllDXADVGetSetting Lib "DllDXADVFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, ByVal command As String) As Integer
+
 #End Region
 #Region "DLL Variables"
 	Private signUserName As VB6.FixedLengthString

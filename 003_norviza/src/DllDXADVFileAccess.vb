@@ -74,6 +74,446 @@ Partial Module DllDXADVFileAccess
     Dim i As Int32
 
     ''' <summary>
+    ''' The characters the readers keep of a text the library returns.
+    ''' </summary>
+    Private Const sTextChars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
+
+    ''' <summary>
+    ''' The module creates its buffers before any of its members is used.
+    ''' </summary>
+    Sub New()
+        sub_DXAClearValues()
+    End Sub
+
+    ''' <summary>
+    ''' Creates the shared text buffers, empty, with the sizes the library writes into them: serial
+    ''' number and user names 20, comments, message and description text 50, batch name and
+    ''' description title 32, channel name 16, tag 32, unit 8; and the 16-byte GUID buffer.
+    ''' </summary>
+    Friend Sub sub_DXAClearValues()
+        serialNo = New VB6.FixedLengthString(20)
+        GUID = New Byte(15) {}
+        startUser = New VB6.FixedLengthString(20)
+        stopUser = New VB6.FixedLengthString(20)
+        userName = New VB6.FixedLengthString(20)
+        signUserName = New VB6.FixedLengthString(20)
+        comment = New VB6.FixedLengthString(50)
+        signComment = New VB6.FixedLengthString(50)
+        msgStr = New VB6.FixedLengthString(50)
+        text = New VB6.FixedLengthString(50)
+        batchName = New VB6.FixedLengthString(32)
+        title = New VB6.FixedLengthString(32)
+        chname = New VB6.FixedLengthString(16)
+        tag = New VB6.FixedLengthString(32)
+        Unit = New VB6.FixedLengthString(8)
+    End Sub
+
+    ''' <summary>
+    ''' Reads the header into display strings and counts. With lhandle 0 the file is opened and
+    ''' closed here. sFileType tells display data (min/max pairs; file type ending in hex 2) from
+    ''' event data (ending in 1). Start, end and trigger come as date, time with milliseconds, time
+    ''' and "date time.msec"; sSampleRate is the interval in ms, sTimeCorrect the number of time
+    ''' changes, the conditions are the start and end factors. Started/stopped by and the users come
+    ''' from the batch info, lUserInfo is the number of login users, lAlarmON the number of alarm
+    ''' events that switch an alarm on, sGroupName joins the group names with " - " and lChInGrpNum
+    ''' is the largest group. Errors are logged; outputs set before keep their values.
+    ''' </summary>
+    Friend Sub DXADVGetInfo(ByVal lhandle As Long, ByVal sFileName As String, ByRef lCRCStatus As Integer, ByRef sFileType As String, ByRef sDeviceType As String, ByRef sSerialNo As String, ByRef sFileMessage As String, ByRef lMeasChannelCount As Integer, ByRef lMathChannelCount As Integer, ByRef lExtChannelCount As Integer, ByRef lValidDataCount As Integer, ByRef sStartTime As String, ByRef sEndTime As String, ByRef sSampleRate As String, ByRef sTimeCorrect As String, ByRef sTriggerDateTime As String, ByRef sTriggerDate As String, ByRef sTriggerTime As String, ByRef lTriggerNo As Integer, ByRef lUserInfo As Integer, ByRef sStartUser As String, ByRef sStopUser As String, ByRef sStartedBy As String, ByRef sStoppedBy As String, ByRef sStartingCond As String, ByRef sDividingCond As String, ByRef lGroupNum As Integer, ByRef lChInGrpNum As Integer, ByRef sGroupName As String, ByRef lAlarmNum As Integer, ByRef lEventNum As Integer, ByRef lBlockNum As Integer, ByRef lAlarmON As Integer, ByRef lAlarmLevels As Integer, ByRef sStartDate As String, ByRef sStartTimeMsec As String, Optional ByRef sStartTimeEasy As String = "", Optional ByRef sEndTimeEasy As String = "", Optional ByRef lLogNum As Integer = 0, Optional ByRef lSignatureNum As Integer = 0)
+        Dim sBuild As New StringBuilder
+        sBuild.Append("DllDXADVFileAccess.DXADVGetInfo").AppendLine()
+        sBuild.Append(sFileName).AppendLine()
+        Dim lhandler As Integer = CInt(lhandle)
+        Dim deviceType As New VB6.FixedLengthString(20)
+        Dim s As String = "", sEndDate As String = "", sEndTimeMsec As String = ""
+        Dim arGroupName() As String = Nothing, arGroupChannelCount() As Integer = Nothing
+        Try
+            If lhandle = 0 Then DllDXADVOpenReadFile(sFileName, lhandler)
+            DllDXADVGetCnctInfo(lhandler, serialNo.Value, startDataNo, endDataNo, startTime, startmsec, endTime, endmsec, fileType, timeChangeCnt, startFactor, endFactor, GUID(0), FileNo)
+            sSerialNo = fkt_StrFilter(serialNo.Value, sTextChars, True)
+            Select Case Right(Hex(fileType), 1)
+                Case "1"
+                    sFileType = "Event data"
+                Case "2"
+                    sFileType = "Display data"
+                Case Else
+                    sFileType = "-" & Hex(fileType) & "-"
+            End Select
+            comment.Value = ""
+            DllDXADVGetFileInfo(lhandler, deviceType.Value, comment.Value, lCRCStatus, lBlockNum)
+            sDeviceType = fkt_StrFilter(deviceType.Value, sTextChars, True)
+            sFileMessage = fkt_StrFilter(comment.Value, sTextChars, True)
+            DllDXADVGetChannelNumInfo(lhandler, totalNum, lMeasChannelCount, lMathChannelCount, lExtChannelCount)
+            DllDXADVGetSampleDataInfo(lhandler, lTriggerNo, trigTime, trig_msec, interval, lValidDataCount, channelNum, lAlarmNum, lAlarmLevels)
+            sSampleRate = interval.ToString
+            sTimeCorrect = timeChangeCnt.ToString
+            sStartingCond = startFactor.ToString
+            sDividingCond = endFactor.ToString
+            ConvertRecorderTimeInSecToDateTime(startTime, startmsec, Nothing, 0, timeChangeCnt, sStartDate, sStartTimeMsec, sStartTimeEasy)
+            sStartTime = sStartDate & " " & sStartTimeMsec
+            ConvertRecorderTimeInSecToDateTime(endTime, endmsec, Nothing, 0, timeChangeCnt, sEndDate, sEndTimeMsec, sEndTimeEasy)
+            sEndTime = sEndDate & " " & sEndTimeMsec
+            ConvertRecorderTimeInSecToDateTime(trigTime, trig_msec, Nothing, 0, timeChangeCnt, sTriggerDate, sTriggerTime)
+            sTriggerDateTime = sTriggerDate & " " & sTriggerTime
+            DXADVGetBatchInfo(lhandler, sFileName, 0, s, 0, s, s, s, s, sStartedBy, sStartUser, sStoppedBy, sStopUser, s, s, s, s, s, s, s, s, s, s, s, s, s, s)
+            DllDXADVGetUserNum(lhandler, lUserInfo)
+            DXADVGetGroupInfo(lhandler, sFileName, arGroupName, arGroupChannelCount, Nothing)
+            If arGroupName IsNot Nothing Then
+                lGroupNum = arGroupName.Length
+                lChInGrpNum = arGroupChannelCount.Max
+                sGroupName = String.Join(" - ", arGroupName)
+            End If
+            DllDXADVGetMessageNum(lhandler, lEventNum)
+            lAlarmON = 0
+            For x As Integer = 0 To lAlarmNum - 1
+                DllDXADVGetAlarmEventData(lhandler, x, chIndex, scanDataNo, alarmTime, alarmmsec, Level, alarmType, alarmaction)
+                If alarmaction = 1 Then lAlarmON += 1
+            Next
+            DllDXADVGetLogNum(lhandler, lLogNum)
+            DllDXADVGetSignatureNum(lhandler, lSignatureNum)
+        Catch ex As Exception
+            sBuild.Append(ex.ToString).AppendLine()
+            clsLog.Eventlog(sBuild, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+        If lhandle = 0 Then DllDXADVCloseFile(lhandler)
+    End Sub
+
+    ''' <summary>
+    ''' Reads the header through DXADVGetInfo (which opens and closes the file), lists it in the list
+    ''' box, with "File damaged!" first when the CRC check failed, and returns the name/value pairs.
+    ''' On error the debug text goes into the list box and Nothing comes back, as in
+    ''' fkt_ReadMXFileInfo.
+    ''' </summary>
+    Friend Function fkt_ReadDXADVFileInfo(ByRef sFileName As String, ByRef obj_lstview As System.Windows.Forms.ListBox) As Array
+        Dim sbDebug As New StringBuilder
+        sbDebug.Append("DllDXADVFileAccess.fkt_ReadDXADVFileInfo").AppendLine()
+        sbDebug.Append(sFileName).AppendLine()
+        Try
+            Dim lCRCStatus, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lValidDataCount, lTriggerNo, lUserInfo, lGroupNum, lChInGrpNum, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels, lLogNum, lSignatureNum As Integer
+            Dim sFileType, sDeviceType, sSerialNo, sFileMessage, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, sGroupName, sStartDate, sStartTimeMsec, sStartTimeEasy, sEndTimeEasy As String
+            DXADVGetInfo(0, sFileName, lCRCStatus, sFileType, sDeviceType, sSerialNo, sFileMessage, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lValidDataCount, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, lTriggerNo, lUserInfo, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, lGroupNum, lChInGrpNum, sGroupName, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels, sStartDate, sStartTimeMsec, sStartTimeEasy, sEndTimeEasy, lLogNum, lSignatureNum)
+            Dim arData(,) As String = {{"sFileType", sFileType}, {"sDeviceType", sDeviceType}, {"sSerialNo", sSerialNo}, {"sFileMessage", sFileMessage},
+                                       {"lMeasChannelCount", lMeasChannelCount}, {"lMathChannelCount", lMathChannelCount}, {"lExtChannelCount", lExtChannelCount},
+                                       {"sSampleRate", sSampleRate}, {"lValidDataCount", lValidDataCount}, {"sStartTime", sStartTime}, {"sEndTime", sEndTime},
+                                       {"sStartTimeEasy", sStartTimeEasy}, {"sEndTimeEasy", sEndTimeEasy}, {"sTriggerDateTime", sTriggerDateTime},
+                                       {"sTimeCorrect", sTimeCorrect}, {"sStartedBy", sStartedBy & " " & sStartUser}, {"sStoppedBy", sStoppedBy & " " & sStopUser},
+                                       {"sGroupName", sGroupName}, {"lAlarmNum", lAlarmNum}, {"lEventNum", lEventNum}, {"lLogNum", lLogNum}, {"lSignatureNum", lSignatureNum}}
+            Dim arLabel() As String = {"File Type", "Device Type", "Serial No", "File Message", "Meas. Ch. Count", "Math Ch. Count", "Ext. Ch. Count",
+                                       "Sampling Int.", "Data Count", "Start Time", "End Time", "", "", "Trigger", "Time Correct.", "Started by", "Stopped by",
+                                       "Group Name", "Alarm Num.", "Event Num.", "Log Num.", "Sign Num."}
+            With obj_lstview.Items
+                .Clear()
+                If lCRCStatus > 0 Then .Add(vbTab & "File damaged!")
+                For k As Integer = 0 To arLabel.Length - 1
+                    If arLabel(k) <> "" Then .Add(arLabel(k) & ": " & vbTab & arData(k, 1))
+                Next
+            End With
+            Return arData
+        Catch ex As Exception
+            sbDebug.Append(ex.ToString).AppendLine()
+            clsLog.Eventlog(sbDebug, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+            For Each sLine As String In Split(sbDebug.ToString, vbLf)
+                obj_lstview.Items.Add(sLine)
+            Next
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Fills the report tags from the header, as GXGetFileElements does: ti_F the file message, ti_R
+    ''' the device type, ti_S the serial number, ti_C the file number, the date and time tags from
+    ''' the start time, ti_1 to ti_36 the group names and, of an active batch, ti_B its name, ti_L to
+    ''' ti_LLLL its lot number and ti_C1 to ti_C3 its three comments. Returns the two-column array of
+    ''' tag name and value; after an error only the ti_O and ti_B pairs.
+    ''' </summary>
+    Friend Function DXADVGetFileElements(ByVal lhandle As Long, ByVal sFileName As String) As Array
+        Dim sBuild As New StringBuilder
+        sBuild.Append("DllDXADVFileAccess.DXADVGetFileElements").AppendLine()
+        sBuild.Append(sFileName).AppendLine()
+        Dim lhandler As Integer = CInt(lhandle)
+        Dim deviceType As New VB6.FixedLengthString(20)
+        Dim lYear, lMonth, lDay, lHour, lMinute, lSecond, lCRCStatus, lBlockNum, lBatchFlag, lLotNo As Integer
+        Dim s As String = "", sBatchName As String = "", sComment1 As String = "", sComment2 As String = "", sComment3 As String = ""
+        Dim arGroupName() As String = Nothing
+        Try
+            sub_clearFormatTags()
+            If lhandle = 0 Then DllDXADVOpenReadFile(sFileName, lhandler)
+            DllDXADVGetCnctInfo(lhandler, serialNo.Value, startDataNo, endDataNo, startTime, startmsec, endTime, endmsec, fileType, timeChangeCnt, startFactor, endFactor, GUID(0), FileNo)
+            comment.Value = ""
+            DllDXADVGetFileInfo(lhandler, deviceType.Value, comment.Value, lCRCStatus, lBlockNum)
+            ti_F = fkt_StrFilter(comment.Value, sTextChars, True)
+            ti_R = fkt_StrFilter(deviceType.Value, sTextChars, True)
+            ti_S = fkt_StrFilter(serialNo.Value, sTextChars, True)
+            ti_C = FileNo.ToString
+            DllDXADVtoDateTime(startTime, lYear, lMonth, lDay, lHour, lMinute, lSecond)
+            ti_DD = lDay.ToString("00")
+            ti_MM = lMonth.ToString("00")
+            ti_YY = Right(lYear.ToString("00"), 2)
+            ti_HH = lHour.ToString("00")
+            ti__mm = lMinute.ToString("00")
+            ti_SS = lSecond.ToString("00")
+            ti_YYYY = IIf(Val(ti_YY) >= 70, "19" & ti_YY, "20" & ti_YY)
+            DXADVGetGroupInfo(lhandler, sFileName, arGroupName, Nothing, Nothing)
+            Dim g() As String = Enumerable.Repeat("", 36).ToArray
+            If arGroupName IsNot Nothing Then Array.Copy(arGroupName, g, Math.Min(arGroupName.Length, 36))
+            ti_1 = g(0) : ti_2 = g(1) : ti_3 = g(2) : ti_4 = g(3) : ti_5 = g(4) : ti_6 = g(5) : ti_7 = g(6) : ti_8 = g(7) : ti_9 = g(8)
+            ti_10 = g(9) : ti_11 = g(10) : ti_12 = g(11) : ti_13 = g(12) : ti_14 = g(13) : ti_15 = g(14) : ti_16 = g(15) : ti_17 = g(16) : ti_18 = g(17)
+            ti_19 = g(18) : ti_20 = g(19) : ti_21 = g(20) : ti_22 = g(21) : ti_23 = g(22) : ti_24 = g(23) : ti_25 = g(24) : ti_26 = g(25) : ti_27 = g(26)
+            ti_28 = g(27) : ti_29 = g(28) : ti_30 = g(29) : ti_31 = g(30) : ti_32 = g(31) : ti_33 = g(32) : ti_34 = g(33) : ti_35 = g(34) : ti_36 = g(35)
+            DXADVGetBatchInfo(lhandler, sFileName, lBatchFlag, sBatchName, lLotNo, s, sComment1, sComment2, sComment3, s, s, s, s, s, s, s, s, s, s, s, s, s, s, s, s, s, s)
+            If lBatchFlag <> 0 Then
+                ti_B = sBatchName
+                ti_L = lLotNo.ToString
+                ti_LL = lLotNo.ToString("00")
+                ti_LLL = lLotNo.ToString("000")
+                ti_LLLL = lLotNo.ToString("0000")
+                ti_C1 = sComment1
+                ti_C2 = sComment2
+                ti_C3 = sComment3
+            Else
+                ti_LL = "00"
+                ti_LLL = "000"
+                ti_LLLL = "0000"
+            End If
+            If lhandle = 0 Then DllDXADVCloseFile(lhandler)
+            Return {{"ti_O", ti_O}, {"ti_B", ti_B}, {"ti_C", ti_C}, {"ti_C1", ti_C1}, {"ti_C2", ti_C2}, {"ti_C3", ti_C3}, {"ti_L", ti_L}, {"ti_LL", ti_LL}, {"ti_LLL", ti_LLL}, {"ti_LLLL", ti_LLLL}, {"ti_F", ti_F}, {"ti_DD", ti_DD}, {"ti_MM", ti_MM}, {"ti_YY", ti_YY}, {"ti_YYYY", ti_YYYY}, {"ti_HH", ti_HH}, {"ti__mm", ti__mm}, {"ti_SS", ti_SS}, {"ti_S", ti_S}, {"ti_1", ti_1}, {"ti_2", ti_2}, {"ti_3", ti_3}, {"ti_4", ti_4}, {"ti_5", ti_5}, {"ti_6", ti_6}, {"ti_7", ti_7}, {"ti_8", ti_8}, {"ti_9", ti_9}, {"ti_10", ti_10}, {"ti_11", ti_11}, {"ti_12", ti_12}, {"ti_13", ti_13}, {"ti_14", ti_14}, {"ti_15", ti_15}, {"ti_16", ti_16}, {"ti_17", ti_17}, {"ti_18", ti_18}, {"ti_19", ti_19}, {"ti_20", ti_20}, {"ti_21", ti_21}, {"ti_22", ti_22}, {"ti_23", ti_23}, {"ti_24", ti_24}, {"ti_25", ti_25}, {"ti_26", ti_26}, {"ti_27", ti_27}, {"ti_28", ti_28}, {"ti_29", ti_29}, {"ti_30", ti_30}, {"ti_31", ti_31}, {"ti_32", ti_32}, {"ti_33", ti_33}, {"ti_34", ti_34}, {"ti_35", ti_35}, {"ti_36", ti_36}, {"ti_R", ti_R}}
+        Catch ex As Exception
+            sBuild.Append(ex.ToString).AppendLine()
+            clsLog.Eventlog(sBuild, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+            If lhandle = 0 Then DllDXADVCloseFile(lhandler)
+            Return {{"ti_O", ""}, {"ti_B", ti_B}}
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Reads alarm event alarmNo (0-based) through DXADVGetAlarmInfoEx, with its channel number,
+    ''' level, type and action tables; sAlarmStartTime is the time with milliseconds. An alarm number
+    ''' outside the file's alarms leaves the outputs as they were.
+    ''' </summary>
+    Friend Sub DXADVGetAlarmInfo(ByVal lhandle As Long, ByVal sFileName As String, ByVal alarmNo As Integer, ByRef lAlarmChannelNo As Integer, ByRef lAlarmStartNo As Integer, ByRef sAlarmStartDate As String, ByRef sAlarmStartTime As String, ByRef sAlarmType As String, ByRef sAlarmTypeShort As String, ByRef lAlarmLevel As Integer, ByRef sAlarmAction As String)
+        Dim lstAlarms As List(Of cls_ListAlarmValues) = DXADVGetAlarmInfoEx(lhandle, sFileName, False)
+        If alarmNo < 0 OrElse alarmNo >= lstAlarms.Count Then Exit Sub
+        With lstAlarms(alarmNo)
+            lAlarmChannelNo = .lAlarmChannelNo
+            lAlarmStartNo = .lAlarmStartNo
+            sAlarmStartDate = .sAlarmStartDate
+            sAlarmStartTime = .sAlarmStartTimeWithMsec
+            sAlarmType = .sAlarmType
+            sAlarmTypeShort = .sAlarmTypeShort
+            lAlarmLevel = .lAlarmLevel
+            sAlarmAction = .sAlarmAction
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Fills one entry per display group: its name, its channel count and its channel numbers (the
+    ''' digits of each channel's name) each followed by a comma, e.g. "1,2,". With lhandle 0 the file
+    ''' is opened and closed here. Errors are logged; the arrays keep the groups read so far.
+    ''' </summary>
+    Friend Sub DXADVGetGroupInfo(ByVal lhandle As Long, ByVal sFileName As String, ByRef arGroupName() As String, ByRef arGroupChannelCount() As Integer, ByRef arGroupChannel() As String)
+        Dim sBuild As New StringBuilder
+        sBuild.Append("DllDXADVFileAccess.DXADVGetGroupInfo").AppendLine()
+        sBuild.Append(sFileName).AppendLine()
+        Dim lhandler As Integer = CInt(lhandle)
+        Dim groupName As New VB6.FixedLengthString(20)
+        Dim lGroupNum, lChNum, lChIndex As Integer
+        Try
+            If lhandle = 0 Then DllDXADVOpenReadFile(sFileName, lhandler)
+            DllDXADVGetGroupNum(lhandler, lGroupNum)
+            For j As Integer = 0 To lGroupNum - 1
+                ReDim Preserve arGroupName(j)
+                ReDim Preserve arGroupChannelCount(j)
+                ReDim Preserve arGroupChannel(j)
+                groupName.Value = ""
+                DllDXADVGetGroupInfo(lhandler, j, groupName.Value, lChNum)
+                arGroupName(j) = fkt_StrFilter(groupName.Value, sTextChars, True)
+                arGroupChannelCount(j) = lChNum
+                arGroupChannel(j) = ""
+                For k As Integer = 0 To lChNum - 1
+                    DllDXADVGetGroupChannel(lhandler, j, k, lChIndex)
+                    DllDXADVGetChannelInfo(lhandler, lChIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
+                    arGroupChannel(j) &= Val(fkt_StrFilter(chname.Value, "0123456789", True)) & ","
+                Next
+            Next
+        Catch ex As Exception
+            sBuild.Append(ex.ToString).AppendLine()
+            clsLog.Eventlog(sBuild, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+        If lhandle = 0 Then DllDXADVCloseFile(lhandler)
+    End Sub
+
+    ''' <summary>
+    ''' Reads the recorder's login users into the arrays, one entry each: name, user ID and
+    ''' password. Opens and closes the file itself. True when users were read; False when the file
+    ''' has none or reading failed (logged).
+    ''' </summary>
+    Friend Function DXAdvGetUserInfo(ByRef sFileName As String, ByRef sUserName() As String, ByRef sUserID() As String, ByRef sUserPW() As String) As Boolean
+        Dim sBuild As New StringBuilder
+        sBuild.Append("DllDXADVFileAccess.DXAdvGetUserInfo").AppendLine()
+        sBuild.Append(sFileName).AppendLine()
+        Dim lhandler, lUserNum As Integer
+        Dim userID As New VB6.FixedLengthString(20), userPW As New VB6.FixedLengthString(20)
+        Try
+            DllDXADVOpenReadFile(sFileName, lhandler)
+            DllDXADVGetUserNum(lhandler, lUserNum)
+            ReDim sUserName(lUserNum - 1), sUserID(lUserNum - 1), sUserPW(lUserNum - 1)
+            For k As Integer = 0 To lUserNum - 1
+                userName.Value = ""
+                userID.Value = ""
+                userPW.Value = ""
+                DllDXADVGetUserInfo(lhandler, k, userName.Value, userID.Value, userPW.Value)
+                sUserName(k) = Trim(fkt_StrFilter(userName.Value, sTextChars, True))
+                sUserID(k) = Trim(fkt_StrFilter(userID.Value, sTextChars, True))
+                sUserPW(k) = Trim(fkt_StrFilter(userPW.Value))
+            Next
+        Catch ex As Exception
+            sBuild.Append(ex.ToString).AppendLine()
+            clsLog.Eventlog(sBuild, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+            lUserNum = 0
+        End Try
+        DllDXADVCloseFile(lhandler)
+        Return lUserNum > 0
+    End Function
+
+    ''' <summary>
+    ''' Returns one entry per record of the recorder's operation log, in file order: LogNo from 1,
+    ''' the factor (how the operation was given, as for the batch start and stop actions), user,
+    ''' detail text, time strings, recorder seconds and seconds and milliseconds as one number. With
+    ''' lhandle 0 the file is opened and closed here. As in DXADVGetSignEx, bDemoVersion masks
+    ''' nothing. Errors are logged and the records read so far come back.
+    ''' </summary>
+    Friend Function DXADVGetLogInfoEx(ByVal lhandle As Integer, ByVal sFileName As String, Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListLog)
+        Dim sBuild As New StringBuilder
+        sBuild.Append("DllDXADVFileAccess.DXADVGetLogInfoEx").AppendLine()
+        sBuild.Append(sFileName).AppendLine()
+        Dim lstLog As New List(Of cls_ListLog)
+        Dim lhandler As Integer = lhandle
+        Dim lLogNum, lFactor, lLogTime, lLogMsec As Integer
+        Try
+            If lhandle = 0 Then DllDXADVOpenReadFile(sFileName, lhandler)
+            DllDXADVGetCnctInfo(lhandler, serialNo.Value, startDataNo, endDataNo, startTime, startmsec, endTime, endmsec, fileType, timeChangeCnt, startFactor, endFactor, GUID(0), FileNo)
+            DllDXADVGetLogNum(lhandler, lLogNum)
+            For k As Integer = 0 To lLogNum - 1
+                Dim clsLogEntry As New cls_ListLog
+                userName.Value = ""
+                comment.Value = ""
+                DllDXADVGetLogInfo(lhandler, k, lFactor, userName.Value, comment.Value, lLogTime, lLogMsec)
+                clsLogEntry.LogNo = k + 1
+                clsLogEntry.lLogFactor = lFactor
+                clsLogEntry.sLogUser = Trim(fkt_StrFilter(userName.Value, sTextChars, True))
+                clsLogEntry.sLogDetail = Trim(fkt_StrFilter(comment.Value, sTextChars, True))
+                ConvertRecorderTimeInSecToDateTime(lLogTime, lLogMsec, Nothing, 0, timeChangeCnt, clsLogEntry.sLogDate, clsLogEntry.sLogTimeWithMsec, clsLogEntry.sLogTime)
+                clsLogEntry.lTimeInSec = lLogTime
+                clsLogEntry.lTimeInMSec = CLng(lLogTime.ToString & lLogMsec.ToString("000"))
+                lstLog.Add(clsLogEntry)
+            Next
+        Catch ex As Exception
+            sBuild.Append(ex.ToString).AppendLine()
+            clsLog.Eventlog(sBuild, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+        If lhandle = 0 Then DllDXADVCloseFile(lhandler)
+        Return lstLog
+    End Function
+
+    ''' <summary>
+    ''' Returns the calibration correction points of the selected channels, one entry per channel
+    ''' and point: channel number (digits of the name) and name, correction mode, point number from
+    ''' 1, and input and output value in the channel's unit (raw / 10 ^ decimals). Channels are
+    ''' chosen by number as in DXADVGetMeasDataEx: all without lists, else those in sIncludeChannel,
+    ''' else all but those in sExcludeChannel (the exclude list wins when both are given). As in
+    ''' DXADVGetSignEx, bDemoVersion masks nothing. With lhandle 0 the file is opened and closed
+    ''' here. Errors are logged and the entries read so far come back.
+    ''' </summary>
+    Friend Function DXADVGetCC1Data(ByVal lhandle As Long, ByVal sFileName As String, Optional ByRef sIncludeChannel() As String = Nothing, Optional ByRef sExcludeChannel() As String = Nothing, Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListCC1Data)
+        Dim sBuild As New StringBuilder
+        sBuild.Append("DllDXADVFileAccess.DXADVGetCC1Data").AppendLine()
+        sBuild.Append(sFileName).AppendLine()
+        Dim lstCC1 As New List(Of cls_ListCC1Data)
+        Dim lhandler As Integer = CInt(lhandle)
+        Dim lCalibMode, lPointNum, lInput, lOutput As Integer
+        Try
+            If lhandle = 0 Then DllDXADVOpenReadFile(sFileName, lhandler)
+            DllDXADVGetChannelNumInfo(lhandler, totalNum, measChNum, mathChNum, extChNum)
+            For lCh As Integer = 0 To measChNum + mathChNum + Math.Max(extChNum, 0) - 1
+                DllDXADVGetChannelInfo(lhandler, lCh, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
+                Dim sName As String = fkt_StrFilter(chname.Value, sTextChars, True)
+                Dim sNo As String = Val(fkt_StrFilter(sName, "0123456789", True)).ToString
+                If Not IsNothing(sExcludeChannel) Then
+                    If clsConvert.ConvArray2ListObject(sExcludeChannel).Contains(sNo) Then Continue For
+                ElseIf Not IsNothing(sIncludeChannel) Then
+                    If Not clsConvert.ConvArray2ListObject(sIncludeChannel).Contains(sNo) Then Continue For
+                End If
+                DllDXADVGetChannelCalibInfo(lhandler, lCh, lCalibMode, lPointNum)
+                For p As Integer = 0 To lPointNum - 1
+                    DllDXADVGetChannelCalibValue(lhandler, lCh, p, lInput, lOutput)
+                    lstCC1.Add(New cls_ListCC1Data With {.iChannelNo = CInt(sNo), .sChannelName = sName, .iCalibMode = lCalibMode, .iCalibPointNo = p + 1,
+                                                         .dInputValue = lInput / 10 ^ decPnt, .dOutputValue = lOutput / 10 ^ decPnt})
+                Next
+            Next
+        Catch ex As Exception
+            sBuild.Append(ex.ToString).AppendLine()
+            clsLog.Eventlog(sBuild, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+        If lhandle = 0 Then DllDXADVCloseFile(lhandler)
+        Return lstCC1
+    End Function
+
+    ''' <summary>
+    ''' Returns the recorder's setting commands kept in the file, one per line, and writes that text
+    ''' to sExportFilename when a name is given. With lhandle 0 the file is opened and closed here.
+    ''' Errors are logged and the commands read so far come back.
+    ''' </summary>
+    Friend Function DXADVExportSettingCommand(ByVal lhandle As Long, ByVal sFileName As String, Optional ByRef sExportFilename As String = "") As String
+        Dim sBuild As New StringBuilder
+        sBuild.Append("DllDXADVFileAccess.DXADVExportSettingCommand").AppendLine()
+        sBuild.Append(sFileName).AppendLine()
+        Dim sbCommands As New StringBuilder
+        Dim command As New VB6.FixedLengthString(128)
+        Dim lhandler As Integer = CInt(lhandle)
+        Dim lSettingNum As Integer
+        Try
+            If lhandle = 0 Then DllDXADVOpenReadFile(sFileName, lhandler)
+            DllDXADVGetSettingNum(lhandler, lSettingNum)
+            For k As Integer = 0 To lSettingNum - 1
+                command.Value = ""
+                DllDXADVGetSetting(lhandler, k, command.Value)
+                sbCommands.Append(Trim(fkt_StrFilter(command.Value))).AppendLine()
+            Next
+            If sExportFilename <> "" Then IO.File.WriteAllText(sExportFilename, sbCommands.ToString)
+        Catch ex As Exception
+            sBuild.Append(ex.ToString).AppendLine()
+            clsLog.Eventlog(sBuild, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+        If lhandle = 0 Then DllDXADVCloseFile(lhandler)
+        Return sbCommands.ToString
+    End Function
+
+    ''' <summary>
+    ''' Converts a recorder time in seconds and a separate millisecond value into text, as
+    ''' DisplayTimeMX does, through this library's calendar split: sTimeMsec "007", sTime the long
+    ''' time plus "." and those digits, sDateTime date and time. The returned Date has whole seconds.
+    ''' </summary>
+    Friend Function DisplayTimeDXA(ByVal timeSec As Integer, ByVal timemsec As Integer, Optional ByRef sDateTime As String = "", Optional ByRef sDate As String = "", Optional ByRef sTime As String = "", Optional ByRef sTimeEasy As String = "", Optional ByRef sTimeMsec As String = "") As Date
+        Dim dateYY, dateMM, dateDD, hourHH, minuteMM, secSS As Integer
+        DllDXADVtoDateTime(timeSec, dateYY, dateMM, dateDD, hourHH, minuteMM, secSS)
+        Dim d As New Date(dateYY, dateMM, dateDD, hourHH, minuteMM, secSS)
+        sDate = d.ToShortDateString
+        sTimeMsec = timemsec.ToString("000")
+        sTimeEasy = d.ToLongTimeString
+        sTime = sTimeEasy & "." & sTimeMsec
+        sDateTime = sDate & " " & sTime
+        Return d
+    End Function
+
+    ''' <summary>
+    ''' The value of a channel on a log scale (scaling kind 3, as in DXADVGetMeasDataEx): the raw
+    ''' value's share of the span lMax - lMin gives the decades above dLogMin, so 1000 of the span
+    ''' 0 to 4000 over the decades 0 to 4 gives 10.
+    ''' </summary>
+    Friend Function fkt_logvalue(ByRef dFileValue As Object, ByRef dLogMax As Integer, ByRef dLogMin As Integer, ByRef lMin As Double, ByRef lMax As Double) As Double
+        Return (10 ^ (CDbl(dFileValue) / (lMax - lMin) * (dLogMax - dLogMin))) * (10 ^ dLogMin)
+    End Function
+
+    ''' <summary>
     ''' With lhandle 0 the file is opened and closed here; any other handle is used as given and
     ''' left open for the caller. The returned list holds three comment rows (numbered 1 to 3, text
     ''' fields blank), then one row per description (numbered from 1, comment fields blank). It

@@ -230,10 +230,31 @@ Public Class cls_ListSign
     Public lTimeInMSec As Long
 End Class
 
-''' <summary>An audit-log record; its fields come with the readers that fill it.</summary>
+''' <summary>
+''' A record of a recorder's operation log: lLogFactor tells how the operation was given (key,
+''' remote, communication, ...), sLogDetail what it was.
+''' </summary>
 Public Class cls_ListLog
+    Public LogNo As Integer
+    Public lLogFactor As Integer
+    Public sLogUser As String
+    Public sLogDetail As String
+    Public sLogDate As String
+    Public sLogTime As String
+    Public sLogTimeWithMsec As String
+    Public lTimeInSec As Long
+    Public lTimeInMSec As Long
 End Class
 
-''' <summary>A CC1 data record; its fields come with the readers that fill it.</summary>
+''' <summary>
+''' One point of a channel's calibration correction: the value measured (input) and the value
+''' shown instead (output), in the channel's unit; iCalibMode is the recorder's correction mode.
+''' </summary>
 Public Class cls_ListCC1Data
+    Public iChannelNo As Integer
+    Public sChannelName As String
+    Public iCalibMode As Integer
+    Public iCalibPointNo As Integer
+    Public dInputValue As Double
+    Public dOutputValue As Double
 End Class
