@@ -7,8 +7,8 @@
 Module mod_StartAndWait
 
     ''' <summary>
-    ''' Reused by every call of the first overload; each call overwrites FileName and Arguments
-    ''' before starting it again.
+    ''' The process of the latest call of the first overload. Each call starts its own, so
+    ''' converters running side by side do not report each other's exit.
     ''' </summary>
     Public dy_oExterneAnwendung As New Process
 
@@ -22,7 +22,9 @@ Module mod_StartAndWait
 30:     sb.Append(sFilename).AppendLine()
 40:
 50:     Try
-            With dy_oExterneAnwendung
+            Dim dy_oProcess As New Process
+            dy_oExterneAnwendung = dy_oProcess
+            With dy_oProcess
 60:             .StartInfo.FileName = sFilename
 70:             .StartInfo.Arguments = sArguments
 80:             If clsFU.GetFileExtension(sFilename) <> "exe" Then

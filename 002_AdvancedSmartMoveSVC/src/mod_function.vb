@@ -102,7 +102,7 @@ Module mod_function
         Try
             'to full Appthisinformations 
             dy_iErrLine = 30
-            Dim ThisApp As New clsThisApp
+            Dim ThisApp As New cls_ThisApp
 
             dy_iErrLine = 40
             gl_sPathApplication = ThisApp.AppPath
@@ -147,6 +147,52 @@ Module mod_function
             Return 1
         End Try
         ' Returns 0 on success, and 1 after the exception has been logged.
+        Return 0
+    End Function
+    ''' <summary>
+    ''' The INI step of fkt_MainRead, once fkt_ReadVersion has set the data folder and program name:
+    ''' points gl_sIniFile and gl_sFileStatus into that folder and takes the log mask from
+    ''' [Settings] EventlogRateBit (keeping the value so far when the key is missing). Returns 0, or
+    ''' 1 after the exception has been logged.
+    ''' </summary>
+    Public Function fkt_ReadIniSettings(ByVal bInit As Boolean) As Integer
+        Try
+            gl_sIniFile = gl_sPathAllUserApplication & gl_sPrgName & ".ini"
+            gl_sFileStatus = gl_sPathAllUserApplication & "Status.ini"
+            gl_sEventlogRate = clsFU.INIRead(gl_sIniFile, "Settings", "EventlogRateBit", gl_sEventlogRate)
+            clsLog.EventlogRateBit = gl_sEventlogRate
+        Catch ex As Exception
+            clsLog.Eventlog("AdvancedSmartMoveSVC.mod_function.fkt_ReadIniSettings" & vbNewLine & ex.ToString, 0, cls_LogEvents.EventFunction.Events0Main, EventLogEntryType.Error, False)
+            Return 1
+        End Try
+        Return 0
+    End Function
+
+    Private ReadOnly gl_oStatusLock As New Object
+
+    ''' <summary>
+    ''' Writes sText as the status line of the item's project (section sProjectName, key Status)
+    ''' into the status file gl_sFileStatus. Returns 0, or 1 when the file cannot be written.
+    ''' </summary>
+    Public Function fkt_setstatus(ByVal dy_Item As cls_ListScanRoutineData, ByVal sText As String) As Integer
+        Return fkt_setstatus(dy_Item.sProjectName, sText)
+    End Function
+
+    Public Function fkt_setstatus(ByVal dy_Item As cls_ListConvertFileStack, ByVal sText As String) As Integer
+        Return fkt_setstatus(dy_Item.sProjectName, sText)
+    End Function
+
+    ''' <summary>
+    ''' Scan and converter threads report at the same time, so the file is written by one at a time.
+    ''' </summary>
+    Private Function fkt_setstatus(ByVal sProjectName As String, ByVal sText As String) As Integer
+        Try
+            SyncLock gl_oStatusLock
+                clsFU.INIWrite(gl_sFileStatus, sProjectName, "Status", sText)
+            End SyncLock
+        Catch ex As Exception
+            Return 1
+        End Try
         Return 0
     End Function
     Public Sub DisableCloseButton(ByVal hwnd As IntPtr)

@@ -126,12 +126,12 @@ Module mod_globalvariable
     Public gl_bSettingsChange As Boolean = False
 
     ''' <summary>
-    ''' Built once when the module initialises, from the path and program name as they stand at that
-    ''' moment. Values set later by fkt_ReadVersion do not update it.
+    ''' Built when the module initialises, before the path and program name are known;
+    ''' fkt_ReadIniSettings sets it again once fkt_ReadVersion has set them.
     ''' </summary>
     Public gl_sIniFile As String = gl_sPathAllUserApplication & gl_sPrgName & ".ini"
     ''' <summary>
-    ''' Fixed at module initialisation in the same way as gl_sIniFile.
+    ''' Set at module initialisation and again by fkt_ReadIniSettings, as gl_sIniFile.
     ''' </summary>
     Public gl_sFileStatus As String = gl_sPathAllUserApplication & "Status.ini"
     Public gl_bDebug As Boolean = False

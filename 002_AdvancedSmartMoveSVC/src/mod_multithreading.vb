@@ -34,6 +34,17 @@ Module mod_multithreading
 
         Try
             fkt_ScanRoutineThreadsStop()
+            ' The settings reader and the task stack, with the converter threads of its pass, end
+            ' too, so no thread that sub_ThreadingStart started keeps the process alive.
+            dy_bThreadRunTaskStackSTOP = True
+            If ThreadReadSettings IsNot Nothing Then ThreadReadSettings.Abort()
+            If ThreadRunTaskStack IsNot Nothing Then
+                ThreadRunTaskStack.Abort()
+                ThreadRunTaskStack.Join()
+            End If
+            For Each dy_Thread As Thread In ThreadsFileConverterActive
+                dy_Thread.Abort()
+            Next
 210:
         Catch ex As Exception
 220:
@@ -75,6 +86,7 @@ Module mod_multithreading
 
 100:
             ' start thread for running tasks in stack
+            dy_bThreadRunTaskStackSTOP = False
             ThreadRunTaskStack = New Thread(AddressOf Sub_ThreadRunTaskStack)
 110:
             ThreadRunTaskStack.Priority = ThreadPriority.Normal
@@ -585,6 +597,7 @@ Module mod_multithreading
 210:
                         dy_iThreadFileConverterActiveID = 0
 1:
+                        sb_2.Clear()
                         sb_2.Append("Springe in convertierungsloop      dy_ListConvertFileStackActive.Count " & dy_ListConvertFileStack.Count.ToString & "    gl_iFileActiveFinishedCount: >" & gl_iFileActiveFinishedCount.ToString & "<").AppendLine()
                         clsLog.Eventlog(sb_2, cls_LogEvents.EventFunction.Events4ProgramFunction, EventLogEntryType.Information, True)
 240:

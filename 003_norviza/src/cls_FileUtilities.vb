@@ -183,6 +183,19 @@ ByVal nShowCmd As Integer) As Integer
         Return info.Extension.Substring(1, info.Extension.Length - 1)
     End Function
 
+    ''' <summary>
+    ''' True when the file can be opened for sole use, i.e. no other process holds it open.
+    ''' </summary>
+    Public Function FileNotInUse(ByVal mPath As String) As Boolean
+        Try
+            Using stream As New FileStream(mPath, FileMode.Open, FileAccess.Read, FileShare.None)
+            End Using
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
     Public Function FolderExists(ByVal mPath As String) As Boolean
         Return Directory.Exists(mPath)
     End Function
@@ -912,8 +925,11 @@ ByVal nShowCmd As Integer) As Integer
         End Try
     End Function
 
+    ''' <summary>
+    ''' Asks the current Windows identity: My.User is never authenticated in a service.
+    ''' </summary>
     Public Function isAdministrator() As Boolean
-        If My.User.IsAuthenticated AndAlso My.User.IsInRole("Administrators") Then
+        If New System.Security.Principal.WindowsPrincipal(System.Security.Principal.WindowsIdentity.GetCurrent()).IsInRole(System.Security.Principal.WindowsBuiltInRole.Administrator) Then
             Return True
         Else
             Return False
