@@ -76,7 +76,7 @@ Partial Module DllDXADVFileAccess
     ''' <summary>
     ''' The characters the readers keep of a text the library returns.
     ''' </summary>
-    Private Const sTextChars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
+    Friend Const sTextChars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
 
     ''' <summary>
     ''' The module creates its buffers before any of its members is used.
