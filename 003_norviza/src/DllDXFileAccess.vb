@@ -4,7 +4,7 @@ Imports System.Text
 ''' Helpers the recorder readers share: text filters for the native buffers, the reset of the
 ''' report tags and the split of a millisecond count into the time strings.
 ''' </summary>
-Module DllDXFileAccess
+Partial Module DllDXFileAccess
 
     ''' <summary>
     ''' With PassThru True keeps only the characters of text that occur in Chars; with PassThru
