@@ -158,13 +158,13 @@ Partial Module DLLGXFileAccessFkt
 540:      Select Case DLLGXFileAccess.alarmStatus
             ' strAction is reused here. The type text must already be copied into sAlarmType and
             ' sAlarmTypeShort before this Select overwrites it.
-            Case 1
+            Case DLLGXFileAccess.DLLGXFA_ALMSTS_On
               strAction = "ON"
 550:
-            Case 2
+            Case DLLGXFileAccess.DLLGXFA_ALMSTS_Off
               strAction = "OFF"  'ggfls. Ack gleich mit OFF zusammenlegen 
 560:
-            Case 3
+            Case DLLGXFileAccess.DLLGXFA_ALMSTS_Ack
               strAction = "ACK"
 570:
             Case Else
@@ -338,7 +338,7 @@ Partial Module DLLGXFileAccessFkt
 110:    lMessageNum = DLLGXFileAccess.messageNum
         'Messagegruppen ermitteln
 120:    Dim liGroupItems As New List(Of cls_ListGroups)
-130:    liGroupItems = GXGetGroupInfoEx(lhandle, sFileName)
+130:    liGroupItems = GXGetGroupInfoEx(lhandle, sFileName, bDemoVersion)
 140:
 150:    liEventItemList.Clear()
 160:    For i = 0 To lMessageNum - 1

@@ -462,7 +462,7 @@ Partial Module DLLGXFileAccessFkt
                         Next
 2450:
                     ElseIf alchDataType(i) = 2 Then
-2460:                   arrShortValues = DllGXFAGetBoolDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
+2460:                   arrShortValues = DllGXFAGetShortDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
 2470:                   For j = 0 To alldatasCSLevelX - 1
 2480:                       k = j * 2
 2490:                       dblResult_MinNormalized(j) = Convert.ToInt32(arrShortValues.GetValue(k)) / 10 ^ alchDeciPos(i)
@@ -505,7 +505,7 @@ Partial Module DLLGXFileAccessFkt
 2760:               dynMeasValues = New cls_ListMeasurementValues
 2770:               dynMeasValues.lSerial = DLLGXFileAccess.startSerial.low + j
 
-2780:               evSingleResult = aclsListEvents.Find(Function(ev) ev.lSerial = DLLGXFileAccess.startSerial.low + j)
+2780:               evSingleResult = aclsListEvents.Find(Function(ev) ev.lEventMsgSerial = DLLGXFileAccess.startSerial.low + j)
 
 2790:               If IsNothing(evSingleResult) Then
 2800:                   dynMeasValues.lEventMessageNo = 0

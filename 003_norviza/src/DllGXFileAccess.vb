@@ -534,35 +534,34 @@ Module DLLGXFileAccess
 	
 	
 	'FUNCTION DllGXFA.DLL
-	Private Declare Function OpenFile Lib "DllGXFileAccess"  Alias "DllGXFAOpenFile"(ByVal path As Integer, ByRef handle As Integer) As Integer
+	Private Declare Function OpenFile Lib "DllGXFileAccess"  Alias "DllGXFAOpenFile"(ByVal path As IntPtr, ByRef handle As Integer) As Integer
 	''' <summary>
-	''' In the private declares, text outputs are buffer addresses passed ByVal as Integer; the
-	''' matching wrapper allocates them with AllocBuffer and reads them back. Option Strict Off lets
-	''' the IntPtr convert to Integer implicitly, and an address that does not fit in 32 bits makes
-	''' that conversion throw OverflowException.
+	''' In the private declares, text outputs are buffer addresses passed ByVal as IntPtr, so a
+	''' 64-bit process hands over the whole address; the matching wrapper allocates them with
+	''' AllocBuffer and reads them back.
 	''' </summary>
-	Private Declare Function GetCommonInfo Lib "DllGXFileAccess" Alias "DllGXFAGetCommonInfo"(ByVal handle As Integer, ByVal modeCode As Integer, ByVal fileHeader As Integer, ByRef dataNum As Integer, ByRef scanInterval As Integer, ByRef dstFlag As Integer, ByRef gxTimeZone As Integer, ByRef logDigit As Integer, ByRef crcStatus As Integer, ByRef trigIdx As Integer, ByRef trigTimeSec As GXFATime64, ByRef trigTimeMsec As Integer) As Integer
-	Friend Declare Function GetConnectInfo Lib "DllGXFileAccess" Alias "DllGXFAGetConnectInfo"(ByVal handle As Integer, ByRef fileSerial As Integer, ByRef fileType As Integer, ByRef recordGuid As Byte, ByRef fileGuid As Byte, ByVal hardwareID As Integer, ByRef timeChangeFlag As Integer, ByRef startSerial As GXFAInt64, ByRef endSerial As GXFAInt64, ByRef startTimeSec As GXFATime64, ByRef startTimeMsec As Integer, ByRef endTimeSec As GXFATime64, ByRef endTimeMsec As Integer, ByRef startFactor As Integer, ByRef endFactor As Integer) As Integer
+	Private Declare Function GetCommonInfo Lib "DllGXFileAccess" Alias "DllGXFAGetCommonInfo"(ByVal handle As Integer, ByVal modeCode As IntPtr, ByVal fileHeader As IntPtr, ByRef dataNum As Integer, ByRef scanInterval As Integer, ByRef dstFlag As Integer, ByRef gxTimeZone As Integer, ByRef logDigit As Integer, ByRef crcStatus As Integer, ByRef trigIdx As Integer, ByRef trigTimeSec As GXFATime64, ByRef trigTimeMsec As Integer) As Integer
+	Friend Declare Function GetConnectInfo Lib "DllGXFileAccess" Alias "DllGXFAGetConnectInfo"(ByVal handle As Integer, ByRef fileSerial As Integer, ByRef fileType As Integer, ByRef recordGuid As Byte, ByRef fileGuid As Byte, ByVal hardwareID As IntPtr, ByRef timeChangeFlag As Integer, ByRef startSerial As GXFAInt64, ByRef endSerial As GXFAInt64, ByRef startTimeSec As GXFATime64, ByRef startTimeMsec As Integer, ByRef endTimeSec As GXFATime64, ByRef endTimeMsec As Integer, ByRef startFactor As Integer, ByRef endFactor As Integer) As Integer
 	'GXFA960用GetConnectInfoEx
 	Private Declare Function GetConnectInfoEx Lib "DllGXFileAccess" Alias "DllGXFAGetConnectInfoEx"(ByVal handle As Long, ByRef fileType As Long, ByRef fileGuid As Byte, ByRef sampleId As GXFAInt64, ByRef fileNo As GXFAInt64, ByVal hardwareID As Long, ByRef timeChangeFlag As Long, ByRef startSerial As GXFAInt64, ByRef endSerial As GXFAInt64, ByRef startTimeSec As GXFATime64, ByRef startTimeMsec As Long, ByRef endTimeSec As GXFATime64, ByRef endTimeMsec As Long, ByRef startFactor As Long, ByRef endFactor As Long) As Long
-	Private Declare Function GetUserActionInfo Lib "DllGXFileAccess" Alias "DllGXFAGetUserActionInfo"(ByVal handle As Integer, ByRef startAction As Integer, ByRef stopAction As Integer, ByVal startUser As Integer, ByVal stopUser As Integer) As Integer
-	Private Declare Function GetBatchInfo Lib "DllGXFileAccess" Alias "DllGXFAGetBatchInfo"(ByVal handle As Integer, ByRef usedFlag As Integer, ByVal batchName As Integer, ByRef lotNo As Integer, ByRef lotNoDigit As Integer) As Integer
-	Private Declare Function GetBatchComment Lib "DllGXFileAccess" Alias "DllGXFAGetBatchComment"(ByVal handle As Integer, ByVal index As Integer, ByRef batchTimeSec As GXFATime64, ByRef batchTimeMsec As Integer, ByVal user As Integer, ByVal comment As Integer) As Integer
-	Private Declare Function GetBatchText Lib "DllGXFileAccess" Alias "DllGXFAGetBatchText"(ByVal handle As Integer, ByVal index As Integer, ByVal title As Integer, ByVal text As Integer) As Integer
+	Private Declare Function GetUserActionInfo Lib "DllGXFileAccess" Alias "DllGXFAGetUserActionInfo"(ByVal handle As Integer, ByRef startAction As Integer, ByRef stopAction As Integer, ByVal startUser As IntPtr, ByVal stopUser As IntPtr) As Integer
+	Private Declare Function GetBatchInfo Lib "DllGXFileAccess" Alias "DllGXFAGetBatchInfo"(ByVal handle As Integer, ByRef usedFlag As Integer, ByVal batchName As IntPtr, ByRef lotNo As Integer, ByRef lotNoDigit As Integer) As Integer
+	Private Declare Function GetBatchComment Lib "DllGXFileAccess" Alias "DllGXFAGetBatchComment"(ByVal handle As Integer, ByVal index As Integer, ByRef batchTimeSec As GXFATime64, ByRef batchTimeMsec As Integer, ByVal user As IntPtr, ByVal comment As IntPtr) As Integer
+	Private Declare Function GetBatchText Lib "DllGXFileAccess" Alias "DllGXFAGetBatchText"(ByVal handle As Integer, ByVal index As Integer, ByVal title As IntPtr, ByVal text As IntPtr) As Integer
 	''' <summary>
 	''' For an Optional ByRef parameter that is omitted, VB passes a temporary holding 0, so the
 	''' caller never sees what the native call writes there.
 	''' </summary>
-	Private Declare Function GetMessageInfo Lib "DllGXFileAccess" Alias "DllGXFAGetMessageInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef no As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef action As Integer, ByRef groupID As GXFAInt64, ByRef actTimeSec As GXFATime64, ByRef actTimeMsec As Integer, ByRef dataTimeSec As GXFATime64, ByRef dataTimeMsec As Integer, ByVal userName As Integer, ByVal text As Integer, Optional ByRef mltBit As Integer = 0) As Integer
-	Private Declare Function GetGroupInfo Lib "DllGXFileAccess" Alias "DllGXFAGetGroupInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef validFlag As Integer, ByRef no As Integer, ByRef channelNum As Integer, ByVal name As Integer) As Integer
-	Private Declare Function GetChannelInfo Lib "DllGXFileAccess" Alias "DllGXFAGetChannelInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef chType As Integer, ByRef dataType As Integer, ByRef deciPos As Integer, ByRef scaleFmt As Integer, ByRef linearMin As Double, ByRef linearMax As Double, ByRef logMin As Integer, ByRef logMax As Integer, ByRef gxcolor As Integer, ByVal name As Integer, ByVal tagNo As Integer, ByVal tagComment As Integer, ByVal unit As Integer, ByVal low As Integer, ByVal high As Integer) As Integer
-	Private Declare Function GetImageInfo Lib "DllGXFileAccess" Alias "DllGXFAGetImageInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef no As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef action As Integer, ByRef format As Integer, ByRef height As Integer, ByRef dispRate As Integer, ByRef sizeH As Integer, ByRef sizeW As Integer, ByRef leftDataIdx As GXFAInt64, ByRef rightDataIdx As GXFAInt64, ByRef signSize As Integer, ByRef size As Integer, ByRef groupID As GXFAInt64, ByRef actTimeSec As GXFATime64, ByRef actTimeMsec As Integer, ByRef dataTimeSec As GXFATime64, ByRef dataTimeMsec As Integer, ByVal userName As Integer, Optional ByRef mltBit As Integer = 0) As Integer
-	Private Declare Function GetLoginUserInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As Integer, ByRef accountSts As Integer, ByRef accountLevel As Integer) As Integer
-	Private Declare Function GetLoginUserInfoEx Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As Integer, ByRef accountSts As Integer, ByRef accountLevel As Integer, ByVal userID As Integer, ByVal userPW As Integer, ByRef pwdStatus As Integer) As Integer
-	Private Declare Function GetSignatureInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSignatureInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef signinSts As Short, ByVal userName As Integer, ByVal title As Integer, ByVal comment As Integer, ByRef signinTimeSec As GXFATime64, ByRef signinTimeMsec As Integer) As Integer
-	Private Declare Function GetLogInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLogInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef logSerial As Integer, ByRef logTimeSec As GXFATime64, ByRef logTimeMsec As Integer, ByRef factor As Integer, ByRef action As Integer, ByVal userName As Integer, ByRef subLogNum As Integer, Optional ByRef mltBit As Integer = 0) As Integer
-	Private Declare Function GetSubLogInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSubLogInfo"(ByVal handle As Integer, ByVal index As Integer, ByVal subIndex As Integer, ByVal subDetail As Integer) As Integer
-	Private Declare Function GetModuleInfo Lib "DllGXFileAccess" Alias "DllGXFAGetModuleInfo"(ByVal handle As Integer, ByVal unitIndex As Integer, ByVal moduleIndex As Integer, ByRef unitNo As Integer, ByRef slotNo As Integer, ByRef specialNo As Integer, ByVal moduleType As Integer, ByVal moduleSerial As Integer, ByVal moduleVersion As Integer, ByVal moduleOption As Integer) As Integer
+	Private Declare Function GetMessageInfo Lib "DllGXFileAccess" Alias "DllGXFAGetMessageInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef no As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef action As Integer, ByRef groupID As GXFAInt64, ByRef actTimeSec As GXFATime64, ByRef actTimeMsec As Integer, ByRef dataTimeSec As GXFATime64, ByRef dataTimeMsec As Integer, ByVal userName As IntPtr, ByVal text As IntPtr, Optional ByRef mltBit As Integer = 0) As Integer
+	Private Declare Function GetGroupInfo Lib "DllGXFileAccess" Alias "DllGXFAGetGroupInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef validFlag As Integer, ByRef no As Integer, ByRef channelNum As Integer, ByVal name As IntPtr) As Integer
+	Private Declare Function GetChannelInfo Lib "DllGXFileAccess" Alias "DllGXFAGetChannelInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef chType As Integer, ByRef dataType As Integer, ByRef deciPos As Integer, ByRef scaleFmt As Integer, ByRef linearMin As Double, ByRef linearMax As Double, ByRef logMin As Integer, ByRef logMax As Integer, ByRef gxcolor As Integer, ByVal name As IntPtr, ByVal tagNo As IntPtr, ByVal tagComment As IntPtr, ByVal unit As IntPtr, ByVal low As IntPtr, ByVal high As IntPtr) As Integer
+	Private Declare Function GetImageInfo Lib "DllGXFileAccess" Alias "DllGXFAGetImageInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef no As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef action As Integer, ByRef format As Integer, ByRef height As Integer, ByRef dispRate As Integer, ByRef sizeH As Integer, ByRef sizeW As Integer, ByRef leftDataIdx As GXFAInt64, ByRef rightDataIdx As GXFAInt64, ByRef signSize As Integer, ByRef size As Integer, ByRef groupID As GXFAInt64, ByRef actTimeSec As GXFATime64, ByRef actTimeMsec As Integer, ByRef dataTimeSec As GXFATime64, ByRef dataTimeMsec As Integer, ByVal userName As IntPtr, Optional ByRef mltBit As Integer = 0) As Integer
+	Private Declare Function GetLoginUserInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As IntPtr, ByRef accountSts As Integer, ByRef accountLevel As Integer) As Integer
+	Private Declare Function GetLoginUserInfoEx Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As IntPtr, ByRef accountSts As Integer, ByRef accountLevel As Integer, ByVal userID As IntPtr, ByVal userPW As IntPtr, ByRef pwdStatus As Integer) As Integer
+	Private Declare Function GetSignatureInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSignatureInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef signinSts As Short, ByVal userName As IntPtr, ByVal title As IntPtr, ByVal comment As IntPtr, ByRef signinTimeSec As GXFATime64, ByRef signinTimeMsec As Integer) As Integer
+	Private Declare Function GetLogInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLogInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef logSerial As Integer, ByRef logTimeSec As GXFATime64, ByRef logTimeMsec As Integer, ByRef factor As Integer, ByRef action As Integer, ByVal userName As IntPtr, ByRef subLogNum As Integer, Optional ByRef mltBit As Integer = 0) As Integer
+	Private Declare Function GetSubLogInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSubLogInfo"(ByVal handle As Integer, ByVal index As Integer, ByVal subIndex As Integer, ByVal subDetail As IntPtr) As Integer
+	Private Declare Function GetModuleInfo Lib "DllGXFileAccess" Alias "DllGXFAGetModuleInfo"(ByVal handle As Integer, ByVal unitIndex As Integer, ByVal moduleIndex As Integer, ByRef unitNo As Integer, ByRef slotNo As Integer, ByRef specialNo As Integer, ByVal moduleType As IntPtr, ByVal moduleSerial As IntPtr, ByVal moduleVersion As IntPtr, ByVal moduleOption As IntPtr) As Integer
 	''' <summary>
 	''' The handle is passed ByRef, so the native close can write back into the caller's variable.
 	''' Pass the variable itself, not a copy.
@@ -590,8 +589,8 @@ Module DLLGXFileAccess
 	Friend Declare Function DllGXFAGetChannelCalibInfo Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal chIdx As Integer, ByRef calibMode As Integer, ByRef calibPointNum As Integer) As Integer
 	Friend Declare Function DllGXFAGetChannelCalibValue Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal chIdx As Integer, ByVal calibPtIdx As Integer, ByRef inputCalibValue As Integer, ByRef outputCalibValue As Integer) As Integer
 	Friend Declare Function DllGXFAGetTime Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal startDataIdx As Integer, ByVal dataNum As Integer, ByRef dataTimeSecArray As GXFATime64, ByRef dataTimeMsecArray As Integer, ByRef validDataNum As Integer) As Integer
-	Private Declare Function GetCtrlInfo Lib "DllGXFileAccess" Alias "DllGXFAGetCtrlInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef loopNo As Integer, ByVal tagNo As Integer, ByVal tagComment As Integer) As Integer
-	Private Declare Function GetProgramPatternInfo Lib "DllGXFileAccess" Alias "DllGXFAGetProgramPatternInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef patternNo As Integer, ByVal patternName As Integer) As Integer
+	Private Declare Function GetCtrlInfo Lib "DllGXFileAccess" Alias "DllGXFAGetCtrlInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef loopNo As Integer, ByVal tagNo As IntPtr, ByVal tagComment As IntPtr) As Integer
+	Private Declare Function GetProgramPatternInfo Lib "DllGXFileAccess" Alias "DllGXFAGetProgramPatternInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef patternNo As Integer, ByVal patternName As IntPtr) As Integer
 	'GXFA960追加
 	Friend Declare Function DllGXFAGetChannelCalibInfoEx Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal chIdx As Integer, ByRef calibMode As Integer, ByRef decimalPos As Integer, ByRef calibPointNum As Integer) As Integer
 	Friend Declare Function DllGXFAGetChannelCalibValueEx Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal chIdx As Integer, ByVal calibPtIdx As Integer, ByRef inputCalibValue As Integer, ByRef outputCalibValue As Integer, ByRef tcCalibValue As Integer, ByRef instrumentCalibValue As Integer) As Integer
@@ -832,5 +831,58 @@ Module DLLGXFileAccess
         Dim ret As Long = GetProgramPatternInfo(handle, index, patternNo, pName)
         patternName = System.Runtime.InteropServices.Marshal.PtrToStringUni(pName)
         Return ret
+    End Function
+
+    ''' <summary>
+    ''' The Ex readers return num samples of channel chIdx from sample beginIdx on. The natives
+    ''' count values: one per sample in event files (bOneValuePerSample), a min and a max per sample
+    ''' in display files, where the array then holds 2 * num values, sample j's min at 2 * j and its
+    ''' max at 2 * j + 1. realNum gets the number of samples read.
+    ''' </summary>
+    Friend Function DllGXFAGetBoolDataEx(ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginIdx As Integer, ByVal num As Integer, ByRef realNum As Integer, ByVal bOneValuePerSample As Boolean) As Array
+        Dim n As Integer = If(bOneValuePerSample, 1, 2)
+        Dim data(Math.Max(num * n, 1) - 1) As Boolean
+        Dim iRead As Integer
+        realNum = 0
+        ' A Boolean is not blittable, so the marshaller copies one value each way: one call a value.
+        For k As Integer = 0 To num * n - 1
+            DllGXFAGetBoolData(handle, chIdx, beginIdx * n + k, 1, data(k), iRead)
+            realNum += iRead
+        Next
+        realNum \= n
+        Return data
+    End Function
+
+    Friend Function DllGXFAGetShortDataEx(ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginIdx As Integer, ByVal num As Integer, ByRef realNum As Integer, ByVal bOneValuePerSample As Boolean) As Array
+        Dim n As Integer = If(bOneValuePerSample, 1, 2)
+        ' The declare takes Integer elements, so short values arrive widened.
+        Dim data(Math.Max(num * n, 1) - 1) As Integer
+        DllGXFAGetShortData(handle, chIdx, beginIdx * n, num * n, data(0), realNum)
+        realNum \= n
+        Return data
+    End Function
+
+    Friend Function DllGXFAGetLongDataEx(ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginIdx As Integer, ByVal num As Integer, ByRef realNum As Integer, ByVal bOneValuePerSample As Boolean) As Array
+        Dim n As Integer = If(bOneValuePerSample, 1, 2)
+        Dim data(Math.Max(num * n, 1) - 1) As Integer
+        DllGXFAGetLongData(handle, chIdx, beginIdx * n, num * n, data(0), realNum)
+        realNum \= n
+        Return data
+    End Function
+
+    ''' <summary>
+    ''' Alarm bits and data status come one per sample in both kinds of file; bOneValuePerSample
+    ''' only keeps the shape of the value readers.
+    ''' </summary>
+    Friend Function DllGXFAGetAlarmDataEx(ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginIdx As Integer, ByVal num As Integer, ByRef realNum As Integer, ByVal bOneValuePerSample As Boolean) As Array
+        Dim data(Math.Max(num, 1) - 1) As Byte
+        DllGXFAGetAlarmData(handle, chIdx, beginIdx, num, data(0), realNum)
+        Return data
+    End Function
+
+    Friend Function DllGXFAGetStatusEx(ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginIdx As Integer, ByVal num As Integer, ByRef realNum As Integer, ByVal bOneValuePerSample As Boolean) As Array
+        Dim data(Math.Max(num, 1) - 1) As Integer
+        DllGXFAGetStatus(handle, chIdx, beginIdx, num, data(0), realNum)
+        Return data
     End Function
 End Module

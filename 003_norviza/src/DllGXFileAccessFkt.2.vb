@@ -432,7 +432,7 @@ Partial Module DLLGXFileAccessFkt
                                                                     DLLGXFileAccess.alarmTimeMsec, _
                                                                     DLLGXFileAccess.mltBit)
 110:        lAlarmSerial = DLLGXFileAccess.alarmSerial
-120:        If lhandle = 0 Then Call DLLGXFileAccess.DllGXFACloseFile(lhGX_Direct)
+120:
             'Ermitteln der Channel Nummer
 130:        lAlarmChannelNo = DLLGXFileAccess.alarmChIdx + 1
 140:        Select Case DLLGXFileAccess.level

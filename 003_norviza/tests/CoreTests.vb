@@ -51,7 +51,7 @@ Public Class CoreTests
     <Fact>
     Public Sub FileUtilitiesReadWriteIniAndTellFilesInUse()
         Dim dy_fu As New cls_FileUtilities
-        Dim dy_sDir As String = Path.Combine(Path.GetTempPath(), "norviza-" & Guid.NewGuid.ToString("N"))
+        Dim dy_sDir As String = Path.Combine(Path.GetTempPath(), "norviza-" & System.Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(dy_sDir)
         Dim dy_sIni As String = Path.Combine(dy_sDir, "rec.ini")
         dy_fu.INIWrite(dy_sIni, "Recorder", "Type", "MX100")

@@ -228,7 +228,7 @@ Public Class DXADVTests
 
     <Fact>
     Public Sub SettingCommandsAreReturnedAndExported()
-        Dim sExport As String = Path.Combine(Path.GetTempPath(), "norviza-" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim sExport As String = Path.Combine(Path.GetTempPath(), "norviza-" & System.Guid.NewGuid.ToString("N") & ".txt")
         Dim sCommands As String = DllDXADVFileAccess.DXADVExportSettingCommand(0, m_sFile, sExport)
         Assert.Equal("SR01,VOLT,2V,0,2000" & Environment.NewLine & "SR03,LOG,-3,3" & Environment.NewLine, sCommands)
         Assert.Equal(sCommands, File.ReadAllText(sExport))
