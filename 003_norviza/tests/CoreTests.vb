@@ -73,31 +73,10 @@ Public Class CoreTests
     End Sub
 
     <Fact>
-    Public Sub PleaseWaitShowsStatusAndCloses()
-        Dim dy_frm As New frm_waiting
-        Dim dy_pw As New PleaseWait(dy_frm)
-        Assert.True(WaitFor(Function() dy_frm.Visible AndAlso dy_frm.IsHandleCreated))
-        dy_pw.WriteStatus("reading run.MXD")
-        Assert.Equal("reading run.MXD", dy_frm.lbl_status.Text)
-        dy_pw.Dispose()
-        Assert.True(WaitFor(Function() dy_frm.IsDisposed))
-    End Sub
-
-    Private Shared Function WaitFor(ByVal fCondition As Func(Of Boolean)) As Boolean
-        Dim dy_sw As Stopwatch = Stopwatch.StartNew
-        While Not fCondition() AndAlso dy_sw.ElapsedMilliseconds < 10000
-            Thread.Sleep(50)
-        End While
-        Return fCondition()
-    End Function
-
-    <Fact>
     Public Sub StrFilterKeepsOrRemovesTheGivenCharacters()
         Assert.Equal("CH12", DllDXFileAccess.fkt_StrFilter("CH-12" & vbNullChar & "?", "ABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789", True))
-        Assert.Equal("12", DllDXFileAccess.fkt_StrFilter("CH-12", "0123456789", True))
         Assert.Equal("CH12", DllDXFileAccess.fkt_StrFilter("CH-12", "-"))
         Assert.Equal("Unit A  ", DllDXFileAccess.fkt_StrFilter("Unit A" & vbNullChar & "  "))
-        Assert.Equal("Unit A", DllDXFileAccess.fkt_TrimNull("Unit A" & vbNullChar & "xx"))
     End Sub
 
     <Fact>

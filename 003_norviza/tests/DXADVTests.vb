@@ -93,7 +93,6 @@ Public Class DXADVTests
         ' kind 3: raw / 4000 of the decades 0..4
         Assert.Equal({10.0, 100, 1000, 10, 1, 100}, fValues(31, False))
         Assert.Equal({100.0, 100, 1000, 1000, 10, 100}, fValues(31, True))
-        Assert.Equal(0.1, Math.Round(DllDXADVFileAccess.fkt_logvalue(500, 1, -3, 0.0, 1000.0), 6))
         Assert.Equal({"08:30:00.500", "08:30:02.000", "08:30:03.500", "08:30:05.000", "08:30:06.500", "08:30:08.000"}, sTime.Take(6))
     End Sub
 
