@@ -225,21 +225,9 @@ Partial Module DllDXFileAccess
             Dim arLabel() As String = {"File Type", "Device Type", "Serial No", "File Message", "Meas. Ch. Count", "Math Ch. Count", "Ext. Ch. Count",
                                        "Sampling Int.", "Data Count", "Start Time", "End Time", "", "", "Trigger", "Time Correct.", "Started by", "Stopped by",
                                        "Group Name", "Alarm Num.", "Event Num.", "Batch Name", "Lot No."}
-            With obj_lstview.Items
-                .Clear()
-                If lCRCStatus > 0 Then .Add(vbTab & "File damaged!")
-                For k As Integer = 0 To arLabel.Length - 1
-                    If arLabel(k) <> "" Then .Add(arLabel(k) & ": " & vbTab & arData(k, 1))
-                Next
-            End With
-            Return arData
+            Return fkt_ShowFileInfo(obj_lstview, lCRCStatus, arLabel, arData)
         Catch ex As Exception
-            sbDebug.Append(ex.ToString).AppendLine()
-            clsLog.Eventlog(sbDebug, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
-            For Each sLine As String In Split(sbDebug.ToString, vbLf)
-                obj_lstview.Items.Add(sLine)
-            Next
-            Return Nothing
+            Return fkt_ShowFileInfoError(obj_lstview, sbDebug, ex)
         End Try
     End Function
 

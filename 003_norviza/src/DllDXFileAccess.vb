@@ -2,7 +2,8 @@ Imports System.Text
 
 ''' <summary>
 ''' Helpers the recorder readers share: text filters for the native buffers, the reset of the
-''' report tags and the split of a millisecond count into the time strings.
+''' report tags, the split of a millisecond count into the time strings and the ListBox display of
+''' a file's info.
 ''' </summary>
 Partial Module DllDXFileAccess
 
@@ -17,6 +18,34 @@ Partial Module DllDXFileAccess
             If (Chars.IndexOf(c) >= 0) = PassThru Then sb.Append(c)
         Next
         Return sb.ToString
+    End Function
+
+    ''' <summary>
+    ''' Shows a reader's file info in the ListBox: "File damaged!" first when the CRC status says so,
+    ''' then "label: value" for each row of arData whose label is not blank. Returns arData.
+    ''' </summary>
+    Friend Function fkt_ShowFileInfo(ByVal obj_lstview As ListBox, ByVal lCRCStatus As Integer, ByVal arLabel() As String, ByVal arData(,) As String) As Array
+        With obj_lstview.Items
+            .Clear()
+            If lCRCStatus > 0 Then .Add(vbTab & "File damaged!")
+            For k As Integer = 0 To arLabel.Length - 1
+                If arLabel(k) <> "" Then .Add(arLabel(k) & ": " & vbTab & arData(k, 1))
+            Next
+        End With
+        Return arData
+    End Function
+
+    ''' <summary>
+    ''' A file-info reader's failure: logs the debug text with the exception, adds it line by line
+    ''' to the ListBox and returns Nothing.
+    ''' </summary>
+    Friend Function fkt_ShowFileInfoError(ByVal obj_lstview As ListBox, ByVal sbDebug As StringBuilder, ByVal ex As Exception) As Array
+        sbDebug.Append(ex.ToString).AppendLine()
+        clsLog.Eventlog(sbDebug, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        For Each sLine As String In Split(sbDebug.ToString, vbLf)
+            obj_lstview.Items.Add(sLine)
+        Next
+        Return Nothing
     End Function
 
     ''' <summary>
