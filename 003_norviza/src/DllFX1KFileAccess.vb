@@ -170,14 +170,7 @@ Module DllFX1KFileAccess
             If lhandle = 0 Then DllFX1KOpenReadFile(sFileName, lhandler)
             sub_FX1KReadCnctInfo(lhandler)
             sSerialNo = fkt_FX1KText(serialNo)
-            Select Case Right(Hex(fileType), 1)
-                Case "1"
-                    sFileType = "Event data"
-                Case "2"
-                    sFileType = "Display data"
-                Case Else
-                    sFileType = "-" & Hex(fileType) & "-"
-            End Select
+            sFileType = fkt_FileTypeName(fileType)
             sub_FX1KReadFileInfo(lhandler, sDeviceType, sFileMessage, lCRCStatus, lBlockNum)
             DllFX1KGetChannelNumInfo(lhandler, lTotalNum, lMeasChannelCount, lMathChannelCount, lExtChannelCount)
             DllFX1KGetSampleDataInfo(lhandler, lTriggerNo, lTrigTime, lTrigMsec, lInterval, lValidDataCount, lChannelNum, lAlarmNum, lAlarmLevels)
@@ -265,37 +258,11 @@ Module DllFX1KFileAccess
             ti_S = fkt_FX1KText(serialNo)
             ti_C = FileNo.ToString
             DllDXADVFileAccess.ConvertRecorderTimeInSecToDateTime(startTime, startmsec, dtStart, 0, timeChangeCnt)
-            ti_DD = dtStart.Day.ToString("00")
-            ti_MM = dtStart.Month.ToString("00")
-            ti_YY = Right(dtStart.Year.ToString("00"), 2)
-            ti_HH = dtStart.Hour.ToString("00")
-            ti__mm = dtStart.Minute.ToString("00")
-            ti_SS = dtStart.Second.ToString("00")
-            ti_YYYY = IIf(Val(ti_YY) >= 70, "19" & ti_YY, "20" & ti_YY)
             FX1KGetGroupInfo(lhandler, sFileName, arGroupName, Nothing, Nothing)
-            Dim g() As String = Enumerable.Repeat("", 36).ToArray
-            If arGroupName IsNot Nothing Then Array.Copy(arGroupName, g, Math.Min(arGroupName.Length, 36))
-            ti_1 = g(0) : ti_2 = g(1) : ti_3 = g(2) : ti_4 = g(3) : ti_5 = g(4) : ti_6 = g(5) : ti_7 = g(6) : ti_8 = g(7) : ti_9 = g(8)
-            ti_10 = g(9) : ti_11 = g(10) : ti_12 = g(11) : ti_13 = g(12) : ti_14 = g(13) : ti_15 = g(14) : ti_16 = g(15) : ti_17 = g(16) : ti_18 = g(17)
-            ti_19 = g(18) : ti_20 = g(19) : ti_21 = g(20) : ti_22 = g(21) : ti_23 = g(22) : ti_24 = g(23) : ti_25 = g(24) : ti_26 = g(25) : ti_27 = g(26)
-            ti_28 = g(27) : ti_29 = g(28) : ti_30 = g(29) : ti_31 = g(30) : ti_32 = g(31) : ti_33 = g(32) : ti_34 = g(33) : ti_35 = g(34) : ti_36 = g(35)
             FX1KGetBatchInfo(lhandler, sFileName, lBatchFlag, sBatchName, lLotNo, s, sComment1, sComment2, sComment3, s, s, s, s, s, s, s, s, s, s, s, s, s, s, s, s, s, s)
-            If lBatchFlag <> 0 Then
-                ti_B = sBatchName
-                ti_L = lLotNo.ToString
-                ti_LL = lLotNo.ToString("00")
-                ti_LLL = lLotNo.ToString("000")
-                ti_LLLL = lLotNo.ToString("0000")
-                ti_C1 = sComment1
-                ti_C2 = sComment2
-                ti_C3 = sComment3
-            Else
-                ti_LL = "00"
-                ti_LLL = "000"
-                ti_LLLL = "0000"
-            End If
+            sub_SetFormatTags(dtStart.Year, dtStart.Month, dtStart.Day, dtStart.Hour, dtStart.Minute, dtStart.Second, arGroupName, lBatchFlag, sBatchName, lLotNo, sComment1, sComment2, sComment3)
             If lhandle = 0 Then DllFX1KCloseFile(lhandler)
-            Return {{"ti_O", ti_O}, {"ti_B", ti_B}, {"ti_C", ti_C}, {"ti_C1", ti_C1}, {"ti_C2", ti_C2}, {"ti_C3", ti_C3}, {"ti_L", ti_L}, {"ti_LL", ti_LL}, {"ti_LLL", ti_LLL}, {"ti_LLLL", ti_LLLL}, {"ti_F", ti_F}, {"ti_DD", ti_DD}, {"ti_MM", ti_MM}, {"ti_YY", ti_YY}, {"ti_YYYY", ti_YYYY}, {"ti_HH", ti_HH}, {"ti__mm", ti__mm}, {"ti_SS", ti_SS}, {"ti_S", ti_S}, {"ti_1", ti_1}, {"ti_2", ti_2}, {"ti_3", ti_3}, {"ti_4", ti_4}, {"ti_5", ti_5}, {"ti_6", ti_6}, {"ti_7", ti_7}, {"ti_8", ti_8}, {"ti_9", ti_9}, {"ti_10", ti_10}, {"ti_11", ti_11}, {"ti_12", ti_12}, {"ti_13", ti_13}, {"ti_14", ti_14}, {"ti_15", ti_15}, {"ti_16", ti_16}, {"ti_17", ti_17}, {"ti_18", ti_18}, {"ti_19", ti_19}, {"ti_20", ti_20}, {"ti_21", ti_21}, {"ti_22", ti_22}, {"ti_23", ti_23}, {"ti_24", ti_24}, {"ti_25", ti_25}, {"ti_26", ti_26}, {"ti_27", ti_27}, {"ti_28", ti_28}, {"ti_29", ti_29}, {"ti_30", ti_30}, {"ti_31", ti_31}, {"ti_32", ti_32}, {"ti_33", ti_33}, {"ti_34", ti_34}, {"ti_35", ti_35}, {"ti_36", ti_36}, {"ti_R", ti_R}}
+            Return fkt_FormatTags()
         Catch ex As Exception
             sBuild.Append(ex.ToString).AppendLine()
             clsLog.Eventlog(sBuild, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
