@@ -27,6 +27,7 @@ Partial Class frm_username
         '
         'lbl_Username
         '
+        Me.lbl_Username.AutoSize = True
         Me.lbl_Username.Location = New System.Drawing.Point(12, 15)
         Me.lbl_Username.Name = "lbl_Username"
         Me.lbl_Username.Size = New System.Drawing.Size(90, 13)
@@ -41,6 +42,7 @@ Partial Class frm_username
         '
         'lbl_Password
         '
+        Me.lbl_Password.AutoSize = True
         Me.lbl_Password.Location = New System.Drawing.Point(12, 41)
         Me.lbl_Password.Name = "lbl_Password"
         Me.lbl_Password.Size = New System.Drawing.Size(90, 13)

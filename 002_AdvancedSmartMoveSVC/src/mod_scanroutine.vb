@@ -890,7 +890,7 @@ Module mod_scanroutine
 50:
         Try
 60:
-            clsLog.Eventlog("fkt_scanproject" & vbNewLine & dy_ListConvertFileStackItem.sExeFile & dy_ListConvertFileStackItem.sExeParameter, 0, cls_LogEvents.EventFunction.Events4ProgramFunction, EventLogEntryType.Information, False)
+            clsLog.Eventlog("fkt_scanproject" & vbNewLine & dy_sErrorMessage, 0, cls_LogEvents.EventFunction.Events4ProgramFunction, EventLogEntryType.Information, False)
 70:
             fkt_setstatus(dy_ListConvertFileStackItem, dy_ListConvertFileStackItem.sFilename & "        " & Now())
 

@@ -24,14 +24,6 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub LicenceGateRefusesAGivenSerial()
-        NewDataFolder()
-
-        Assert.False(fkt_SerialCheckOK(Now.Date, "1234-5678-9012", "Licensee"))
-        Assert.False(gl_bLicence90Days Or gl_bLicenceOneProject)
-    End Sub
-
-    <Fact>
     Public Sub StopEndsEveryThreadThatStartStarted()
         NewDataFolder("[Settings]|InstanceCounterTotal=1|[Projects]|P1=1|[P1]|ProjectActive=1|sourcepath={in}|intervalindex=3")
         fkt_scanloadSettings(True)

@@ -490,6 +490,9 @@ Partial Module DLLGXFileAccessFkt
         sbDebug.Append("DLLGXFileAccessFkt.fkt_ReadGXFileInfo").AppendLine()
         sbDebug.Append(sFileName).AppendLine()
         Try
+            Dim lhandler As Integer
+            If DLLGXFileAccess.DllGXFAOpenFile(sFileName, lhandler) <> 0 Then Throw New IO.IOException("DllGXFAOpenFile cannot read " & sFileName)
+            DLLGXFileAccess.DllGXFACloseFile(lhandler)
             Dim lCRCStatus, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lValidDataCount, lTriggerNo, lUserInfo, lGroupNum, lChInGrpNum, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels As Integer
             Dim lStartSerial, lEndSerial, lTimeZone, lLogDigit, lImageNum, lDayLightSettingFlag, lLogNum, lSignatureNum As Integer
             Dim sFileType, sDeviceType, sSerialNo, sFileMessage, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, sGroupName, sStartDate, sStartTimeMsec As String

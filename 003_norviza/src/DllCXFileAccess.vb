@@ -190,6 +190,9 @@ Module DllCXFileAccess
         sbDebug.Append("DllCXFileAccess.fkt_ReadCXFileInfo").AppendLine()
         sbDebug.Append(sFileName).AppendLine()
         Try
+            Dim lhandler As Integer
+            If DllCXopenReadFile(sFileName, lhandler) <> 0 Then Throw New IO.IOException("DllCXopenReadFile cannot read " & sFileName)
+            DllCXcloseReadFile(lhandler)
             Dim lCRCStatus, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lCtrlChannelCount, lValidDataCount, lTriggerNo, lUserInfo, lGroupNum, lChInGrpNum, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels, lCtrlEventNum, lPVEventNum As Integer
             Dim sFileType, sDeviceType, sSerialNo, sFileMessage, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, sStartUser, sStopUser, sStartedBy, sStoppedBy, sGroupName, sStartTimeEasy, sEndTimeEasy As String
             CXGetInfo(0, sFileName, lCRCStatus, sFileType, sDeviceType, sSerialNo, sFileMessage, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lCtrlChannelCount, lValidDataCount, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, lTriggerNo, lUserInfo, sStartUser, sStopUser, sStartedBy, sStoppedBy, lGroupNum, lChInGrpNum, sGroupName, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels, lCtrlEventNum, lPVEventNum, sStartTimeEasy, sEndTimeEasy)

@@ -181,6 +181,9 @@ Partial Module DllDXADVFileAccess
         sbDebug.Append("DllDXADVFileAccess.fkt_ReadDXADVFileInfo").AppendLine()
         sbDebug.Append(sFileName).AppendLine()
         Try
+            Dim lhandler As Integer
+            If DllDXADVOpenReadFile(sFileName, lhandler) <> 0 Then Throw New IO.IOException("DllDXADVOpenReadFile cannot read " & sFileName)
+            DllDXADVCloseFile(lhandler)
             Dim lCRCStatus, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lValidDataCount, lTriggerNo, lUserInfo, lGroupNum, lChInGrpNum, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels, lLogNum, lSignatureNum As Integer
             Dim sFileType, sDeviceType, sSerialNo, sFileMessage, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, sGroupName, sStartDate, sStartTimeMsec, sStartTimeEasy, sEndTimeEasy As String
             DXADVGetInfo(0, sFileName, lCRCStatus, sFileType, sDeviceType, sSerialNo, sFileMessage, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lValidDataCount, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, lTriggerNo, lUserInfo, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, lGroupNum, lChInGrpNum, sGroupName, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels, sStartDate, sStartTimeMsec, sStartTimeEasy, sEndTimeEasy, lLogNum, lSignatureNum)

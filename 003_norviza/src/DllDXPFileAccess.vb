@@ -267,6 +267,9 @@ Module DllDXPFileAccess
         sbDebug.Append("DllDXPFileAccess.fkt_ReadDXPFileInfo").AppendLine()
         sbDebug.Append(sFileName).AppendLine()
         Try
+            Dim lhandler, lOpenFileType As Integer
+            If DllDXPopenReadFile(sFileName, lOpenFileType, lhandler) <> 0 Then Throw New IO.IOException("DllDXPopenReadFile cannot read " & sFileName)
+            DllDXPcloseReadFile(lhandler)
             Dim lCRCStatus, lMeasChannelCount, lMathChannelCount, lValidDataCount, lTriggerNo, lUserInfo, lGroupNum, lChInGrpNum, lAlarmNum, lEventNum, lUserFlag, lAlarmON, lAlarmLevels, lOperatinLogNum As Integer
             Dim sFileType, sDeviceType, sSerialNo, sFileMessage, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, sGroupName, sStartTimeEasy, sEndTimeEasy As String
             DXPGetInfo(0, sFileName, lCRCStatus, sFileType, sDeviceType, sSerialNo, sFileMessage, lMeasChannelCount, lMathChannelCount, lValidDataCount, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, lTriggerNo, lUserInfo, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, lGroupNum, lChInGrpNum, sGroupName, lAlarmNum, lEventNum, lUserFlag, lAlarmON, lAlarmLevels, lOperatinLogNum, sStartTimeEasy, sEndTimeEasy)

@@ -216,6 +216,9 @@ Module DllFX1KFileAccess
         sbDebug.Append("DllFX1KFileAccess.fkt_ReadFX1KFileInfo").AppendLine()
         sbDebug.Append(sFileName).AppendLine()
         Try
+            Dim lhandler As Integer
+            If DllFX1KOpenReadFile(sFileName, lhandler) <> 0 Then Throw New IO.IOException("DllFX1KOpenReadFile cannot read " & sFileName)
+            DllFX1KCloseFile(lhandler)
             Dim lCRCStatus, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lValidDataCount, lTriggerNo, lUserInfo, lGroupNum, lChInGrpNum, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels As Integer
             Dim sFileType, sDeviceType, sSerialNo, sFileMessage, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, sGroupName, sStartDate, sStartTimeMsec, sStartTimeEasy, sEndTimeEasy As String
             FX1KGetInfo(0, sFileName, lCRCStatus, sFileType, sDeviceType, sSerialNo, sFileMessage, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lValidDataCount, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, lTriggerNo, lUserInfo, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, lGroupNum, lChInGrpNum, sGroupName, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels, sStartDate, sStartTimeMsec, sStartTimeEasy, sEndTimeEasy)

@@ -1525,7 +1525,7 @@ Module DllMXFileAccess
         ' the last three give milliseconds. So 1500 gives 1 s and 500 ms, and 60000 gives 60 s and
         ' 0 ms. The product must be at least 1000. Below that the seconds part is empty or the
         ' length is negative, the conversion throws, and the Catch returns the list still empty.
-        ' Each time key is the start seconds with the start milliseconds appended as three digits,
+        ' Each time key is the record's seconds with its milliseconds appended as three digits,
         ' so 1000000000 s and 250 ms give 1000000000250. dataNums is channel 0's dataNum, and
         ' every selected channel reads that many records.
         Try

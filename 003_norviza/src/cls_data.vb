@@ -7,8 +7,8 @@ Imports System.Windows.Forms
 
 Public Class cls_data
     ''' <summary>
-    ''' Each cls_data instance has one waiting form, and every cPleaseWait call wraps this same
-    ''' form.
+    ''' Each cls_data instance has one waiting form, and every cPleaseWait call wraps it; once a
+    ''' close has disposed it, cPleaseWait makes a fresh one.
     ''' </summary>
     Private frmWait As New frm_waiting
     Private plsWait As PleaseWait
@@ -294,6 +294,7 @@ Public Class cls_data
     ''' with cPleaseWaitClose.
     ''' </summary>
     Public Sub cPleaseWait()
+        If frmWait.IsDisposed Then frmWait = New frm_waiting
         plsWait = New PleaseWait(frmWait, 0, 0)
     End Sub
     ''' <summary>

@@ -223,7 +223,7 @@ Module mod_function
     ''' 12345 with 2 gives 123.45 as a binary Double, which may not be exact; a negative count
     ''' multiplies (5 with -2 gives 500).
     ''' </summary>
-    Friend Function AddDecimal(ByVal iValue As Integer, ByVal iNachKommastellen As Integer) As Double
+    Friend Function AddDecimal(ByVal iValue As Double, ByVal iNachKommastellen As Integer) As Double
         Dim dCommaValue As Double
         dCommaValue = iValue / Math.Pow(10, iNachKommastellen)
         Return dCommaValue

@@ -139,7 +139,7 @@ Public Class CXTests
         Dim fColumn = Function(dData As Double(,), iPos As Integer) Enumerable.Range(0, iValidNum + 1).Select(Function(k) Math.Round(dData(k, iPos), 6))
         Assert.Equal({1.0, 120, 121.5, 123, 122.5, 122, 121}, fColumn(dDatamin, 1))
         Assert.Equal({2.0, -12, -12.1, -12.3, -12.2, -12, -11.9}, fColumn(dDatamax, 2))
-        Assert.Equal({3.0, 10, 100, 1, 0, 10, 100}, fColumn(dDatamin, 3))
+        Assert.Equal({3.0, 10, 100, 1, 0.1, 10, 100}, fColumn(dDatamin, 3))
         Assert.Equal({101.0, 120, 121.2, 122.5, 123, 123.2, 123}, fColumn(dDatamax, 4))
         ' Kind 3 stays raw here (the caller scales it with fkt_logvalue).
         Assert.Equal({31.0, 2000, 1000, 3000, 1000, 0, 2000}, fColumn(dDatamin, 5))

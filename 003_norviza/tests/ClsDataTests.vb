@@ -60,6 +60,27 @@ Public Class ClsDataTests
     End Sub
 
     <Fact>
+    Public Sub FileInfoOfAFileThatCannotBeOpenedGivesTheErrorNotTheLastFilesHeader()
+        Dim dy_readers As New List(Of (String, Func(Of String, ListBox, Array))) From {
+            ("boiler.DAD", Function(f, l) m_clsData.cfkt_ReadFileInfo(f, l)), ("nothere.DSD", Function(f, l) m_clsData.cfkt_ReadFileInfo(f, l)),
+            ("kiln.DAD", Function(f, l) m_clsData.cfkt_ReadFX1KFileInfo(f, l)), ("nothere.DAE", Function(f, l) m_clsData.cfkt_ReadFX1KFileInfo(f, l)),
+            ("plant.GDS", Function(f, l) m_clsData.cfkt_ReadFileInfo(f, l)), ("nothere.GSD", Function(f, l) m_clsData.cfkt_ReadFileInfo(f, l)),
+            ("kiln.CDS", Function(f, l) m_clsData.cfkt_ReadFileInfo(f, l)), ("nothere.CDS", Function(f, l) m_clsData.cfkt_ReadFileInfo(f, l)),
+            ("press.DBD", Function(f, l) m_clsData.cfkt_ReadFileInfo(f, l)), ("nothere.DBE", Function(f, l) m_clsData.cfkt_ReadFileInfo(f, l))}
+        For Each dy_case In dy_readers
+            Dim dy_lst As New ListBox
+            Dim dy_ar As Array = dy_case.Item2(Recording(dy_case.Item1), dy_lst)
+            If dy_case.Item1.StartsWith("nothere") Then
+                Assert.Null(dy_ar)
+                Assert.Contains(dy_lst.Items.Cast(Of String), Function(s) s.Contains("IOException") AndAlso s.Contains("nothere"))
+                Assert.DoesNotContain(dy_lst.Items.Cast(Of String), Function(s) s.StartsWith("Device Type"))
+            Else
+                Assert.NotNull(dy_ar)
+            End If
+        Next
+    End Sub
+
+    <Fact>
     Public Sub MeasDataExGivesOneChannelOfEveryFamily()
         Dim dy_cases = {("furnace.MXD", 6, 456.7), ("boiler.DAD", 6, 123.45), ("kiln.DAD", 4, 1200.0), ("kiln.DDS", 6, 1013.0), ("kiln.CDS", 6, -12.34),
                         ("press.DBD", 6, 12.34), ("plant.GDS", 6, 12.0)}
@@ -229,6 +250,11 @@ Public Class ClsDataTests
         Assert.Equal("reading boiler.DAD", dy_frm.lbl_status.Text)
         m_clsData.cPleaseWaitClose()
         Assert.True(WaitFor(Function() dy_frm.IsDisposed))
+        ' A second please-wait on the same cls_data shows a fresh form.
+        m_clsData.cPleaseWait()
+        Assert.True(WaitFor(Function() fForm() IsNot Nothing))
+        Assert.NotSame(dy_frm, fForm())
+        m_clsData.cPleaseWaitClose()
 
         Assert.Equal("12", m_clsData.cfkt_StrFilter("CH-12", "0123456789", True))
         Assert.Equal("Unit A", m_clsData.cfkt_TrimNull("Unit A" & vbNullChar & "xx"))

@@ -121,13 +121,14 @@ Public Class DXADVTests
         sTime(0) = "30600500"
         sTimeEasy(0) = "05/06/2024"
         sTimeMsec(0) = "1500"
-        DllDXADVFileAccess.DXADVGetMeasData(0, m_sFile, sChIndex, iValidNum, iDecPoint, sDate, sTime, sTimeEasy, sTimeMsec, dDatamin, dDatamax, lChannelDataType, sDataAlarmStatus, lLinearScaleFlag)
+        ' Through cls_data, as a caller reads it; the log values keep their fractions (0.1).
+        Call New cls_data().cDXADVGetMeasData(0, m_sFile, sChIndex, iValidNum, iDecPoint, sDate, sTime, sTimeEasy, sTimeMsec, dDatamin, dDatamax, lChannelDataType, sDataAlarmStatus, lLinearScaleFlag)
         Assert.Equal({"08:30:00.500", "08:30:02.000", "08:30:03.500", "08:30:05.000"}, sTime.Take(4))
         Assert.Equal({"05/06/2024", "08:30:03", "500"}, {sDate(2), sTimeEasy(2), sTimeMsec(2)})
         Dim fColumn = Function(dData As Double(,), iPos As Integer) Enumerable.Range(0, iValidNum + 1).Select(Function(k) Math.Round(dData(k, iPos), 6))
         Assert.Equal({1.0, 25.0, 25.1, 25.3, 24.8, 24.7, 24.6}, fColumn(dDatamin, 1))
         Assert.Equal({2.0, 124.0, 124.1, 124.2, 124.3, 124.4, 124.5}, fColumn(dDatamax, 2))
-        Assert.Equal({3.0, 10, 100, 0, 1, 10, 100}, fColumn(dDatamin, 3))
+        Assert.Equal({3.0, 10, 100, 0.1, 1, 10, 100}, fColumn(dDatamin, 3))
         Assert.Equal({3.0, 10, 100, 1, 10, 100, 1000}, fColumn(dDatamax, 3))
         ' Kind 3 stays raw here (the caller scales it with fkt_logvalue).
         Assert.Equal({31.0, 1000, 2000, 3000, 1000, 0, 2000}, fColumn(dDatamin, 4))
