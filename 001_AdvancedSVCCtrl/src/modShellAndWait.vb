@@ -119,9 +119,10 @@ Module modShellAndWait
       tShellAndWait.dDiff = DateTime.FromOADate(tShellAndWait.dFinish.ToOADate - tShellAndWait.dStart.ToOADate)
       tShellAndWait.lSeconds = DateDiff(DateInterval.Second, tShellAndWait.dStart, tShellAndWait.dFinish)
 
+      Dim iFile As Integer
+
       If tShellAndWait.bLogFile Then
 
-         Dim iFile As Integer
          KillLogFileIfTooBig(tShellAndWait)
 
          iFile = FreeFile()
@@ -137,6 +138,11 @@ Module modShellAndWait
       End If
 
 Bye:
+      ' A failed Print leaves the file open, and closing it fails the same way but frees the handle.
+      ' FileClose(0) would close every file.
+      On Error GoTo -1
+      On Error Resume Next
+      If iFile > 0 Then FileClose(iFile)
    End Function
 
    Private Function WriteLogFileTerminated(ByRef tShellAndWait As udtShellAndWait) As Boolean
@@ -165,6 +171,10 @@ Bye:
       End If
 
 Bye:
+      ' As in WriteLogFile.
+      On Error GoTo -1
+      On Error Resume Next
+      If iFile > 0 Then FileClose(iFile)
    End Function
    ''' <summary>
    ''' Deletes the whole log once it passes the limit, and returns True only then. A missing file

@@ -69,8 +69,10 @@ Module mod_restart
             Loop
 
             '2. Timer Stop
-230:        tm_restarttime.Enabled = False
-240:        dy_bTimerElapsed = False
+            SyncLock tm_restarttime
+230:            tm_restarttime.Enabled = False
+240:            dy_bTimerElapsed = False
+            End SyncLock
 250:        dy_cCheck = Nothing
 
 260:        Wait(5000)
@@ -92,8 +94,10 @@ Module mod_restart
 340:
             Loop
             '4. Timer Stop
-350:        tm_restarttime.Enabled = False
-360:        dy_bTimerElapsed = False
+            SyncLock tm_restarttime
+350:            tm_restarttime.Enabled = False
+360:            dy_bTimerElapsed = False
+            End SyncLock
 370:        dy_cCheck = Nothing
 
 380:        Return 1
@@ -107,10 +111,14 @@ Module mod_restart
 
     Private Sub tm_restarttime_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles tm_restarttime.Elapsed
         ' Turning the timer off and on restarts the countdown, so the next Elapsed comes a full
-        ' interval later.
-        tm_restarttime.Enabled = False
-        dy_bTimerElapsed = True
-        tm_restarttime.Enabled = True
+        ' interval later. An Elapsed still under way when the restart turns the timer off sets
+        ' nothing, so the flag cleared for the next phase stays clear.
+        SyncLock tm_restarttime
+            If Not tm_restarttime.Enabled Then Exit Sub
+            tm_restarttime.Enabled = False
+            dy_bTimerElapsed = True
+            tm_restarttime.Enabled = True
+        End SyncLock
 
     End Sub
 
