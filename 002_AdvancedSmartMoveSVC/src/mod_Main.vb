@@ -6,7 +6,7 @@ Module mod_Main
     Public Function fkt_main() As Integer
 
         'Reads General Settings
-        Dim mutex As New System.Threading.Mutex(False, "AdvancedSmartMoveSVCMutex")
+        Static mutex As New System.Threading.Mutex(False, "AdvancedSmartMoveSVCMutex")
         ' The named mutex keeps a second instance from running. WaitOne(0) does not block, and
         ' when another instance holds the mutex this process ends at once.
         If (Not mutex.WaitOne(0, False)) Then

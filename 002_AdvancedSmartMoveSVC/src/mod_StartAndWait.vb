@@ -65,7 +65,7 @@ Module mod_StartAndWait
 270:                            .StartInfo.FileName = sTaskName
 280:                            .StartInfo.Arguments = sOptions
 290:                            .Start()
-300:
+300:                            .Dispose()
                             End With
 
                         End If
@@ -135,7 +135,7 @@ Module mod_StartAndWait
 270:                            .StartInfo.FileName = sTaskName
 280:                            .StartInfo.Arguments = sOptions
 290:                            .Start()
-300:
+300:                            .Dispose()
                             End With
 
                         End If

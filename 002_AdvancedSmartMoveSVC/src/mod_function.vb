@@ -15,7 +15,7 @@ Module mod_function
     ''' <summary>
     ''' MF_BYPOSITION makes nPosition a zero-based item index instead of a command ID.
     ''' </summary>
-    Private Declare Function RemoveMenu Lib "user32" (ByVal hMenu As IntPtr, ByVal nPosition As Integer, ByVal wFlags As Long) As IntPtr
+    Private Declare Function RemoveMenu Lib "user32" (ByVal hMenu As IntPtr, ByVal nPosition As Integer, ByVal wFlags As Integer) As IntPtr
     Private Declare Function GetSystemMenu Lib "user32" (ByVal hWnd As IntPtr, ByVal bRevert As Boolean) As IntPtr
     Private Declare Function GetMenuItemCount Lib "user32" (ByVal hMenu As IntPtr) As Integer
     Private Declare Function DrawMenuBar Lib "user32" (ByVal hwnd As IntPtr) As Boolean
@@ -132,6 +132,7 @@ Module mod_function
 
         Catch ex As Exception
             'Error
+            Dim dy_iErrLineTry As Integer = dy_iErrLine
             dy_iErrLine = 284
             gl_iErrorCounter = gl_iErrorCounter + 1
             dy_iErrLine = 285
@@ -139,7 +140,7 @@ Module mod_function
 
             'Error Handling Ausgabe
             dy_iErrLine = 150
-            dy_sErrorMessage = "Error line: " & Err.Erl
+            dy_sErrorMessage &= "Error line: " & dy_iErrLineTry
             gl_sLastError = Now.ToString
             gl_sLastError = gl_sLastError & dy_sErrorMessage & vbNewLine & ex.ToString
             dy_iErrLine = 160
@@ -384,7 +385,7 @@ Module mod_function
 
         Catch ex As Exception
             'Error Handling Ausgabe
-            dy_sErrorMessage = "Error line: " & Err.Erl
+            dy_sErrorMessage = "Error line: " & dy_iErrLine
             clsLog.Eventlog("AdvancedSmartMoveSVC.mod_function.ProcessCommandArgs" & vbNewLine & dy_sErrorMessage & vbNewLine & ex.ToString, 0, cls_LogEvents.EventFunction.Events1Middle, EventLogEntryType.Information, False)
 
             dy_iErrLine = 150

@@ -181,7 +181,7 @@ Module mod_globalvariable
     ''' ANSI variant, so lpName is marshalled as an ANSI string.
     ''' </summary>
     Public Declare Function CreateMutex Lib "kernel32" Alias "CreateMutexA" (ByRef lpMutexAttributes As SECURITY_ATTRIBUTES, ByVal bInitialOwner As Integer, ByVal lpName As String) As Integer
-    Public Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Long) As Long
+    Public Declare Function CloseHandle Lib "kernel32" (ByVal hObject As IntPtr) As Integer
 
 
     ''' <summary>

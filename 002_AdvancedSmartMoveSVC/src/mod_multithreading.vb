@@ -31,13 +31,18 @@ Module mod_multithreading
 20:
         sb.Append("mod_multithreading.sub_ThreadingStop").AppendLine()
 30:
+        Dim iResult As Integer = 0
 
         Try
-            fkt_ScanRoutineThreadsStop()
-            ' The settings reader and the task stack, with the converter threads of its pass, end
-            ' too, so no thread that sub_ThreadingStart started keeps the process alive.
+            ' The settings reader ends first, so it cannot start the scan threads again while they
+            ' are being stopped. The task stack, with the converter threads of its pass, ends too,
+            ' so no thread that sub_ThreadingStart started keeps the process alive.
+            If ThreadReadSettings IsNot Nothing Then
+                ThreadReadSettings.Abort()
+                ThreadReadSettings.Join()
+            End If
+            If fkt_ScanRoutineThreadsStop() = 0 Then iResult = 1
             dy_bThreadRunTaskStackSTOP = True
-            If ThreadReadSettings IsNot Nothing Then ThreadReadSettings.Abort()
             If ThreadRunTaskStack IsNot Nothing Then
                 ThreadRunTaskStack.Abort()
                 ThreadRunTaskStack.Join()
@@ -57,7 +62,7 @@ Module mod_multithreading
             Return 1
         End Try
 270:
-        Return 0
+        Return iResult
     End Function
     Sub sub_ThreadingStart()
 10:
@@ -215,7 +220,9 @@ Module mod_multithreading
 70:
 80:
 90:
-            gl_ListScanRoutineActiveRunningCounter.Clear()
+            SyncLock gl_ListScanRoutineActiveRunningCounter
+                gl_ListScanRoutineActiveRunningCounter.Clear()
+            End SyncLock
 100:
             ' This caps the number of project scans that may run at once at one more than the
             ' number of configured projects.
@@ -252,7 +259,9 @@ Module mod_multithreading
 
                         Dim dy_ListScanRoutineDataActiveRunning As New List(Of cls_ListScanRoutineData)
 250:
-                        dy_ListScanRoutineDataActiveRunning = gl_ListScanRoutineActiveRunningCounter.FindAll(Function(y As cls_ListScanRoutineData) y.sProjectName = gl_ListScanRoutineData(i).sProjectName)
+                        SyncLock gl_ListScanRoutineActiveRunningCounter
+                            dy_ListScanRoutineDataActiveRunning = gl_ListScanRoutineActiveRunningCounter.FindAll(Function(y As cls_ListScanRoutineData) y.sProjectName = gl_ListScanRoutineData(i).sProjectName)
+                        End SyncLock
 
 260:
                         sb_2.Append(">> i: " & i).AppendLine()
@@ -268,7 +277,9 @@ Module mod_multithreading
                         ' one scan thread.
                         If gl_ListScanRoutineData(i).bProjectActive = True And (IsNothing(dy_ListScanRoutineDataActiveRunning) = True OrElse dy_ListScanRoutineDataActiveRunning.Count = 0) Then
 310:
-                            gl_ListScanRoutineActiveRunningCounter.Add(gl_ListScanRoutineData(i))
+                            SyncLock gl_ListScanRoutineActiveRunningCounter
+                                gl_ListScanRoutineActiveRunningCounter.Add(gl_ListScanRoutineData(i))
+                            End SyncLock
 320:
                             sb_2.Append(">>> i: " & i).AppendLine()
 330:
@@ -351,6 +362,12 @@ Module mod_multithreading
 
         Try
             Dim i As Integer
+            ' The startup thread ends first, so it starts no scan thread while they are being
+            ' aborted. It is not there when the scan threads were never started.
+            If ThreadsFileScannerStartUps IsNot Nothing Then
+                ThreadsFileScannerStartUps.Abort()
+                ThreadsFileScannerStartUps.Join()
+            End If
 50:
 
             For i = 0 To gl_ListScanRoutineData.Count - 1
@@ -404,8 +421,6 @@ Module mod_multithreading
 260:
             End If
 270:
-            ' The startup thread is aborted only after the scan threads.
-            ThreadsFileScannerStartUps.Abort()
 280:
             Return 1
         Catch ex As Exception
@@ -537,7 +552,9 @@ Module mod_multithreading
         ' startup loop can start it again.
         fkt_setstatus(dy_ItemScanRoutineData, "End Thread")
 520:
-        gl_ListScanRoutineActiveRunningCounter.Remove(dy_ItemScanRoutineData)
+        SyncLock gl_ListScanRoutineActiveRunningCounter
+            gl_ListScanRoutineActiveRunningCounter.Remove(dy_ItemScanRoutineData)
+        End SyncLock
 
 
     End Sub
@@ -584,7 +601,9 @@ Module mod_multithreading
 160:
                         ' The pass works on a copy of the queue. Files that the scanners add while
                         ' it runs wait for the next pass, and the loop's target count stays fixed.
-                        dy_ListConvertFileStack = New List(Of cls_ListConvertFileStack)(gl_ListConvertFileStack)
+                        SyncLock gl_ListConvertFileStack
+                            dy_ListConvertFileStack = New List(Of cls_ListConvertFileStack)(gl_ListConvertFileStack)
+                        End SyncLock
 
 170:
                         k = 0
@@ -632,7 +651,7 @@ Module mod_multithreading
                                     dy_ListConvertFileStackActive = dy_ListConvertFileStack(k)
 
 380:
-                                    gl_iInstanceCounterActive = gl_iInstanceCounterActive + 1
+                                    Interlocked.Increment(gl_iInstanceCounterActive)
 
 410:
                                     ThreadsFileConverterActive.Add(New Thread(AddressOf sub_ThreadFileConverterActiveRoutine))
@@ -716,7 +735,9 @@ Module mod_multithreading
                         ' worked through.
                         For Each _ListConvertFileStackToDelete In gl_ListConvertFileStackToDelete
 760:
-                            gl_ListConvertFileStack.Remove(_ListConvertFileStackToDelete)
+                            SyncLock gl_ListConvertFileStack
+                                gl_ListConvertFileStack.Remove(_ListConvertFileStackToDelete)
+                            End SyncLock
 770:
                         Next
 780:
@@ -843,7 +864,7 @@ Module mod_multithreading
         ' This runs even when the conversion threw, so the pass loop still counts this file as
         ' finished. Interlocked guards against workers finishing at the same moment.
         Interlocked.Increment(gl_iFileActiveFinishedCount)
-        gl_iInstanceCounterActive = gl_iInstanceCounterActive - 1
+        Interlocked.Decrement(gl_iInstanceCounterActive)
 
     End Sub
 End Module

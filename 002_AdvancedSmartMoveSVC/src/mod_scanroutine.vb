@@ -745,7 +745,9 @@ Module mod_scanroutine
                         ' clsFU.GetFileNameOnly. A file matched by two patterns, or a second path
                         ' that gives the same value, is queued once. An item stays blocked while
                         ' it remains in gl_ListConvertFileStack.
-                        dy_ListSearchResult = gl_ListConvertFileStack.FindAll(Function(y) y.sFilename = dy_sFilenameOnly)
+                        SyncLock gl_ListConvertFileStack
+                            dy_ListSearchResult = gl_ListConvertFileStack.FindAll(Function(y) y.sFilename = dy_sFilenameOnly)
+                        End SyncLock
 610:
                         If dy_ListSearchResult.Count <> 0 Then
 620:
@@ -809,7 +811,9 @@ Module mod_scanroutine
 840:
                         dy_NewListConvertFileStackItem.sExeFile = gl_sPathApplication & "\AdvancedSmartMove.exe"
 850:
-                        gl_ListConvertFileStack.Add(dy_NewListConvertFileStackItem)
+                        SyncLock gl_ListConvertFileStack
+                            gl_ListConvertFileStack.Add(dy_NewListConvertFileStackItem)
+                        End SyncLock
 860:
                         dy_iFilesAddedToStackActualProject += 1
 870:

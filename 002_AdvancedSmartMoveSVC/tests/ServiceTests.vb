@@ -24,6 +24,17 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub StopAfterTheLicenceGateEndsWithoutFault()
+        NewDataFolder()
+        ' Stopped at the licence gate, the service never started its scan threads.
+        ThreadsFileScannerStartUps = Nothing
+
+        Assert.Equal(0, sub_ThreadingStop())
+
+        Assert.DoesNotContain("fkt_ScanRoutineThreadsStop", EventLogText())
+    End Sub
+
+    <Fact>
     Public Sub StopEndsEveryThreadThatStartStarted()
         NewDataFolder("[Settings]|InstanceCounterTotal=1|[Projects]|P1=1|[P1]|ProjectActive=1|sourcepath={in}|intervalindex=3")
         fkt_scanloadSettings(True)
