@@ -315,7 +315,7 @@ Public Class cls_data
     ''' Copies the PC time zone details from clstimezone into the ByRef arguments; the return value
     ''' is always 0.
     ''' </summary>
-    Function GetPCTimeZoneDetails(ByVal dtPCCurrentUTC As Date, ByRef iPCCurrentOffset As Integer, ByRef dtPCCurrentTimeZone As System.TimeZone, ByRef bPCIsDaylightSavingTimeActive As Boolean, ByRef sPCCurTimeZoneName As String, ByRef dtDaylightStart As Date, ByRef dtDaylightEnd As Date, ByRef iDaylightDelta As Integer, ByRef bPCDaylightSavingTimeIsSet As Boolean) As Integer
+    Function GetPCTimeZoneDetails(ByRef dtPCCurrentUTC As Date, ByRef iPCCurrentOffset As Integer, ByRef dtPCCurrentTimeZone As System.TimeZone, ByRef bPCIsDaylightSavingTimeActive As Boolean, ByRef sPCCurTimeZoneName As String, ByRef dtDaylightStart As Date, ByRef dtDaylightEnd As Date, ByRef iDaylightDelta As Integer, ByRef bPCDaylightSavingTimeIsSet As Boolean) As Integer
         dtPCCurrentUTC = clstimezone.GetPCCurrentUTC_DateTime
         iPCCurrentOffset = clstimezone.GetPCCurrentUTCOffset
         dtPCCurrentTimeZone = clstimezone.GetPCCurrentTimeZone

@@ -82,9 +82,10 @@ Public Class cls_timezone
             ' as then it can determine previus/next year (next year for eastern hemisphere where it is March -> DST will start)
             '   and hence incorrect saying it is not set.
             ' Solution is to use may 1st as checkdate as DST will then always not be in start/end period
+            ' and November 1st for the southern hemisphere, where May 1st falls in standard time
             ' Only needed when daylight saving time is set, then period is check with next line
             Dim sync As New DateTime(DateTime.Now.Year, 5, 1) 'May 1st
-            dy_bPCDaylightSavingTimeIsSet = .IsDaylightSavingTime(sync)
+            dy_bPCDaylightSavingTimeIsSet = .IsDaylightSavingTime(sync) OrElse .IsDaylightSavingTime(New DateTime(DateTime.Now.Year, 11, 1))
             ' For a zone without daylight saving, Start and End come back as DateTime.MinValue and
             ' Delta as zero, so the stored delta is then 0.
             Dim sdaydiff As System.Globalization.DaylightTime = .GetDaylightChanges(DateTime.Now.Year)

@@ -477,6 +477,8 @@ Module mod_dl850
 720:        Return fct_file_elements
 
         Catch ex As Exception
+            ' A date or time that will not convert throws before WdfCloseFile above.
+            If wdf_hd <> IntPtr.Zero Then DL850APIPublic.WdfCloseFile(wdf_hd)
 740:        dy_sErrorMessage = "Error line: " & Err.Erl 'Erl ermittelt die Codezeilennummer!
 
 750:        clsLog.Eventlog("AdvRptExcelV2.mod_dl850.DL850GetFileElements", dy_sErrorMessage & vbNewLine & ex.ToString, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)

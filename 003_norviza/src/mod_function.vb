@@ -162,14 +162,14 @@ Module mod_function
 
 #Region "DL350 file reader function"
     ''' <summary>
-    ''' No padding: "AB" gives "4142", but a character below &amp;H10 gives one digit and the result
-    ''' no longer splits into pairs. Over 32767 characters CShort overflows.
+    ''' Two hex digits per character: "AB" gives "4142" and a tab "09". Over 32767 characters
+    ''' CShort overflows.
     ''' </summary>
     Friend Function fkt_ASCIItoHEX(ByRef strText As String) As String
         'Natel ? auftrennen in Byte
         fkt_ASCIItoHEX = ""
         For intZaehler As Short = 1 To CShort(Len(strText))
-            fkt_ASCIItoHEX = fkt_ASCIItoHEX & (Hex(Asc(Mid(strText, intZaehler, 1))))
+            fkt_ASCIItoHEX = fkt_ASCIItoHEX & (Hex(Asc(Mid(strText, intZaehler, 1)))).PadLeft(2, "0"c)
         Next
     End Function
     ''' <summary>
@@ -213,8 +213,9 @@ Module mod_function
         If iVorkommazahlen > 0 Then
             Dim sDeciSignal As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
             Dim Separator As String() = sCommaValue.Split(sDeciSignal)
-            ' Always joined with ",". Separator(1) exists only when iNachKommastellen > 0.
-            sCommaValue = String.Format("{0:D" & iVorkommazahlen.ToString() & "}", Convert.ToInt32(Separator(0))) & "," & Separator(1)
+            ' Always joined with ","; with no decimal places there is no Separator(1) and no ",".
+            ' "-0" converts to 0, so its sign is put back by hand.
+            sCommaValue = If(Separator(0) = "-0", "-", "") & String.Format("{0:D" & iVorkommazahlen.ToString() & "}", Convert.ToInt32(Separator(0))) & If(Separator.Length > 1, "," & Separator(1), "")
         End If
         Return sCommaValue
     End Function

@@ -37,7 +37,7 @@ Module mod_globalvariable
         ByVal lpName As String) As Integer
 
     Public Declare Function CloseHandle Lib "kernel32" _
-        (ByVal hObject As Long) As Long
+        (ByVal hObject As IntPtr) As Integer
 
 #End Region
 

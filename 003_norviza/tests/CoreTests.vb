@@ -24,6 +24,26 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub TimeZoneTellsDaylightSavingInTheSouth()
+        ' A domain reads the machine's zone once, so a fresh one reads the TZ set here.
+        Dim dy_sTZ As String = Environment.GetEnvironmentVariable("TZ")
+        Environment.SetEnvironmentVariable("TZ", "Australia/Sydney")
+        Dim dy_domain As AppDomain = AppDomain.CreateDomain("south", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            dy_domain.DoCallBack(AddressOf ReadDaylightSavingIsSet)
+            Assert.Equal(Of Object)({"AEST", True}, dy_domain.GetData("zone"))
+        Finally
+            AppDomain.Unload(dy_domain)
+            Environment.SetEnvironmentVariable("TZ", dy_sTZ)
+        End Try
+    End Sub
+
+    Private Shared Sub ReadDaylightSavingIsSet()
+        Dim dy_tz As New cls_timezone
+        AppDomain.CurrentDomain.SetData("zone", New Object() {dy_tz.GetPCCurrentTimeZoneName, dy_tz.GetPCDaylightSavingTimeIsSet})
+    End Sub
+
+    <Fact>
     Public Sub StringExtensionsCutConvertAndEncrypt()
         Assert.Equal("Channel Of Unit A", "channel OF unit a".ToProper)
         Dim dy_s As String = "channel [CH01] of unit A"
@@ -77,6 +97,14 @@ Public Class CoreTests
         Assert.Equal("CH12", DllDXFileAccess.fkt_StrFilter("CH-12" & vbNullChar & "?", "ABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789", True))
         Assert.Equal("CH12", DllDXFileAccess.fkt_StrFilter("CH-12", "-"))
         Assert.Equal("Unit A  ", DllDXFileAccess.fkt_StrFilter("Unit A" & vbNullChar & "  "))
+    End Sub
+
+    <Fact>
+    Public Sub SetCommaAndFormatPadsTheIntegerPart()
+        Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+        Assert.Equal("00123,45", mod_function.SetCommaAndFormat(12345, 2, 5))
+        Assert.Equal("012345", mod_function.SetCommaAndFormat(12345, 0, 6))
+        Assert.Equal("-00000,50", mod_function.SetCommaAndFormat(-50, 2, 5))
     End Sub
 
     <Fact>
