@@ -249,8 +249,9 @@ Partial Module DLLGXFileAccessFkt
         '3.2.9	Ermittlung der Message-Einzelinfos (für jede Message) 
 80:
         ' EventNo is passed straight through as the message index. msgNo is raised by one for
-        ' lEventMessageNo, so msgNo 0 gives 1. No common info is read in this routine, and the
-        ' times below are formatted without dstFlag and gxTimeZone.
+        ' lEventMessageNo, so msgNo 0 gives 1. The common info gives dstFlag and gxTimeZone for
+        ' the times below.
+        dy_iErrStatus = DLLGXFileAccess.DllGXFAGetCommonInfo(lhandle1, DLLGXFileAccess.modeCode, DLLGXFileAccess.fileHeader, DLLGXFileAccess.dataNum, DLLGXFileAccess.scanInterval, DLLGXFileAccess.dstFlag, DLLGXFileAccess.gxTimeZone, DLLGXFileAccess.logDigit, DLLGXFileAccess.crcStatus, DLLGXFileAccess.trigIdx, DLLGXFileAccess.trigTimeSec, DLLGXFileAccess.trigTimeMsec)
         dy_iErrStatus = DLLGXFileAccess.DllGXFAGetMessageInfo(lhandle1, EventNo, DLLGXFileAccess.msgNo, DLLGXFileAccess.msgSerial, DLLGXFileAccess.dataIndex, DLLGXFileAccess.action, _
                   DLLGXFileAccess.msgGroupID, DLLGXFileAccess.actTimeSec, DLLGXFileAccess.actTimeMsec, DLLGXFileAccess.dataTimeSec, DLLGXFileAccess.dataTimeMsec, _
                   DLLGXFileAccess.messageUser, DLLGXFileAccess.message, 0)
@@ -261,30 +262,35 @@ Partial Module DLLGXFileAccessFkt
 130:    sEventUser = Trim$(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.messageUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
 140:    lEventUserInfo = DLLGXFileAccess.action
 150:    Select Case DLLGXFileAccess.action
-          ' Codes 0 and 1 both give "Key entry". These labels differ from the ones
-          ' GXGetEventInfoEx gives for the same action codes.
-          Case 0
-            sEventDataType = "Key entry"
-160:
+          ' The same labels as GXGetEventInfoEx gives for the action codes.
           Case 1
+            sEventDataType = "invalid"
+160:
+          Case 2
             sEventDataType = "Key entry"
 170:
-          Case 2
+          Case 3
             sEventDataType = "Remote entry"
 180:
-          Case 3
+          Case 4
             sEventDataType = "Communication entry"
 190:
-          Case 4
+          Case 5
             sEventDataType = "Event entry"
 200:
+          Case 6
+            sEventDataType = "System entry"
+          Case 7
+            sEventDataType = "Serial entry"
+          Case 8
+            sEventDataType = "Key  when  the  user  is  valid"
           Case Else
             sEventDataType = "unknown"
 210:
         End Select
-220:    DllDXADVFileAccess.DisplayTimeDXA(DLLGXFileAccess.dataTimeSec.low, DLLGXFileAccess.dataTimeMsec, "", sEventDate, sEventTime, "", "")
+220:    ConvertSmartDacRecorderTimeInSecToDateTime(DLLGXFileAccess.dataTimeSec.low, DLLGXFileAccess.dataTimeMsec, Nothing, DLLGXFileAccess.dstFlag, DLLGXFileAccess.gxTimeZone, sEventDate, sEventTime)
 
-240:    DllDXADVFileAccess.DisplayTimeDXA(DLLGXFileAccess.actTimeSec.low, DLLGXFileAccess.actTimeMsec, "", sEventActDate, sEventActTime, "", "")
+240:    ConvertSmartDacRecorderTimeInSecToDateTime(DLLGXFileAccess.actTimeSec.low, DLLGXFileAccess.actTimeMsec, Nothing, DLLGXFileAccess.dstFlag, DLLGXFileAccess.gxTimeZone, sEventActDate, sEventActTime)
 
 260:
       Catch ex As Exception

@@ -39,8 +39,8 @@ Partial Module DLLGXFileAccessFkt
 80:
 90:         Dim sTimeEasyDB As String = sTimeEasy(0)
 
-100:        Dim lTimeMsec As Long = CLng(sTimeMsec(0).Replace(gl_sDecSeparator, "")) ' Zeit des ersten Wertes in Millisekunden
-110:        Dim lTime As Long = CLng(sTime(0))
+100:        Dim lTimeMsec As Long = Val(Replace(sTimeMsec(0), gl_sDecSeparator, "")) ' Zeit des ersten Wertes in Millisekunden
+110:        Dim lTime As Long = Val(sTime(0))
 120:        Dim iloop As Integer = 9
 130:        Dim iteration As Integer = 9
 140:

@@ -98,7 +98,8 @@ Partial Module DLLGXFileAccessFkt
         Dim excludeList As List(Of String)
 
         ' All channel arrays are grown together with the same iIndex. The output loop indexes
-        ' every one of them by i up to alchHandle.Length - 1, so they must stay the same length.
+        ' every one of them by i up to iIndex, the last channel selected, so they must stay the
+        ' same length.
         Dim alchChannel() As Integer
 
         ' Passed to every data reader as the requested count. The readers return the count
@@ -365,7 +366,7 @@ Partial Module DLLGXFileAccessFkt
 1610:
 1620:       iRealNumOfMainMeasValues = alldatasCSLevelX
 1630:
-1640:       lMaxArrayLength = alchHandle.Length
+1640:       lMaxArrayLength = iIndex + 1
 
 1650:       ReDim dblResult_MinNormalized(alldatasCSLevelX)
 1660:       ReDim dblResult_MaxNormalized(alldatasCSLevelX)
@@ -407,12 +408,14 @@ Partial Module DLLGXFileAccessFkt
 1990:
 2000:
 2010:
-2020:       ReDim dblResult_MinNormalized(alldatasCSLevelX)
-2030:       ReDim dblResult_MaxNormalized(alldatasCSLevelX)
-2040:       ReDim strResult_MinNormalized(alldatasCSLevelX)
-2050:       ReDim strResult_MaxNormalized(alldatasCSLevelX)
 
 2060:       For i = 0 To lMaxArrayLength - 1
+                ' Cleared per channel, so slots that a channel's reader leaves unfilled hold no
+                ' value of the channel before.
+2020:           ReDim dblResult_MinNormalized(alldatasCSLevelX)
+2030:           ReDim dblResult_MaxNormalized(alldatasCSLevelX)
+2040:           ReDim strResult_MinNormalized(alldatasCSLevelX)
+2050:           ReDim strResult_MaxNormalized(alldatasCSLevelX)
 2070:           DLLGXFileAccess.chIdxInFile = CInt(Val(alchHandle(i)))
 
 2080:           If bChannelTypMeasAndMath Then

@@ -40,6 +40,7 @@ Partial Module DLLGXFileAccessFkt
         Dim lstGroups As New List(Of cls_ListGroups)
         iStep = 60
         Dim clGrp As cls_ListGroups
+        Dim iFileHandle As Integer = lhandle
 
         Try
             iStep = 70
@@ -49,7 +50,6 @@ Partial Module DLLGXFileAccessFkt
             iStep = 90
 
             iStep = 100
-            Dim iFileHandle As Integer = lhandle
             iStep = 110
             ' A handle of 0 means this function opens the file itself and closes it at the end. A
             ' nonzero handle belongs to the caller and is left open.
@@ -75,18 +75,19 @@ Partial Module DLLGXFileAccessFkt
                 dy_iErrStatus = DLLGXFileAccess.DllGXFAGetGroupInfo(iFileHandle, j, DLLGXFileAccess.grpValidFlag, _
                     DLLGXFileAccess.grpNo, DLLGXFileAccess.chNumInGrp, DLLGXFileAccess.groupName)
                 iStep = 180
+
+                iStep = 190
+                ' Preserve keeps the entries of earlier groups while each array grows to j + 1
+                ' elements, for a group that is not valid too.
+                ReDim Preserve arGroupName(j)
+
+                iStep = 200
+                ReDim Preserve arGroupChannelCount(j)
+
+                iStep = 210
+                ReDim Preserve arGroupChannel(j)
+
                 If DLLGXFileAccess.grpValidFlag <> 0 Then
-
-                    iStep = 190
-                    ' Preserve keeps the entries of earlier groups while each array grows to j + 1
-                    ' elements.
-                    ReDim Preserve arGroupName(j)
-
-                    iStep = 200
-                    ReDim Preserve arGroupChannelCount(j)
-
-                    iStep = 210
-                    ReDim Preserve arGroupChannel(j)
 
                     iStep = 220
                     arGroupName(j) = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.groupName, _
@@ -165,10 +166,6 @@ Partial Module DLLGXFileAccessFkt
                 lstGroups.Add(clGrp)
                 iStep = 410
             Next
-            iStep = 420
-            If lhandle = 0 Then
-                DLLGXFileAccess.DllGXFACloseFile(iFileHandle)
-            End If
             iStep = 430
         Catch ex As Exception
             iStep = 440
@@ -180,6 +177,10 @@ Partial Module DLLGXFileAccessFkt
             clsLog.Eventlog(strB, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
             iStep = 470
         End Try
+        iStep = 420
+        If lhandle = 0 Then
+            DLLGXFileAccess.DllGXFACloseFile(iFileHandle)
+        End If
         ' After an exception, the groups collected before the failure are still returned.
         Return lstGroups
     End Function
@@ -200,6 +201,7 @@ Partial Module DLLGXFileAccessFkt
         Dim lstGroups As New List(Of cls_ListGroups)
         iStep = 60
         Dim clGrp As cls_ListGroups
+        Dim iFileHandle As Integer = lhandle
 
         Try
             iStep = 70
@@ -209,7 +211,6 @@ Partial Module DLLGXFileAccessFkt
             iStep = 90
 
             iStep = 100
-            Dim iFileHandle As Integer = lhandle
             iStep = 110
             If lhandle = 0 Then
                 dy_iErrStatus = DLLGXFileAccess.DllGXFAOpenFile(sFileName, iFileHandle)
@@ -295,10 +296,10 @@ Partial Module DLLGXFileAccessFkt
                                                     "0123456789", True))
                             ' A name without digits gives 0 and is not listed.
                             If chNo > 0 Then
-                                ' The test looks for the number followed by a comma anywhere in
-                                ' the list text. A number already listed is not added or counted
-                                ' again, and its name is also dropped.
-                                If sTmpGroupChannelList.Contains(chNo & ",") = False Then
+                                ' The test looks for the number between commas in the list text.
+                                ' A number already listed is not added or counted again, and its
+                                ' name is also dropped.
+                                If ("," & sTmpGroupChannelList).Contains("," & chNo & ",") = False Then
                                     iStep = 360
                                     sTmpGroupChannelListName &= sTmpChannelName & ","
                                     iStep = 361
@@ -313,9 +314,9 @@ Partial Module DLLGXFileAccessFkt
                     iStep = 381
                     ' The trailing comma is cut off, so "1,2,5," becomes "1,2,5". An empty list
                     ' stays empty.
-                    sTmpGroupChannelListName = IIf(sTmpGroupChannelListName.EndsWith(","), sTmpGroupChannelListName.Substring(0, sTmpGroupChannelListName.Length - 1), sTmpGroupChannelListName)
+                    sTmpGroupChannelListName = If(sTmpGroupChannelListName.EndsWith(","), sTmpGroupChannelListName.Substring(0, sTmpGroupChannelListName.Length - 1), sTmpGroupChannelListName)
                     iStep = 382
-                    sTmpGroupChannelList = IIf(sTmpGroupChannelList.EndsWith(","), sTmpGroupChannelList.Substring(0, sTmpGroupChannelList.Length - 1), sTmpGroupChannelList)
+                    sTmpGroupChannelList = If(sTmpGroupChannelList.EndsWith(","), sTmpGroupChannelList.Substring(0, sTmpGroupChannelList.Length - 1), sTmpGroupChannelList)
                     iStep = 390
                     clGrp.sGroupChannelList = sTmpGroupChannelList
                     iStep = 391
@@ -335,11 +336,6 @@ Partial Module DLLGXFileAccessFkt
                 End If
                 iStep = 410
             Next
-            iStep = 420
-            ' The file is closed only when this function opened it.
-            If lhandle = 0 Then
-                DLLGXFileAccess.DllGXFACloseFile(iFileHandle)
-            End If
             iStep = 430
         Catch ex As Exception
             iStep = 440
@@ -350,6 +346,11 @@ Partial Module DLLGXFileAccessFkt
             clsLog.Eventlog(strB, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
             iStep = 470
         End Try
+        iStep = 420
+        ' The file is closed only when this function opened it, also after an error.
+        If lhandle = 0 Then
+            DLLGXFileAccess.DllGXFACloseFile(iFileHandle)
+        End If
         Return lstGroups
     End Function
 
@@ -397,10 +398,10 @@ Partial Module DLLGXFileAccessFkt
     ''' applied); sDeviceType is the mode code, sSerialNo the hardware ID, sFileMessage the file
     ''' header, the conditions are the start and end factors, sTimeCorrect the time change flag.
     ''' Started/stopped by and the users come from the batch info, lUserInfo is the number of login
-    ''' users, lAlarmON the number of alarms that switch on, sGroupName joins the group names with
-    ''' " - " and lChInGrpNum is the largest group; sCalibrationMode is the calibration mode of the
-    ''' first channel that has one. The library knows no blocks or alarm level count, so lBlockNum
-    ''' and lAlarmLevels keep the caller's values. Errors are logged and their message goes to
+    ''' users, lAlarmON the number of alarms that switch on, lGroupNum counts the valid groups,
+    ''' sGroupName joins their names with " - " and lChInGrpNum is the largest group;
+    ''' sCalibrationMode is the calibration mode of the first channel that has one. The library
+    ''' knows no blocks or alarm level count, so lBlockNum and lAlarmLevels keep the caller's values. Errors are logged and their message goes to
     ''' Errflag; outputs set before keep their values.
     ''' </summary>
     Friend Sub GXGetInfo(ByVal lhandle As Long, ByVal sFileName As String, ByRef lCRCStatus As Integer, ByRef sFileType As String, ByRef sDeviceType As String, ByRef sSerialNo As String, ByRef sFileMessage As String, ByRef lMeasChannelCount As Integer, ByRef lMathChannelCount As Integer, ByRef lExtChannelCount As Integer, ByRef lValidDataCount As Integer, ByRef sStartTime As String, ByRef sEndTime As String, ByRef sSampleRate As String, ByRef sTimeCorrect As String, ByRef sTriggerDateTime As String, ByRef sTriggerDate As String, ByRef sTriggerTime As String, ByRef lTriggerNo As Integer, ByRef lUserInfo As Integer, ByRef sStartUser As String, ByRef sStopUser As String, ByRef sStartedBy As String, ByRef sStoppedBy As String, ByRef sStartingCond As String, ByRef sDividingCond As String, ByRef lGroupNum As Integer, ByRef lChInGrpNum As Integer, ByRef sGroupName As String, ByRef lAlarmNum As Integer, ByRef lEventNum As Integer, ByRef lBlockNum As Integer, ByRef lAlarmON As Integer, ByRef lAlarmLevels As Integer, ByRef sStartDate As String, ByRef sStartTimeMsec As String,
@@ -448,9 +449,10 @@ Partial Module DLLGXFileAccessFkt
             dy_iErrStatus = DLLGXFileAccess.DllGXFAGetLoginUserNum(iFileHandle, lUserInfo)
             GXGetGroupInfo(iFileHandle, sFileName, arGroupName, arGroupChannelCount, Nothing)
             If arGroupName IsNot Nothing Then
-                lGroupNum = arGroupName.Length
+                ' A group that is not valid keeps an empty slot (Nothing) and is left out.
+                lGroupNum = arGroupName.Count(Function(n) n IsNot Nothing)
                 lChInGrpNum = arGroupChannelCount.Max
-                sGroupName = String.Join(" - ", arGroupName)
+                sGroupName = String.Join(" - ", arGroupName.Where(Function(n) n IsNot Nothing))
             End If
             dy_iErrStatus = DLLGXFileAccess.DllGXFAGetMessageNum(iFileHandle, lEventNum)
             dy_iErrStatus = DLLGXFileAccess.DllGXFAGetAlarmNum(iFileHandle, lAlarmNum)

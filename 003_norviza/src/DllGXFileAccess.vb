@@ -557,7 +557,7 @@ Module DLLGXFileAccess
 	Private Declare Function GetChannelInfo Lib "DllGXFileAccess" Alias "DllGXFAGetChannelInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef chType As Integer, ByRef dataType As Integer, ByRef deciPos As Integer, ByRef scaleFmt As Integer, ByRef linearMin As Double, ByRef linearMax As Double, ByRef logMin As Integer, ByRef logMax As Integer, ByRef gxcolor As Integer, ByVal name As IntPtr, ByVal tagNo As IntPtr, ByVal tagComment As IntPtr, ByVal unit As IntPtr, ByVal low As IntPtr, ByVal high As IntPtr) As Integer
 	Private Declare Function GetImageInfo Lib "DllGXFileAccess" Alias "DllGXFAGetImageInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef no As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef action As Integer, ByRef format As Integer, ByRef height As Integer, ByRef dispRate As Integer, ByRef sizeH As Integer, ByRef sizeW As Integer, ByRef leftDataIdx As GXFAInt64, ByRef rightDataIdx As GXFAInt64, ByRef signSize As Integer, ByRef size As Integer, ByRef groupID As GXFAInt64, ByRef actTimeSec As GXFATime64, ByRef actTimeMsec As Integer, ByRef dataTimeSec As GXFATime64, ByRef dataTimeMsec As Integer, ByVal userName As IntPtr, Optional ByRef mltBit As Integer = 0) As Integer
 	Private Declare Function GetLoginUserInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As IntPtr, ByRef accountSts As Integer, ByRef accountLevel As Integer) As Integer
-	Private Declare Function GetLoginUserInfoEx Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As IntPtr, ByRef accountSts As Integer, ByRef accountLevel As Integer, ByVal userID As IntPtr, ByVal userPW As IntPtr, ByRef pwdStatus As Integer) As Integer
+	Private Declare Function GetLoginUserInfoEx Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfoEx"(ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As IntPtr, ByRef accountSts As Integer, ByRef accountLevel As Integer, ByVal userID As IntPtr, ByVal userPW As IntPtr, ByRef pwdStatus As Integer) As Integer
 	Private Declare Function GetSignatureInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSignatureInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef signinSts As Short, ByVal userName As IntPtr, ByVal title As IntPtr, ByVal comment As IntPtr, ByRef signinTimeSec As GXFATime64, ByRef signinTimeMsec As Integer) As Integer
 	Private Declare Function GetLogInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLogInfo"(ByVal handle As Integer, ByVal index As Integer, ByRef logSerial As Integer, ByRef logTimeSec As GXFATime64, ByRef logTimeMsec As Integer, ByRef factor As Integer, ByRef action As Integer, ByVal userName As IntPtr, ByRef subLogNum As Integer, Optional ByRef mltBit As Integer = 0) As Integer
 	Private Declare Function GetSubLogInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSubLogInfo"(ByVal handle As Integer, ByVal index As Integer, ByVal subIndex As Integer, ByVal subDetail As IntPtr) As Integer
@@ -602,7 +602,7 @@ Module DLLGXFileAccess
 	Friend Declare Function DllGXFAGetAlarmInfo Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal index As Integer, ByRef serial As Integer, ByRef chIdx As Integer, ByRef status As Integer, ByRef level As Integer, ByRef alarmType As Integer, ByRef dataIndex As Integer, ByRef alarmTimeSec As GXFATime64, ByRef alarmTimeMsec As Integer, Optional ByRef mltBit As Integer = 0) As Integer
 	Friend Declare Function DllGXFAGetUnitNum Lib "DllGXFileAccess" (ByVal handle As Integer, ByRef num As Integer) As Integer
 	Friend Declare Function DllGXFAGetModuleNum Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal uintIndex As Integer, ByRef num As Integer) As Integer
-	Friend Declare Function DllGXFAGetRecordInfo Lib "DllGXFileAccess" (ByVal handle As Integer, ByRef fileGuid As Byte, ByRef sampleId As GXFAInt64, ByRef fileNo As GXFAInt64) As Long
+	Friend Declare Function DllGXFAGetRecordInfo Lib "DllGXFileAccess" (ByVal handle As Integer, ByRef fileGuid As Byte, ByRef sampleId As GXFAInt64, ByRef fileNo As GXFAInt64) As Integer
 	Friend Declare Function DllGXFAGetCtrlAlarmNum Lib "DllGXFileAccess" (ByVal handle As Integer, ByRef num As Integer) As Integer
 	Friend Declare Function DllGXFAGetCtrlAlarmInfo Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal index As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef status As Integer, ByRef loopNo As Integer, ByRef level As Integer, ByRef alarmType As Integer, ByRef alarmTimeSec As GXFATime64, ByRef alarmTimeMsec As Integer) As Integer
 	Friend Declare Function DllGXFAGetCtrlLogNum Lib "DllGXFileAccess" (ByVal handle As Integer, ByRef num As Integer) As Integer
@@ -639,7 +639,9 @@ Module DLLGXFileAccess
 		' On .NET Framework under Windows, StringToHGlobalAuto yields UTF-16, the same encoding
 		' PtrToStringUni reads in the other wrappers. The native call writes the new handle back
 		' through the ByRef handle.
-		Dim ret As Integer = OpenFile(System.Runtime.InteropServices.Marshal.StringToHGlobalAuto(dy_Filename),handle)
+		Dim pPath As IntPtr = System.Runtime.InteropServices.Marshal.StringToHGlobalAuto(dy_Filename)
+		Dim ret As Integer = OpenFile(pPath, handle)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(pPath)
 		Return ret
 	End Function
 	
@@ -651,6 +653,8 @@ Module DLLGXFileAccess
 		Dim ret As Integer = GetCommonInfo(handle, ptr1, ptr2, dataNum, scanInterval, dstFlag, gxTimeZone, logDigit, crcStatus, trigIdx, trigTimeSec, trigTimeMsec)
 		modeCode = System.Runtime.InteropServices.Marshal.PtrToStringUni(ptr1)
 		fileHeader = System.Runtime.InteropServices.Marshal.PtrToStringUni(ptr2)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(ptr1)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(ptr2)
 		Return ret
 	End Function
 	
@@ -659,6 +663,8 @@ Module DLLGXFileAccess
         Dim hdID As IntPtr = AllocBuffer(DLLGXFA_CNUM_HardwareID)
 		Dim ret As Integer = GetConnectInfo(handle, fileSerial, fileType, recordGuid, datafileGuid, hwID, timeChangeFlag, startSerial, endSerial, startTimeSec, startTimeMsec, endTimeSec, endTimeMsec, startFactor, endFactor)
         hardwareID = System.Runtime.InteropServices.Marshal.PtrToStringUni(hwID)
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(hwID)
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(hdID)
         Return ret
 	End Function
 	
@@ -668,6 +674,8 @@ Module DLLGXFileAccess
 		Dim ret As Integer = GetUserActionInfo(handle, startAction, stopAction, strUser, stpUser)
 		startUser = System.Runtime.InteropServices.Marshal.PtrToStringUni(strUser)
 		stopUser = System.Runtime.InteropServices.Marshal.PtrToStringUni(stpUser)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(strUser)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(stpUser)
 		Return ret
 	End Function
 	
@@ -675,6 +683,7 @@ Module DLLGXFileAccess
 		Dim batchNm As IntPtr = AllocBuffer(DLLGXFA_CNUM_BatchName)
 		Dim ret As Integer = GetBatchInfo(handle, usedFlag, batchNm, lotNo, lotNoDigit)
 		batchName = System.Runtime.InteropServices.Marshal.PtrToStringUni(batchNm)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(batchNm)
 		Return ret
 	End Function
 	
@@ -684,6 +693,8 @@ Module DLLGXFileAccess
 		Dim ret As Integer = GetBatchComment(handle, index, batchTimeSec, batchTimeMsec, bUser, bComment)
 		user = System.Runtime.InteropServices.Marshal.PtrToStringUni(bUser)
 		comment = System.Runtime.InteropServices.Marshal.PtrToStringUni(bComment)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(bUser)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(bComment)
 		Return ret
 	End Function
 	
@@ -693,6 +704,8 @@ Module DLLGXFileAccess
 		Dim ret As Integer = GetBatchText(handle, index, bTitle, bText)
 		title = System.Runtime.InteropServices.Marshal.PtrToStringUni(bTitle)
 		text = System.Runtime.InteropServices.Marshal.PtrToStringUni(bText)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(bTitle)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(bText)
 		Return ret
 	End Function
 	
@@ -704,6 +717,8 @@ Module DLLGXFileAccess
 		Dim ret As Integer = GetMessageInfo(handle, index, no, serial, dataIndex, action, groupID, actTimeSec, actTimeMsec, dataTimeSec, dataTimeMsec, uName, uText, mltBit)
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(uName)
 		text = System.Runtime.InteropServices.Marshal.PtrToStringUni(uText)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(uName)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(uText)
 		Return ret
 	End Function
 	
@@ -711,6 +726,7 @@ Module DLLGXFileAccess
 		Dim gName As IntPtr = AllocBuffer(DLLGXFA_CNUM_GroupName)
 		Dim ret As Integer = GetGroupInfo(handle, index, validFlag, no, channelNum, gName)
 		name = System.Runtime.InteropServices.Marshal.PtrToStringUni(gName)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(gName)
 		Return ret
 	End Function
 	
@@ -728,6 +744,12 @@ Module DLLGXFileAccess
 		unit = System.Runtime.InteropServices.Marshal.PtrToStringUni(u)
 		low = System.Runtime.InteropServices.Marshal.PtrToStringUni(l)
 		high = System.Runtime.InteropServices.Marshal.PtrToStringUni(h)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(n)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(tNo)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(tCmt)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(u)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(l)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(h)
 		Return ret
 	End Function
 	
@@ -735,6 +757,7 @@ Module DLLGXFileAccess
 		Dim uName As IntPtr = AllocBuffer(DLLGXFA_CNUM_UserName)
 		Dim ret As Integer = GetImageInfo(handle, index, no, serial, dataIndex, action, format, height, dispRate, sizeH, sizeW, leftDataIdx, rightDataIdx, signSize, size, groupID, actTimeSec, actTimeMsec, dataTimeSec, dataTimeMsec, uName, mltBit)
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(uName)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(uName)
 		Return ret
 	End Function
 	
@@ -742,6 +765,7 @@ Module DLLGXFileAccess
 		Dim uName As IntPtr = AllocBuffer(DLLGXFA_CNUM_UserName)
 		Dim ret As Integer = GetLoginUserInfo(handle, index, loginMode, signinAuth, uName, accountSts, accountLevel)
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(uName)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(uName)
 		Return ret
 	End Function
 	
@@ -756,6 +780,9 @@ Module DLLGXFileAccess
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(uName)
 		userID = System.Runtime.InteropServices.Marshal.PtrToStringUni(uID)
 		userPW = System.Runtime.InteropServices.Marshal.PtrToStringUni(uPW)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(uName)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(uID)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(uPW)
 		Return ret
 	End Function
 	
@@ -771,6 +798,9 @@ Module DLLGXFileAccess
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(uName)
 		titel = System.Runtime.InteropServices.Marshal.PtrToStringUni(tt)
 		comment = System.Runtime.InteropServices.Marshal.PtrToStringUni(cmt)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(uName)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(tt)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(cmt)
 		Return ret
 	End Function
 	
@@ -778,6 +808,7 @@ Module DLLGXFileAccess
 		Dim uName As IntPtr = AllocBuffer(DLLGXFA_CNUM_UserName)
 		Dim ret As Integer = GetLogInfo(handle, index, logSerial, logTimeSec, logTimeMsec, factor, action, uName, subLogNum, mltBit)
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(uName)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(uName)
 		Return ret
 	End Function
 	
@@ -785,6 +816,7 @@ Module DLLGXFileAccess
 		Dim sDetail As IntPtr = AllocBuffer(DLLGXFA_CNUM_SubLogDetail)
 		Dim ret As Integer = GetSubLogInfo(handle, index, subIndex, sDetail)
 		subDetail = System.Runtime.InteropServices.Marshal.PtrToStringUni(sDetail)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(sDetail)
 		Return ret
 	End Function
 	
@@ -807,6 +839,10 @@ Module DLLGXFileAccess
         moduleSerial = System.Runtime.InteropServices.Marshal.PtrToStringUni(mSerial)
         moduleVersion = System.Runtime.InteropServices.Marshal.PtrToStringUni(mVersion)
         moduleOption = System.Runtime.InteropServices.Marshal.PtrToStringUni(mOption)
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(mType)
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(mSerial)
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(mVersion)
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(mOption)
         Return ret
     End Function
 
@@ -814,22 +850,25 @@ Module DLLGXFileAccess
     ''' handle and index narrow from Long to Integer on this call, throwing OverflowException
     ''' outside Int32 range.
     ''' </summary>
-    Public Function DllGXFAGetCtrlInfo(ByVal handle As Long, ByVal index As Long, ByRef loopNo As Integer, ByVal tagNo As String, ByVal tagComment As String) As Long
+    Public Function DllGXFAGetCtrlInfo(ByVal handle As Long, ByVal index As Long, ByRef loopNo As Integer, ByRef tagNo As String, ByRef tagComment As String) As Long
         Dim tNo As IntPtr = AllocBuffer(DLLGXFA_CNUM_LoopTagNo)
         Dim tCmt As IntPtr = AllocBuffer(DLLGXFA_CNUM_LoopTagComment)
         Dim ret As Long = GetCtrlInfo(handle, index, loopNo, tNo, tCmt)
         tagNo = System.Runtime.InteropServices.Marshal.PtrToStringUni(tNo)
         tagComment = System.Runtime.InteropServices.Marshal.PtrToStringUni(tCmt)
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(tNo)
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(tCmt)
         Return ret
     End Function
 
     ''' <summary>
     ''' The same narrowing rule as in DllGXFAGetCtrlInfo applies to handle and index.
     ''' </summary>
-    Public Function DllGXFAGetProgramPatternInfo(ByVal handle As Long, ByVal index As Long, ByRef patternNo As Integer, ByVal patternName As String) As Long
+    Public Function DllGXFAGetProgramPatternInfo(ByVal handle As Long, ByVal index As Long, ByRef patternNo As Integer, ByRef patternName As String) As Long
         Dim pName As IntPtr = AllocBuffer(DLLGXFA_CNUM_ProgPatternName)
         Dim ret As Long = GetProgramPatternInfo(handle, index, patternNo, pName)
         patternName = System.Runtime.InteropServices.Marshal.PtrToStringUni(pName)
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(pName)
         Return ret
     End Function
 

@@ -120,8 +120,7 @@ Public Class GXTests
         Dim iDecPoint As Integer() = {0, 1, 2, 0, 0}, lChannelDataType As Integer() = {0, 3, 2, 3, 1}, lLinearScaleFlag(4) As Integer
         Dim sDate(iValidNum) As String, sTime(iValidNum) As String, sTimeEasy(iValidNum) As String, sTimeMsec(iValidNum) As String
         Dim dDatamin(iValidNum, 4) As Double, dDatamax(iValidNum, 4) As Double, sDataAlarmStatus(iValidNum, 4) As String
-        sTime(0) = "0"
-        sTimeMsec(0) = "0"
+        ' Freshly allocated time arrays, their elements empty.
         DLLGXFileAccessFkt.GXGetMeasData(0, m_sFile, sChIndex, iValidNum, iDecPoint, sDate, sTime, sTimeEasy, sTimeMsec, dDatamin, dDatamax, lChannelDataType, sDataAlarmStatus, lLinearScaleFlag)
         ' The times show the library's UTC seconds.
         Assert.Equal({"08:00:00.250", "08:00:02.250", "08:00:04.250", "08:00:06.250"}, sTime.Take(4))
@@ -192,8 +191,8 @@ Public Class GXTests
 
         Dim lScanNo, lMessageNo, lUserInfo, lSerial As Integer, sDate As String = "", sTime As String = "", sDataType As String = "", sStr As String = "", sUser As String = "", sActDate As String = "", sActTime As String = ""
         DLLGXFileAccessFkt.GXGetEventInfo(0, m_sFile, 0, lScanNo, sDate, sTime, sDataType, lMessageNo, lUserInfo, sStr, sUser, sActDate, sActTime, "", lSerial)
-        ' The single event has its own action table and shows the library's UTC seconds.
-        Assert.Equal(Of Object)({1, "07/01/2024", "08:00:02.250", "Remote entry", 1, 2, "Valve open", "Miller", "08:00:04.250", 501},
+        ' The single event has the list's action table and local times.
+        Assert.Equal(Of Object)({1, "07/01/2024", "10:00:02.250", "Key entry", 1, 2, "Valve open", "Miller", "10:00:04.250", 501},
                                 {lScanNo, sDate, sTime, sDataType, lMessageNo, lUserInfo, sStr, sUser, sActTime, lSerial})
     End Sub
 
@@ -224,6 +223,25 @@ Public Class GXTests
         Dim dy_ex As List(Of cls_ListGroups) = DLLGXFileAccessFkt.GXGetGroupInfoEx(0, m_sFile, False)
         Assert.Equal({"3:Power:2:1,2:CHA001,CHC002"}, dy_ex.Skip(1).Select(Function(g) g.lGroupNo & ":" & g.sGroupName & ":" & g.lGroupChannelCount & ":" & g.sGroupChannelList & ":" & g.sGroupChannelListName))
         Assert.Equal({"DEMO", "DEMO"}, DLLGXFileAccessFkt.GXGetGroupInfoEx(0, m_sFile).Select(Function(g) g.sGroupChannelList))
+    End Sub
+
+    <Fact>
+    Public Sub GroupsWithoutChannelsOrDigitsAndNumbersInsideOthers()
+        ' Group 2 has no channels (not valid), group 3 lists CH0101 (101) before CHA001 (1), group 4
+        ' only a channel whose name has no digits.
+        Dim sGroupFile As String = Path.Combine(Path.GetTempPath(), "norviza-" & System.Guid.NewGuid.ToString("N") & ".GDS")
+        File.WriteAllText(sGroupFile, File.ReadAllText(m_sFile).Replace("2002;CHC002", "2002;Pump").Replace("G;3;Power;1001,2002", "G;2;Spare;" & vbLf & "G;3;Power;101,1001" & vbLf & "G;4;Pump;2002"))
+        Dim arGroupName As String() = Nothing, arGroupChannelCount As Integer() = Nothing, arGroupChannel As String() = Nothing
+        Dim dy_plain As List(Of cls_ListGroups) = DLLGXFileAccessFkt.GXGetGroupInfo(0, sGroupFile, arGroupName, arGroupChannelCount, arGroupChannel)
+        Assert.Equal({"Line", Nothing, "Power", "Pump"}, arGroupName)
+        Assert.Equal({1, 0, 3, 4}, dy_plain.Select(Function(g) g.lGroupNo))
+
+        Dim dy_ex As List(Of cls_ListGroups) = DLLGXFileAccessFkt.GXGetGroupInfoEx(0, sGroupFile, False)
+        Assert.Equal({"1:2:101,102:CH0101,CH0102", "3:2:101,1:CH0101,CHA001", "4:0::"}, dy_ex.Select(Function(g) g.lGroupNo & ":" & g.lGroupChannelCount & ":" & g.sGroupChannelList & ":" & g.sGroupChannelListName))
+        Dim dy_info As New ListBox
+        DLLGXFileAccessFkt.fkt_ReadGXFileInfo(sGroupFile, dy_info)
+        Assert.Contains("Group Name: " & vbTab & "Line - Power - Pump", dy_info.Items.Cast(Of String))
+        File.Delete(sGroupFile)
     End Sub
 
     <Fact>

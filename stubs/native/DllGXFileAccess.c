@@ -336,10 +336,9 @@ int DllGXFAGetLoginUserNum(int handle, int *num) {
     return DllDXADVGetUserNum(handle, num);
 }
 
-/* Declared twice in the module: GetLoginUserInfoEx with these ten parameters, GetLoginUserInfo
- * with the first seven (which no reader uses). */
-int DllGXFAGetLoginUserInfo(int handle, int index, int *loginMode, int *signinAuth, uint16_t *userName,
-                            int *accountSts, int *accountLevel, uint16_t *userID, uint16_t *userPW, int *pwdStatus) {
+/* The login user with ID, password and password status (the module's GetLoginUserInfoEx). */
+int DllGXFAGetLoginUserInfoEx(int handle, int index, int *loginMode, int *signinAuth, uint16_t *userName,
+                              int *accountSts, int *accountLevel, uint16_t *userID, uint16_t *userPW, int *pwdStatus) {
     char name[20], id[20], pw[20];
     const rec_event *e = event(handle, "user", index);
     if (!e || DllDXADVGetUserInfo(handle, index, name, id, pw) != DXADV_OK) return GX_INDEX_ERROR;
@@ -352,6 +351,15 @@ int DllGXFAGetLoginUserInfo(int handle, int index, int *loginMode, int *signinAu
     wtext(userPW, pw, 33);
     *pwdStatus = 0;
     return GX_OK;
+}
+
+/* The login user without ID and password (the module's GetLoginUserInfo, which no reader uses). */
+int DllGXFAGetLoginUserInfo(int handle, int index, int *loginMode, int *signinAuth, uint16_t *userName,
+                            int *accountSts, int *accountLevel) {
+    uint16_t id[33], pw[33];
+    int pwdStatus;
+    return DllGXFAGetLoginUserInfoEx(handle, index, loginMode, signinAuth, userName, accountSts, accountLevel, id, pw,
+                                     &pwdStatus);
 }
 
 int DllGXFAGetSignatureNum(int handle, int *num) {
