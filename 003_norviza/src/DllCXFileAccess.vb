@@ -634,7 +634,7 @@ Module DllCXFileAccess
             ElseIf linScl = 4 Or linScl = 5 Then
                 dValues(i) = 10 ^ (iData(i) / 1000) / 10 ^ decPnt
             ElseIf linScl = 3 Then
-                dValues(i) = fkt_logvalue(iData(i), logMax, logMin, min / 10 ^ decPnt, max / 10 ^ decPnt)
+                dValues(i) = fkt_logvalue(iData(i) / 10 ^ decPnt, logMax, logMin, min / 10 ^ decPnt, max / 10 ^ decPnt)
             Else
                 dValues(i) = iData(i) / 10 ^ decPnt
             End If

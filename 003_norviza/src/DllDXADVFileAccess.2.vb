@@ -246,9 +246,6 @@ Partial Module DllDXADVFileAccess
 
 670:
 
-            If lhandle = 0 Then
-                DllDXADVCloseFile(Handle)
-            End If
 680:
         Catch ex As Exception
 690:
@@ -261,6 +258,10 @@ Partial Module DllDXADVFileAccess
             mod_globalvariable.clsLog.Eventlog(sbLogMessage, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 720:
         End Try
+        ' Closed after the Try, so a file opened here is also closed after a logged error.
+        If lhandle = 0 Then
+            DllDXADVCloseFile(Handle)
+        End If
 730:
     End Function
 
@@ -363,9 +364,6 @@ Partial Module DllDXADVFileAccess
 
 290:
 
-            If lhandle = 0 Then
-                DllDXADVCloseFile(Handle)
-            End If
 300:
         Catch ex As Exception
 310:
@@ -376,6 +374,10 @@ Partial Module DllDXADVFileAccess
             mod_globalvariable.clsLog.Eventlog(sbLogMessage, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 340:
         End Try
+        ' Closed after the Try, so a file opened here is also closed after a logged error.
+        If lhandle = 0 Then
+            DllDXADVCloseFile(Handle)
+        End If
     End Sub
 
     ''' <summary>

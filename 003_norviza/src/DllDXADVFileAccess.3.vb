@@ -118,11 +118,13 @@ Partial Module DllDXADVFileAccess
             ' otherwise the caller's handle is used and left open.
             If lhandle = 0 Then
                 loc_vControllErrorCode = DllDXADVOpenReadFile(sFileName, loc_hnd)
+                If loc_vControllErrorCode <> 0 Then Throw New IO.IOException("DllDXADVOpenReadFile cannot read " & sFileName)
             End If
 390:
             ' This call fills the module-level fields; timeChangeCnt is used later for time
             ' conversion.
             loc_vControllErrorCode = DllDXADVGetCnctInfo(loc_hnd, serialNo.Value, startDataNo, endDataNo, loc_vStartTime, startmsec, endTime, endmsec, fileType, timeChangeCnt, startFactor, endFactor, GUID(0), FileNo)
+            If loc_vControllErrorCode <> 0 Then Throw New IO.IOException("DllDXADVGetCnctInfo cannot read " & sFileName)
 400:
             loc_vDataCheck = iValidNum
 410:
@@ -235,7 +237,7 @@ Partial Module DllDXADVFileAccess
 880:
 
             ' This offset comes from the channel number text, not its position, and only the
-            ' timestamps of these one-sample reads are kept.
+            ' timestamps of these one-sample reads are kept, their seconds in loc_vData.
             loc_vReadOffset = CInt(Val(sChIndex(1)))
 890:
             loc_vminmax = 0
@@ -244,15 +246,18 @@ Partial Module DllDXADVFileAccess
             For intI = 0 To iValidNum - 1 Step 1
 920:
                 loc_vControllErrorCode = DllDXADVGetShortData(loc_hnd, loc_vReadOffset, intI, loc_vminmax, 1, loc_sData(0), loc_vStartTime, loc_vStartmsec)
+                loc_vData(intI) = loc_vStartTime
 930:
                 ConvertRecorderTimeInSecToDateTime(loc_vStartTime, loc_vStartmsec, dTimeConv, 0, timeChangeCnt, _
-                    sDate(intI), sTimeMsec(intI), sTimeEasy(intI), sTime(intI), "", 0)
+                    sDate(intI), sTime(intI), sTimeEasy(intI), "", sTimeMsec(intI), 0)
 940:
             Next intI
 
 950:
 
 
+            ' Only when the recorder gives the first and the last sample the same second (or its
+            ' reads failed) are the times stepped from the caller's start instead.
             If loc_vData(0) = loc_vData(iValidNum - 1) Then
 
 960:
@@ -264,8 +269,8 @@ Partial Module DllDXADVFileAccess
 
 970:
 
-                ' This loop writes index iValidNum, so the time arrays need iValidNum + 1 entries.
-                For intJ = 1 To iValidNum
+                ' This loop writes up to index iValidNum - 1, one entry per sample.
+                For intJ = 1 To iValidNum - 1
 980:
                     lStartTime = lStartTime + lDiffMsec
 990:
@@ -282,7 +287,7 @@ Partial Module DllDXADVFileAccess
 1020:
             loc_vDataCheck = iValidNum
 1030:
-            For lCount = 0 To loc_vDataCheck
+            For lCount = 0 To loc_vDataCheck - 1
 
 1040:
 
@@ -304,9 +309,6 @@ Partial Module DllDXADVFileAccess
             Next lCount
 
 1110:
-            If lhandle = 0 Then
-                DllDXADVCloseFile(loc_hnd)
-            End If
 1120:
 
             'function successful
@@ -323,6 +325,10 @@ Partial Module DllDXADVFileAccess
             clsLog.Eventlog(sb, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 1170:
         End Try
+        ' Closed after the Try, so a file opened here is also closed after a logged error.
+        If lhandle = 0 Then
+            DllDXADVCloseFile(loc_hnd)
+        End If
     End Sub
 
 #End Region

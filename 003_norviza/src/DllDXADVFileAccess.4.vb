@@ -34,6 +34,7 @@ Partial Module DllDXADVFileAccess
 70:
         ' Daten Channelinformationen 
         Dim lstMesurementChannelInfo As New List(Of cls_ListMeasurementChannelInfo)
+        Dim lHandleFile As Integer
 80:
         Try
             Dim i As Integer ' LoopVariable
@@ -84,7 +85,7 @@ Partial Module DllDXADVFileAccess
 90:
 
 100:
-            Dim lHandleFile As Integer = lhandle
+            lHandleFile = lhandle
 
 110:
             ' Only a zero handle opens the file here, and only a zero handle closes it again after
@@ -574,7 +575,7 @@ Partial Module DllDXADVFileAccess
 2260:
             ' From here on the channel count means the selected channels, indexed like strChTAG,
             ' not the file's total.
-            iChannelNum = strChTAG.Length
+            iChannelNum = iChIndex + 1
 
             ' Daten abfragen 
             ' Daten alloziieren 
@@ -668,16 +669,17 @@ Partial Module DllDXADVFileAccess
 2670:
                     ElseIf iLinScl(j) = 3 Then
 2680:
-                        ' Scaling type 3 maps the raw value onto the log decade range. For
-                        ' example, min 0, max 1000, 0 decimals, raw 500, logMin 0, logMax 4 gives
-                        ' 10^(0.5*4) * 1 = 100.
+                        ' Scaling type 3 maps the raw value's share of the span from min to max
+                        ' onto the log decade range. For example, min 0, max 1000, 0 decimals, raw
+                        ' 500, logMin 0, logMax 4 gives 10^(0.5*4) * 1 = 100; min -1000, max 1000,
+                        ' 1 decimal, raw 0, logMin -3, logMax 1 gives 10^(0.5*4) * 0.001 = 0.1.
                         For i = 0 To iDataNum - 1
 2690:
                             Dim logf1 = iMin(j) / (10 ^ iDec(j))
 2700:
                             Dim logf2 = iMax(j) / (10 ^ iDec(j))
 2710:
-                            Dim logf3 = CDbl(iData(i) / (logf2 - logf1))
+                            Dim logf3 = CDbl((iData(i) / (10 ^ iDec(j)) - logf1) / (logf2 - logf1))
 2720:
                             dblActValue(i) = (10 ^ (logf3 * (iLogMax(j) - iLogMin(j)))) * ((10 ^ iLogMin(j)))
 2730:
@@ -737,7 +739,7 @@ Partial Module DllDXADVFileAccess
 2960:
                                 Dim logf2 = iMax(j) / (10 ^ iDec(j))
 2970:
-                                Dim logf3 = CDbl(iData(i) / (logf2 - logf1))
+                                Dim logf3 = CDbl((iData(i) / (10 ^ iDec(j)) - logf1) / (logf2 - logf1))
 2980:
                                 dblActValue0(i) = (10 ^ (logf3 * (iLogMax(j) - iLogMin(j)))) * ((10 ^ iLogMin(j)))
 2990:
@@ -857,9 +859,6 @@ Partial Module DllDXADVFileAccess
             Next j
 
 3500:
-            If lhandle = 0 Then
-                DllDXADVCloseFile(lHandleFile)
-            End If
 3510:
 3520:
         Catch ex As Exception
@@ -873,6 +872,10 @@ Partial Module DllDXADVFileAccess
             clsLog.Eventlog(sb, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 3560:
         End Try
+        ' Closed after the Try, so a file opened here is also closed after a logged error.
+        If lhandle = 0 Then
+            DllDXADVCloseFile(lHandleFile)
+        End If
 3570:
         ' After an exception this still returns whatever entries were added before the failure, so
         ' the caller can get a shorter list instead of an error.

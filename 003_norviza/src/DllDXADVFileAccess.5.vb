@@ -137,7 +137,7 @@ Partial Module DllDXADVFileAccess
 				clsListSign = New cls_ListSign
 
 				lRow = 180
-				DllDXADVGetSignatureInfo(lfilehandle, iIndex, status, signUserName.Value, signComment.Value, signTime, signmsec)
+				If DllDXADVGetSignatureInfo(lfilehandle, iIndex, status, signUserName.Value, signComment.Value, signTime, signmsec) <> 0 Then Throw New IO.IOException("DllDXADVGetSignatureInfo cannot read signature " & iIndex)
 				lRow = 190
 
 				clsListSign.SignNo = iIndex + 1
@@ -197,8 +197,8 @@ Partial Module DllDXADVFileAccess
 
 			lRow = 340
 		Catch ex As Exception
+			sBuild.Append("Error line: " & lRow).AppendLine()
 			lRow = 350
-			sBuild.Append("Error line: " & Err().Erl).AppendLine()
 			lRow = 360
 			sBuild.Append(ex.ToString).AppendLine()
 			lRow = 370

@@ -463,12 +463,13 @@ Partial Module DllDXADVFileAccess
     End Function
 
     ''' <summary>
-    ''' The value of a channel on a log scale (scaling kind 3, as in DXADVGetMeasDataEx): the raw
-    ''' value's share of the span lMax - lMin gives the decades above dLogMin, so 1000 of the span
-    ''' 0 to 4000 over the decades 0 to 4 gives 10.
+    ''' The value of a channel on a log scale (scaling kind 3, as in DXADVGetMeasDataEx): the
+    ''' value's share of the span from lMin to lMax, in the same unit, gives the decades above
+    ''' dLogMin, so 1000 of the span 0 to 4000 over the decades 0 to 4 gives 10, and 0 of the span
+    ''' -100 to 100 over the decades -3 to 1 gives 0.1.
     ''' </summary>
     Friend Function fkt_logvalue(ByRef dFileValue As Object, ByRef dLogMax As Integer, ByRef dLogMin As Integer, ByRef lMin As Double, ByRef lMax As Double) As Double
-        Return (10 ^ (CDbl(dFileValue) / (lMax - lMin) * (dLogMax - dLogMin))) * (10 ^ dLogMin)
+        Return (10 ^ ((CDbl(dFileValue) - lMin) / (lMax - lMin) * (dLogMax - dLogMin))) * (10 ^ dLogMin)
     End Function
 
     ''' <summary>
@@ -493,6 +494,7 @@ Partial Module DllDXADVFileAccess
 40:     Dim ldata As cls_ListBatchData
 50:     Dim llistdata As New List(Of cls_ListBatchData)
 60:     Dim lCMMTTime As Date
+70:     Dim lhandler As Integer
 
         'Serial-No 20Bytes
         'Starting data no Int64
@@ -509,7 +511,6 @@ Partial Module DllDXADVFileAccess
         'File No 4
 
         Try
-70:         Dim lhandler As Integer
 80:         Dim StringLaenge As Integer
 90:         Dim lLotNo As Integer
 100:        lhandler = CInt(lhandle)
@@ -725,12 +726,6 @@ Partial Module DllDXADVFileAccess
                 Next
 1000:
             End If
-
-            'Testen ob Handle übergeben wurde oder die Datei wieder geschlossen werden muß
-1010:       If lhandle = 0 Then
-                'Datei geschlossen
-                DllDXADVCloseFile(lhandler)
-            End If
             'status message
 1020:
 
@@ -740,6 +735,12 @@ Partial Module DllDXADVFileAccess
 1050:       clsLog.Eventlog(sBuild, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 1060:
         End Try
+
+        'Testen ob Handle übergeben wurde oder die Datei wieder geschlossen werden muß
+1010:   If lhandle = 0 Then
+            'Datei geschlossen
+            DllDXADVCloseFile(lhandler)
+        End If
 1070:   Return llistdata
 
     End Function
@@ -806,12 +807,6 @@ Partial Module DllDXADVFileAccess
 220:        lChannellogMin = logMin
 230:        lChannellogMax = logMax
 240:        lChannelDataType = dataType
-
-            'Testen ob Handle übergeben wurde oder die Datei wieder geschlossen werden muß
-250:        If lhandle = 0 Then
-                'Datei geschlossen
-                DllDXADVCloseFile(lhandler)
-            End If
             'status message
 260:
 
@@ -821,6 +816,12 @@ Partial Module DllDXADVFileAccess
 290:        clsLog.Eventlog(sError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 300:
         End Try
+
+        'Testen ob Handle übergeben wurde oder die Datei wieder geschlossen werden muß
+250:    If lhandle = 0 Then
+            'Datei geschlossen
+            DllDXADVCloseFile(lhandler)
+        End If
 
     End Sub
 

@@ -449,7 +449,7 @@ Partial Module DllDXFileAccess
                             Case 4, 5
                                 dValues(lMinMax)(i) = 10 ^ (lRaw / 1000) / dFactor
                             Case 3
-                                dValues(lMinMax)(i) = fkt_logvalue(lRaw, clsChannel.iChannellogMax, clsChannel.iChannellogMin, clsChannel.dChannelMin / dFactor, clsChannel.dChannelMax / dFactor)
+                                dValues(lMinMax)(i) = fkt_logvalue(lRaw / dFactor, clsChannel.iChannellogMax, clsChannel.iChannellogMin, clsChannel.dChannelMin / dFactor, clsChannel.dChannelMax / dFactor)
                             Case Else
                                 dValues(lMinMax)(i) = lRaw / dFactor
                         End Select

@@ -189,7 +189,7 @@ Module DllDXPFileAccess
             Case 4, 5
                 Return 10 ^ (lRaw / 1000) / 10 ^ decPnt
             Case 3
-                Return DllDXADVFileAccess.fkt_logvalue(lRaw, logMax, logMin, min / 10 ^ decPnt, max / 10 ^ decPnt)
+                Return DllDXADVFileAccess.fkt_logvalue(lRaw / 10 ^ decPnt, logMax, logMin, min / 10 ^ decPnt, max / 10 ^ decPnt)
             Case Else
                 Return lRaw / 10 ^ decPnt
         End Select

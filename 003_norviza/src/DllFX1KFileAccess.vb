@@ -602,7 +602,7 @@ Module DllFX1KFileAccess
     ''' (file index one lower) row 0 of dDatamin and dDatamax gets the channel number of sChIndex,
     ''' rows 1 to iValidNum the min and, unless bEventFile, the max values (short data of scaling
     ''' flag 4 or 5 as 10 ^ (raw / 1000)), then divided by 10 ^ iDecPoint (AddDecimal, rows 1 to
-    ''' iValidNum + 1), and sDataAlarmStatus the alarm bytes. The times 0 to iValidNum step from the
+    ''' iValidNum), and sDataAlarmStatus the alarm bytes. The times 0 to iValidNum - 1 step from the
     ''' caller's start: sTime(0) the milliseconds of the day, sTimeEasy(0) its date, sTimeMsec(0)
     ''' the step in ms. Errors are logged.
     ''' </summary>
@@ -636,11 +636,11 @@ Module DllFX1KFileAccess
                 dDatamin(0, lCh) = Val(sChIndex(lCh))
                 dDatamax(0, lCh) = Val(sChIndex(lCh))
             Next
-            For i As Integer = 0 To iValidNum
+            For i As Integer = 0 To iValidNum - 1
                 If i > 0 Then lTimeInMsec += lDiffMsec
                 DllDXFileAccess.fkt_MsecToTime(lTimeInMsec, sStartTimeEasy, sDate(i), sTime(i), sTimeEasy(i), sTimeMsec(i), "")
             Next
-            For lCount As Integer = 0 To iValidNum
+            For lCount As Integer = 0 To iValidNum - 1
                 For lCh As Integer = 1 To UBound(sChIndex) - 1
                     dDatamin(lCount + 1, lCh) = AddDecimal(dDatamin(lCount + 1, lCh), iDecPoint(lCh))
                     If Not bEventFile Then dDatamax(lCount + 1, lCh) = AddDecimal(dDatamax(lCount + 1, lCh), iDecPoint(lCh))
@@ -662,7 +662,7 @@ Module DllFX1KFileAccess
     Private Function fkt_FX1KScale(ByVal arRaw() As Double) As Double()
         Return Array.ConvertAll(arRaw, Function(dRaw As Double) As Double
                                            If dataType = 0 AndAlso (linScl = 4 Or linScl = 5) Then Return 10 ^ (dRaw / 1000) / 10 ^ decPnt
-                                           If dataType = 0 AndAlso linScl = 3 Then Return DllDXADVFileAccess.fkt_logvalue(dRaw, logMax, logMin, min / 10 ^ decPnt, max / 10 ^ decPnt)
+                                           If dataType = 0 AndAlso linScl = 3 Then Return DllDXADVFileAccess.fkt_logvalue(dRaw / 10 ^ decPnt, logMax, logMin, min / 10 ^ decPnt, max / 10 ^ decPnt)
                                            Return dRaw / 10 ^ decPnt
                                        End Function)
     End Function

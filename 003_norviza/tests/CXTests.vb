@@ -106,6 +106,9 @@ Public Class CXTests
         Assert.Equal({0, 2, 2, 2, 0, 0}, dy_lst.Where(Function(v) v.Channel = 2).Select(Function(v) v.AlarmStatus))
         Assert.Equal({3}, dy_lst.Where(Function(v) v.Channel = 101).Select(Function(v) v.ChannelIndex).Distinct)
         Assert.Equal({"14:00:01.250", "14:00:03.250", "14:00:05.250", "14:00:07.250", "14:00:09.250", "14:00:11.250"}, sTime.Take(6))
+        ' kind 3 with a decimal and a negative minimum (dryer.DAD): raw / 10 of -100.0..100.0 over the decades -3..1
+        Dim sDryer As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "recordings", "dryer.DAD")
+        Assert.Equal({0.001, 0.1, 1, 10}, DllCXFileAccess.CXGetMeasDataEx(0, sDryer, sDate, sTime, sTimeEasy, sTimeMsec, {"2"}, Nothing, False).Select(Function(v) Math.Round(v.ValueMin, 6)))
     End Sub
 
     <Fact>

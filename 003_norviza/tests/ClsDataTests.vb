@@ -259,6 +259,7 @@ Public Class ClsDataTests
         Assert.Equal("12", m_clsData.cfkt_StrFilter("CH-12", "0123456789", True))
         Assert.Equal("Unit A", m_clsData.cfkt_TrimNull("Unit A" & vbNullChar & "xx"))
         Assert.Equal(100.0, m_clsData.cfkt_logvalue(2000, 4, 0, 0.0, 4000.0), 6)
+        Assert.Equal(0.1, m_clsData.cfkt_logvalue(0, 1, -3, -100.0, 100.0), 6)
     End Sub
 
 End Class

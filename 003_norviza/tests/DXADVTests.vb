@@ -8,15 +8,29 @@ Imports Xunit
 ''' The DXADV reader on the made-up recording stubs/recordings/boiler.DAD (through the DXADV
 ''' stand-in): channels 1 (short, 1 decimal), 2 (long, 2 decimals), 3 (short, log kind 4) and the
 ''' math channel 31 (short, log kind 3 over 0..4000 and decades 0..4), six rows of min:max pairs
-''' 1.5 s apart from 2024-05-06 08:30:00.500 (recorder second 1714984200).
+''' 1.5 s apart from 2024-05-06 08:30:00.500 (recorder second 1714984200). dryer.DAD: CH01,
+''' CH02 (log kind 3 over -100.0..100.0 and decades -3..1) and "Line 2024 TC05", four rows from
+''' 2024-06-03 10:00:00, the last 4 s after the third.
 ''' </summary>
 Public Class DXADVTests
 
     Private ReadOnly m_sFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "recordings", "boiler.DAD")
+    Private ReadOnly m_sDryer As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "recordings", "dryer.DAD")
 
     Public Sub New()
         Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
     End Sub
+
+    ''' <summary>
+    ''' The handle the stand-in gives the next file opened, its lowest free one: a file that a
+    ''' reader left open shows as a higher handle.
+    ''' </summary>
+    Private Function NextHandle() As Integer
+        Dim iHandle As Integer
+        DllDXADVFileAccess.DllDXADVOpenReadFile(m_sFile, iHandle)
+        NextHandle = iHandle
+        DllDXADVFileAccess.DllDXADVCloseFile(iHandle)
+    End Function
 
     <Fact>
     Public Sub FileInfoListsTheHeaderAndReturnsItsFields()
@@ -64,6 +78,10 @@ Public Class DXADVTests
         DllDXADVFileAccess.DXADVGetChDataInfo(0, m_sFile, 2, iChannelNo, sName, sTag, sUnit, lType, lDec, lColor, dMin, dMax, lyAxis, llinScl, llogMin, llogMax, lDataType)
         Assert.Equal(Of Object)({3S, "CH03", "VAC03", "mbar", 0, 0, 16711680, -3000.0, 3000.0, 1, 4, -3, 3, 0},
                                 {iChannelNo, sName, sTag, sUnit, lType, lDec, lColor, dMin, dMax, lyAxis, llinScl, llogMin, llogMax, lDataType})
+        ' A channel number beyond the short range is logged, and the file opened for it is closed.
+        Dim iFree As Integer = NextHandle()
+        DllDXADVFileAccess.DXADVGetChDataInfo(0, m_sDryer, 2, iChannelNo, sName, sTag, sUnit, lType, lDec, lColor, dMin, dMax, lyAxis, llinScl, llogMin, llogMax, lDataType)
+        Assert.Equal(Of Object)({3S, "Line 2024 TC05", iFree}, {iChannelNo, sName, NextHandle()})
 
         Dim dy_lst As List(Of cls_ListChannelInfo) = DllDXADVFileAccess.DXADVGetChDataInfoEx(0, m_sFile)
         Assert.Equal({1, 2, 3, 31}, dy_lst.Select(Function(c) c.iChannelNo))
@@ -94,6 +112,10 @@ Public Class DXADVTests
         Assert.Equal({10.0, 100, 1000, 10, 1, 100}, fValues(31, False))
         Assert.Equal({100.0, 100, 1000, 1000, 10, 100}, fValues(31, True))
         Assert.Equal({"08:30:00.500", "08:30:02.000", "08:30:03.500", "08:30:05.000", "08:30:06.500", "08:30:08.000"}, sTime.Take(6))
+        ' kind 3 with a decimal and a negative minimum: raw / 10 of -100.0..100.0 over the decades -3..1
+        Dim dy_log As List(Of cls_ListMeasurementValues) = DllDXADVFileAccess.DXADVGetMeasDataEx(0, m_sDryer, sDate, sTime, sTimeEasy, sTimeMsec, {"2"}, Nothing, False)
+        Assert.Equal({0.001, 0.1, 1, 10}, dy_log.Select(Function(v) Math.Round(v.ValueMin, 6)))
+        Assert.Equal({0.1, 1, 10, 10}, dy_log.Select(Function(v) Math.Round(v.ValueMax, 6)))
     End Sub
 
     <Fact>
@@ -105,6 +127,10 @@ Public Class DXADVTests
             Assert.Equal({"2:1:123.45", "31:3:10"}, dy_lst.Where(Function(v) v.MeasurementIndex = 0).Select(Function(v) v.Channel & ":" & v.ChannelIndex & ":" & v.ValueMin))
             Assert.Equal(12, dy_lst.Count)
         Next
+        ' A list that matches no channel gives no entries, and the file opened for it is closed.
+        Dim iFree As Integer = NextHandle()
+        Assert.Empty(DllDXADVFileAccess.DXADVGetMeasDataEx(0, m_sFile, sDate, sTime, sTimeEasy, sTimeMsec, {"9"}, Nothing, False))
+        Assert.Equal(iFree, NextHandle())
         Dim dy_demo As List(Of cls_ListMeasurementValues) = DllDXADVFileAccess.DXADVGetMeasDataEx(0, m_sFile, sDate, sTime, sTimeEasy, sTimeMsec, {"1"}, Nothing)
         Assert.Equal({"DEMO", "05/06/2024", "05/06/2024", "05/06/2024", "05/06/2024", "DEMO"}, dy_demo.Select(Function(v) v.sDate))
         Assert.Equal({0, 25.1, 25.3, 24.8, 24.7, 0}, dy_demo.Select(Function(v) v.ValueMin))
@@ -116,14 +142,17 @@ Public Class DXADVTests
         Dim iValidNum As Integer = 6
         Dim sChIndex As String() = {"", "1", "2", "3", "31", ""}
         Dim iDecPoint As Integer() = {0, 1, 2, 0, 0}, lChannelDataType As Integer() = {0, 0, 1, 0, 0}, lLinearScaleFlag As Integer() = {0, 0, 0, 4, 3}
-        Dim sDate(iValidNum) As String, sTime(iValidNum) As String, sTimeEasy(iValidNum) As String, sTimeMsec(iValidNum) As String
-        Dim dDatamin(iValidNum + 1, 4) As Double, dDatamax(iValidNum + 1, 4) As Double, sDataAlarmStatus(iValidNum, 4) As String
+        ' Sized to the samples: a time per sample, and a data row per sample after the channel row.
+        Dim sDate(iValidNum - 1) As String, sTime(iValidNum - 1) As String, sTimeEasy(iValidNum - 1) As String, sTimeMsec(iValidNum - 1) As String
+        Dim dDatamin(iValidNum, 4) As Double, dDatamax(iValidNum, 4) As Double, sDataAlarmStatus(iValidNum, 4) As String
         sTime(0) = "30600500"
         sTimeEasy(0) = "05/06/2024"
         sTimeMsec(0) = "1500"
+        Dim iFree As Integer = NextHandle()
         ' Through cls_data, as a caller reads it; the log values keep their fractions (0.1).
         Call New cls_data().cDXADVGetMeasData(0, m_sFile, sChIndex, iValidNum, iDecPoint, sDate, sTime, sTimeEasy, sTimeMsec, dDatamin, dDatamax, lChannelDataType, sDataAlarmStatus, lLinearScaleFlag)
-        Assert.Equal({"08:30:00.500", "08:30:02.000", "08:30:03.500", "08:30:05.000"}, sTime.Take(4))
+        Assert.Equal(iFree, NextHandle())
+        Assert.Equal({"08:30:00.500", "08:30:02.000", "08:30:03.500", "08:30:05.000", "08:30:06.500", "08:30:08.000"}, sTime)
         Assert.Equal({"05/06/2024", "08:30:03", "500"}, {sDate(2), sTimeEasy(2), sTimeMsec(2)})
         Dim fColumn = Function(dData As Double(,), iPos As Integer) Enumerable.Range(0, iValidNum + 1).Select(Function(k) Math.Round(dData(k, iPos), 6))
         Assert.Equal({1.0, 25.0, 25.1, 25.3, 24.8, 24.7, 24.6}, fColumn(dDatamin, 1))
@@ -133,6 +162,27 @@ Public Class DXADVTests
         ' Kind 3 stays raw here (the caller scales it with fkt_logvalue).
         Assert.Equal({31.0, 1000, 2000, 3000, 1000, 0, 2000}, fColumn(dDatamin, 4))
         Assert.Equal({"0", "1", "1", "0"}, Enumerable.Range(1, 4).Select(Function(k) sDataAlarmStatus(k, 1)))
+    End Sub
+
+    <Fact>
+    Public Sub MeasDataTakesTheRecordersTimesAndLeavesTheArraysOfAFileItCannotRead()
+        Dim iValidNum As Integer = 4
+        Dim sChIndex As String() = {"", "1", "2", "202405", ""}
+        Dim iDecPoint As Integer() = {0, 1, 1, 0}, lChannelDataType As Integer() = {0, 0, 0, 1}, lLinearScaleFlag As Integer() = {0, 0, 3, 0}
+        Dim sDate(iValidNum - 1) As String, sTime(iValidNum - 1) As String, sTimeEasy(iValidNum - 1) As String, sTimeMsec(iValidNum - 1) As String
+        Dim dDatamin(iValidNum, 3) As Double, dDatamax(iValidNum, 3) As Double, sDataAlarmStatus(iValidNum, 3) As String
+        ' The caller's start, 10:00:00.000, and 1 s steps
+        sTime(0) = "36000000"
+        sTimeEasy(0) = "06/03/2024"
+        sTimeMsec(0) = "1000"
+        DllDXADVFileAccess.DXADVGetMeasData(0, m_sDryer & ".missing", sChIndex, iValidNum, iDecPoint, sDate, sTime, sTimeEasy, sTimeMsec, dDatamin, dDatamax, lChannelDataType, sDataAlarmStatus, lLinearScaleFlag)
+        Assert.Equal({"36000000", Nothing, Nothing, Nothing}, sTime)
+        Assert.Equal(0.0, dDatamin(0, 1))
+        ' The last row comes 4 s after the third, as the recorder's times say.
+        DllDXADVFileAccess.DXADVGetMeasData(0, m_sDryer, sChIndex, iValidNum, iDecPoint, sDate, sTime, sTimeEasy, sTimeMsec, dDatamin, dDatamax, lChannelDataType, sDataAlarmStatus, lLinearScaleFlag)
+        Assert.Equal({"10:00:00.000", "10:00:01.000", "10:00:02.000", "10:00:06.000"}, sTime)
+        Assert.Equal({"06/03/2024", "10:00:06", "000"}, {sDate(3), sTimeEasy(3), sTimeMsec(3)})
+        Assert.Equal({1.0, 50, 51, 52, 53}, Enumerable.Range(0, iValidNum + 1).Select(Function(k) Math.Round(dDatamin(k, 1), 6)))
     End Sub
 
     <Fact>

@@ -93,6 +93,9 @@ Public Class DXPTests
         Assert.Equal({100.0, 100, 1000, 1000, 10, 100}, fValues(31, True))
         Assert.Equal({0, 0, 2, 0, 0, 0}, dy_lst.Where(Function(v) v.Channel = 2).Select(Function(v) v.AlarmStatus))
         Assert.Equal({"14:05:10.250", "14:05:12.250", "14:05:14.250", "14:05:16.250", "14:05:18.250", "14:05:20.250"}, sTime.Take(6))
+        ' kind 3 with a decimal and a negative minimum (dryer.DAD): raw / 10 of -100.0..100.0 over the decades -3..1
+        Dim sDryer As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "recordings", "dryer.DAD")
+        Assert.Equal({0.001, 0.1, 1, 10}, DllDXPFileAccess.DXPGetMeasDataEx(0, sDryer, sDate, sTime, sTimeEasy, sTimeMsec, {"2"}, Nothing, False).Select(Function(v) Math.Round(v.ValueMin, 6)))
     End Sub
 
     <Fact>

@@ -109,16 +109,16 @@ Public Class DXTests
         Assert.Equal(New Date(2024, 2, 12, 14, 5, 14), dy_v.dtDateTime)
         Dim fValues = Function(iChannel As Integer, bMax As Boolean) dy_lst.Where(Function(v) v.Channel = iChannel).Select(Function(v) Math.Round(If(bMax, v.ValueMax, v.ValueMin), 6))
         Assert.Equal({1013.0, 1013.2, 1013.4, 1013.6, 1013.8, 1014}, fValues(2, False))
-        ' kind 5: 10 ^ (raw / 1000); kind 3: raw / 3000.0 of the decades 0..3
+        ' kind 5: 10 ^ (raw / 1000); kind 3: raw / 10 of 0..3000.0 over the decades 0..3
         Assert.Equal({10.0, 0.1, 1, 100, 10, 1}, fValues(3, False))
-        Assert.Equal({10.0, 100, 1000, 1, 100, 10}, fValues(31, False))
-        Assert.Equal({10.0, 1000, 1000, 10, 100, 100}, fValues(31, True))
+        Assert.Equal({1.258925, 1.584893, 1.995262, 1, 1.584893, 1.258925}, fValues(31, False))
+        Assert.Equal({1.258925, 1.995262, 1.995262, 1.258925, 1.584893, 1.584893}, fValues(31, True))
         Assert.Equal({"14:05:10.250", "14:05:12.250", "14:05:14.250", "14:05:16.250", "14:05:18.250", "14:05:20.250"}, sTime)
 
         Dim dy_include As List(Of cls_ListMeasurementValues) = DllDXFileAccess.DXGetMeasDataEx(0, m_sFile, sDate, sTime, sTimeEasy, sTimeMsec, {"2", "31"}, Nothing, False)
         Dim dy_exclude As List(Of cls_ListMeasurementValues) = DllDXFileAccess.DXGetMeasDataEx(0, m_sFile, sDate, sTime, sTimeEasy, sTimeMsec, {"2"}, {"1", "3"}, False)
         For Each dy_sel As List(Of cls_ListMeasurementValues) In {dy_include, dy_exclude}
-            Assert.Equal({"2:1:1013", "31:3:10"}, dy_sel.Where(Function(v) v.MeasurementIndex = 0).Select(Function(v) v.Channel & ":" & v.ChannelIndex & ":" & v.ValueMin))
+            Assert.Equal({"2:1:1013", "31:3:1.258925"}, dy_sel.Where(Function(v) v.MeasurementIndex = 0).Select(Function(v) v.Channel & ":" & v.ChannelIndex & ":" & Math.Round(v.ValueMin, 6)))
             Assert.Equal(12, dy_sel.Count)
         Next
         Dim dy_demo As List(Of cls_ListMeasurementValues) = DllDXFileAccess.DXGetMeasDataEx(0, m_sFile, sDate, sTime, sTimeEasy, sTimeMsec, {"1"}, Nothing)

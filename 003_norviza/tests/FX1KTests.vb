@@ -118,6 +118,9 @@ Public Class FX1KTests
         ' kind 3: raw / 2000 of the decades 1..3
         Assert.Equal({10.0, 100, 1000, 100}, fValues(101, False))
         Assert.Equal({"22:15:00.250", "22:15:02.250", "22:15:04.250", "22:15:06.250"}, sTime.Take(4))
+        ' kind 3 with a decimal and a negative minimum (dryer.DAD): raw / 10 of -100.0..100.0 over the decades -3..1
+        Dim sDryer As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "recordings", "dryer.DAD")
+        Assert.Equal({0.001, 0.1, 1, 10}, DllFX1KFileAccess.FX1KGetMeasDataEx(0, sDryer, sDate, sTime, sTimeEasy, sTimeMsec, {"2"}, Nothing, False).Select(Function(v) Math.Round(v.ValueMin, 6)))
     End Sub
 
     <Fact>
@@ -142,13 +145,14 @@ Public Class FX1KTests
         Dim iValidNum As Integer = 4
         Dim sChIndex As String() = {"", "1", "2", "3", "101", ""}
         Dim iDecPoint As Integer() = {0, 1, 0, 2, 0}, lChannelDataType As Integer() = {0, 0, 1, 0, 0}, lLinearScaleFlag As Integer() = {0, 0, 0, 5, 3}
-        Dim sDate(iValidNum) As String, sTime(iValidNum) As String, sTimeEasy(iValidNum) As String, sTimeMsec(iValidNum) As String
-        Dim dDatamin(iValidNum + 1, 4) As Double, dDatamax(iValidNum + 1, 4) As Double, sDataAlarmStatus(iValidNum, 4) As String
+        ' Sized to the samples: a time per sample, and a data row per sample after the channel row.
+        Dim sDate(iValidNum - 1) As String, sTime(iValidNum - 1) As String, sTimeEasy(iValidNum - 1) As String, sTimeMsec(iValidNum - 1) As String
+        Dim dDatamin(iValidNum, 4) As Double, dDatamax(iValidNum, 4) As Double, sDataAlarmStatus(iValidNum, 4) As String
         sTime(0) = "80100250"
         sTimeEasy(0) = "03/01/2024"
         sTimeMsec(0) = "2000"
         DllFX1KFileAccess.FX1KGetMeasData(0, m_sFile, sChIndex, iValidNum, iDecPoint, sDate, sTime, sTimeEasy, sTimeMsec, dDatamin, dDatamax, lChannelDataType, sDataAlarmStatus, lLinearScaleFlag)
-        Assert.Equal({"22:15:00.250", "22:15:02.250", "22:15:04.250", "22:15:06.250", "22:15:08.250"}, sTime)
+        Assert.Equal({"22:15:00.250", "22:15:02.250", "22:15:04.250", "22:15:06.250"}, sTime)
         Assert.Equal({"03/01/2024", "22:15:04", "250"}, {sDate(2), sTimeEasy(2), sTimeMsec(2)})
         Dim fColumn = Function(dData As Double(,), iPos As Integer) Enumerable.Range(0, iValidNum + 1).Select(Function(k) Math.Round(dData(k, iPos), 6))
         Assert.Equal({1.0, 800, 810, 820, 815}, fColumn(dDatamin, 1))
