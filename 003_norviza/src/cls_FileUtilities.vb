@@ -33,8 +33,8 @@ ByVal nShowCmd As Integer) As Integer
     Private Declare Function GetSystemDirectory Lib "kernel32" Alias "GetSystemDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
     Private Declare Function GetWindowsDirectory Lib "kernel32" Alias "GetWindowsDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
     Private Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpszShortPath As String, ByVal lpszLongPath As String, ByVal cchBuffer As Integer) As Integer
-    Private Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As String, ByVal lpszShortPath As String, ByVal cchBuffer As Long) As Integer
-    Private Declare Function PlaySound Lib "winmm.dll" Alias "PlaySound" (ByVal pszSound() As Byte, ByVal hMod As Short, ByVal fdwSound As Long) As Boolean
+    Private Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As String, ByVal lpszShortPath As String, ByVal cchBuffer As Integer) As Integer
+    Private Declare Function PlaySound Lib "winmm.dll" Alias "PlaySound" (ByVal pszSound As IntPtr, ByVal hMod As IntPtr, ByVal fdwSound As Integer) As Boolean
     Private Declare Function GetKeyState Lib "user32" (ByVal nVirtKey As Integer) As Short
 
 
@@ -91,11 +91,12 @@ ByVal nShowCmd As Integer) As Integer
 
     Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As LVFINDINFO) As Integer
     Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As Integer) As Integer
-    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As TVHITTESTINFO) As Integer
+    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As TVHITTESTINFO) As IntPtr
 
 #End Region
 
     Private IniData As List(Of String)
+    Private Shared wavPin As System.Runtime.InteropServices.GCHandle
 
     Public Function OneGulp(ByVal mFile As String) As String
         Dim reader As StreamReader
@@ -153,7 +154,7 @@ ByVal nShowCmd As Integer) As Integer
 
     Public Function ReadLine(ByVal mfile As String, ByVal line As Integer) As String
         Try
-            Dim lines() As String = My.Computer.FileSystem.ReadAllText(mfile, Encoding.Default).Split(ControlChars.Cr)
+            Dim lines() As String = My.Computer.FileSystem.ReadAllText(mfile, Encoding.Default).Split({ControlChars.CrLf, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.None)
             If line > 0 Then
                 Return lines(line - 1)
             End If
@@ -414,6 +415,10 @@ ByVal nShowCmd As Integer) As Integer
         bmpData = sourceBmp.LockBits(rect, ImageLockMode.ReadOnly, sourceBmp.PixelFormat)
         Dim argbBmp As New Bitmap(bmpData.Width, bmpData.Height, bmpData.Stride, PixelFormat.Format32bppArgb, bmpData.Scan0)
         g.DrawImage(argbBmp, New Rectangle(0, 0, sourceBmp.Width, sourceBmp.Height), 0, 0, sourceBmp.Width, sourceBmp.Height, GraphicsUnit.Pixel, attributes)
+        argbBmp.Dispose()
+        sourceBmp.UnlockBits(bmpData)
+        sourceBmp.Dispose()
+        attributes.Dispose()
     End Sub
 
     Public Sub FitImageToPicturebox(ByVal mImage As Image, ByVal Pic As PictureBox, ByVal WH As Integer)
@@ -499,8 +504,8 @@ ByVal nShowCmd As Integer) As Integer
         Dim asm As Assembly = Assembly.GetExecutingAssembly()
         ResFileName = asm.GetName().Name & "." & ResFileName
         Dim resStream As Stream = asm.GetManifestResourceStream(ResFileName)
+        ' The image reads from its stream as long as it lives, so the stream stays open.
         result = System.Drawing.Image.FromStream(resStream)
-        resStream.Close()
         Return result
     End Function
 
@@ -530,7 +535,14 @@ ByVal nShowCmd As Integer) As Integer
         Dim resStream As Stream = asm.GetManifestResourceStream(ResFileName)
         Dim bytes(CInt(resStream.Length - 1)) As Byte
         resStream.Read(bytes, 0, CInt(resStream.Length))
-        PlaySound(bytes, 0, 8215)
+        ' The sound plays asynchronously from the array, so it stays pinned until the next sound starts.
+        Dim pin As System.Runtime.InteropServices.GCHandle = System.Runtime.InteropServices.GCHandle.Alloc(bytes, System.Runtime.InteropServices.GCHandleType.Pinned)
+        If PlaySound(pin.AddrOfPinnedObject(), IntPtr.Zero, 8215) Then
+            If wavPin.IsAllocated Then wavPin.Free()
+            wavPin = pin
+        Else
+            pin.Free()
+        End If
         resStream.Close()
     End Sub
 
@@ -597,7 +609,8 @@ ByVal nShowCmd As Integer) As Integer
     End Function
 
     Public Function CompareHashes(ByVal mHash1() As Byte, ByVal mHash2() As Byte) As Boolean
-        Dim enc As Encoding = Encoding.ASCII
+        ' Latin-1 gives each of the 256 byte values a character of its own.
+        Dim enc As Encoding = Encoding.GetEncoding(28591)
         Return enc.GetString(mHash1).Equals(enc.GetString(mHash2))
     End Function
 
@@ -834,13 +847,13 @@ ByVal nShowCmd As Integer) As Integer
 
     Public Function GetNodeAtPoint(ByVal mTV As TreeView, ByVal e As MouseEventArgs) As TreeNode
         Dim node As TreeNode = Nothing
-        Dim hItem As Integer
+        Dim hItem As IntPtr
         Dim hitInfo As TVHITTESTINFO
         hitInfo.pt.x = e.X
         hitInfo.pt.y = e.Y
         hItem = SendMessage(mTV.Handle, TVM_HITTEST, 0, hitInfo)
-        If hItem <> 0 AndAlso (hitInfo.flags And TVHT_ONITEM) <> 0 Then
-            node = TreeNode.FromHandle(mTV, New IntPtr(hItem))
+        If hItem <> IntPtr.Zero AndAlso (hitInfo.flags And TVHT_ONITEM) <> 0 Then
+            node = TreeNode.FromHandle(mTV, hItem)
         End If
         Return node
     End Function
@@ -864,15 +877,15 @@ ByVal nShowCmd As Integer) As Integer
     Public Sub SaveSerializedObject(ByVal mPath As String, ByVal obj As Object)
         Dim formatter As BinaryFormatter
         Dim fs As FileStream
+        Dim ms As New MemoryStream()
+        formatter = New BinaryFormatter()
+        ' Serialized first: an object that cannot be serialized throws before the old file is touched.
+        formatter.Serialize(ms, obj)
         If File.Exists(mPath) Then
             DeleteFile(mPath, True)
         End If
-        formatter = New BinaryFormatter()
         fs = New FileStream(mPath, FileMode.Create, FileAccess.ReadWrite)
-        Try
-            formatter.Serialize(fs, obj)
-        Catch ex As Exception
-        End Try
+        ms.WriteTo(fs)
         fs.Close()
     End Sub
 
@@ -887,7 +900,7 @@ ByVal nShowCmd As Integer) As Integer
 
     Public Function RandomNumber(ByVal Max As Double, ByVal min As Double) As Object
         Randomize()
-        Dim result As Object = CInt((Max - min + 1) * Rnd() + min)
+        Dim result As Object = CInt(Int((Max - min + 1) * Rnd() + min))
         Return result
     End Function
 

@@ -69,7 +69,7 @@ Public Class frm_waiting
         Dim sw As New Stopwatch()
         sw.Start()
 
-        While sw.ElapsedMilliseconds > 1
+        While sw.ElapsedMilliseconds < 1
             Application.DoEvents()
             Me.Refresh()
         End While

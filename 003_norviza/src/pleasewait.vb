@@ -1,18 +1,20 @@
 Imports System.Threading
 ''' <summary>
 ''' Shows the given form on its own thread. Dispose closes it, which ends that thread's message
-''' loop.
+''' loop. Dispose and WriteStatus wait until that thread has shown the form.
 ''' </summary>
 Public Class PleaseWait
     Implements IDisposable
 
     Private waitSplash As Form
     Private waitLocation As Point
+    Private waitShown As New ManualResetEvent(False)
 
 
     Public Sub New(theWaitingForm As Form, Optional x As Integer = 0, Optional y As Integer = 0)
         Me.waitSplash = theWaitingForm
         waitLocation = New Point(x, y)
+        AddHandler waitSplash.Shown, Sub() waitShown.Set()
         ' Thread that will run the form.
         Dim waitSplashThread As New Thread(AddressOf workerThread)
 
@@ -26,8 +28,10 @@ Public Class PleaseWait
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ' The form belongs to the splash thread, so Close is marshalled there.
-        waitSplash.Invoke(New MethodInvoker(AddressOf stopThread))
+        ' The form belongs to the splash thread, so Close is marshalled there, unless the user has
+        ' closed it already.
+        waitShown.WaitOne()
+        If Not waitSplash.IsDisposed Then waitSplash.Invoke(New MethodInvoker(AddressOf stopThread))
     End Sub
 
     Private Sub stopThread()
@@ -35,7 +39,8 @@ Public Class PleaseWait
     End Sub
 
     Public Sub WriteStatus(sText As String)
-        waitSplash.Text = sText
+        waitShown.WaitOne()
+        If Not waitSplash.IsDisposed Then waitSplash.Invoke(New MethodInvoker(Sub() waitSplash.Text = sText))
     End Sub
 
     Private Sub workerThread()
@@ -44,6 +49,7 @@ Public Class PleaseWait
             If waitLocation = New Point(0, 0) Then
                 .StartPosition = FormStartPosition.CenterScreen
             Else
+                .StartPosition = FormStartPosition.Manual
                 .Location = waitLocation
             End If
             .TopMost = True

@@ -261,4 +261,30 @@ Public Class ClsDataTests
         Assert.Equal(100.0, m_clsData.cfkt_logvalue(2000, 4, 0, 0.0, 4000.0), 6)
     End Sub
 
+    <Fact>
+    Public Sub PleaseWaitClosesRightAwayTakesStatusOnItsThreadAndAfterAUserClose()
+        ' Closed before the splash thread has made the form's window.
+        m_clsData.cPleaseWait()
+        m_clsData.cPleaseWaitClose()
+        Assert.True(WaitFor(Function() Not Application.OpenForms.OfType(Of frm_waiting).Any()))
+        ' The status is set on the thread that owns the form.
+        m_clsData.cPleaseWait()
+        Dim fForm = Function() Application.OpenForms.OfType(Of frm_waiting).FirstOrDefault(Function(f) f.Visible)
+        Assert.True(WaitFor(Function() fForm() IsNot Nothing))
+        Dim dy_frm As frm_waiting = fForm()
+        Dim dy_bCheck As Boolean = Control.CheckForIllegalCrossThreadCalls
+        Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            m_clsData.cPleaseWaitStatus("reading kiln.DDS")
+        Finally
+            Control.CheckForIllegalCrossThreadCalls = dy_bCheck
+        End Try
+        Assert.Equal("reading kiln.DDS", dy_frm.lbl_status.Text)
+        ' The user closes the form ([ X ]) before the caller does.
+        dy_frm.Invoke(New MethodInvoker(AddressOf dy_frm.Close))
+        Assert.True(WaitFor(Function() dy_frm.IsDisposed))
+        m_clsData.cPleaseWaitStatus("done")
+        m_clsData.cPleaseWaitClose()
+    End Sub
+
 End Class
