@@ -69,7 +69,7 @@ Public Class CoreTests
     End Sub
 
     <Fact>
-    Public Sub FileUtilitiesReadWriteIniAndTellFilesInUse()
+    Public Sub FileUtilitiesReadAndWriteFilesIniAndObjectsCompareHashesAndDrawNumbers()
         Dim dy_fu As New cls_FileUtilities
         Dim dy_sDir As String = Path.Combine(Path.GetTempPath(), "norviza-" & System.Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(dy_sDir)
@@ -89,7 +89,21 @@ Public Class CoreTests
             Assert.False(dy_fu.FileNotInUse(dy_sFile))
         End Using
         Assert.True(dy_fu.FileNotInUse(dy_sFile))
+        File.WriteAllText(dy_sFile, "CH01" & vbCrLf & "CH02" & vbCrLf)
+        Assert.Equal({"CH01", "CH02"}, {dy_fu.ReadLine(dy_sFile, 1), dy_fu.ReadLine(dy_sFile, 2)})
+        ' A save that fails throws and leaves the file saved before.
+        Dim dy_sObj As String = Path.Combine(dy_sDir, "run.bin")
+        dy_fu.SaveSerializedObject(dy_sObj, New List(Of String) From {"CH01"})
+        Assert.ThrowsAny(Of Exception)(Sub() dy_fu.SaveSerializedObject(dy_sObj, New List(Of Object) From {"CH02", dy_fu}))
+        Assert.Equal({"CH01"}, dy_fu.LoadSerializedObject(dy_sObj))
         Directory.Delete(dy_sDir, True)
+
+        Assert.False(dy_fu.CompareHashes({&H12, &H80}, {&H12, &HFF}))
+        Dim dy_draws As New List(Of Integer)
+        For i As Integer = 1 To 600
+            dy_draws.Add(CInt(dy_fu.RandomNumber(6, 1)))
+        Next
+        Assert.Equal({1, 2, 3, 4, 5, 6}, dy_draws.Distinct().OrderBy(Function(n) n))
     End Sub
 
     <Fact>
@@ -119,29 +133,6 @@ Public Class CoreTests
         DllDXFileAccess.fkt_MsecToTime(dy_iMs, dy_sStart, dy_sDate, dy_sTime, dy_sEasy, dy_sMsec)
         Assert.Equal({"03/16/2024", "00:00:00.000", "03/16/2024"}, {dy_sDate, dy_sTime, dy_sStart})
         Assert.Equal(0, dy_iMs)
-    End Sub
-
-    <Fact>
-    Public Sub FileUtilitiesReadLinesSaveObjectsCompareHashesAndDrawNumbers()
-        Dim dy_fu As New cls_FileUtilities
-        Dim dy_sDir As String = Path.Combine(Path.GetTempPath(), "norviza-" & System.Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(dy_sDir)
-        Dim dy_sFile As String = Path.Combine(dy_sDir, "run.txt")
-        File.WriteAllText(dy_sFile, "CH01" & vbCrLf & "CH02" & vbCrLf)
-        Assert.Equal({"CH01", "CH02"}, {dy_fu.ReadLine(dy_sFile, 1), dy_fu.ReadLine(dy_sFile, 2)})
-        ' A save that fails throws and leaves the file saved before.
-        Dim dy_sObj As String = Path.Combine(dy_sDir, "run.bin")
-        dy_fu.SaveSerializedObject(dy_sObj, New List(Of String) From {"CH01"})
-        Assert.ThrowsAny(Of Exception)(Sub() dy_fu.SaveSerializedObject(dy_sObj, New List(Of Object) From {"CH02", dy_fu}))
-        Assert.Equal({"CH01"}, dy_fu.LoadSerializedObject(dy_sObj))
-        Directory.Delete(dy_sDir, True)
-
-        Assert.False(dy_fu.CompareHashes({&H12, &H80}, {&H12, &HFF}))
-        Dim dy_draws As New List(Of Integer)
-        For i As Integer = 1 To 600
-            dy_draws.Add(CInt(dy_fu.RandomNumber(6, 1)))
-        Next
-        Assert.Equal({1, 2, 3, 4, 5, 6}, dy_draws.Distinct().OrderBy(Function(n) n))
     End Sub
 
 End Class
