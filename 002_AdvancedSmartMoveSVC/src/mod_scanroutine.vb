@@ -936,7 +936,8 @@ Module mod_scanroutine
             If dy_iReturnValue > 0 Then
 
 210:
-                gl_iErrorCounter = gl_iErrorCounter + 1
+                ' Workers of one pass can fail at the same moment, so the count goes up atomically.
+                Threading.Interlocked.Increment(gl_iErrorCounter)
 220:
                 dy_sErrorMessage = "Error Counter: " & gl_iErrorCounter & vbNewLine
 230:
