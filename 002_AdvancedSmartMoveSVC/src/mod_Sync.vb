@@ -123,7 +123,7 @@ Module mod_Sync
 170:            If hsDirDst.Contains(dirSrc.Name) Then
 180:                bFileDoesExist = True
 190:                dirDst = DirectCast(hsDirDst.Item(dirSrc.Name), IO.FileSystemInfo)
-200:                Dim vergleich As Double = DirectCast(dirDst.LastWriteTimeUtc.Subtract(dirSrc.LastWriteTimeUtc), TimeSpan).TotalSeconds
+200:                Dim vergleich As Double = dirDst.LastWriteTimeUtc.Subtract(dirSrc.LastWriteTimeUtc).TotalSeconds
 210:                If (vergleich < 0) Or (vergleich > NB_SECOND_SLACK) Then
 220:                    bCopy = True
 230:

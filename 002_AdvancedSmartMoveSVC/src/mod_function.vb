@@ -121,7 +121,7 @@ Module mod_function
             dy_iErrLine = 100
             ' The trailing backslash lets callers append a file name directly, as the .crc paths
             ' below do.
-            gl_sPathAllUserApplication = gl_sPathAllUserApplication.ToString & "\" & gl_sPrgName & "\"
+            gl_sPathAllUserApplication = gl_sPathAllUserApplication & "\" & gl_sPrgName & "\"
             dy_iErrLine = 110
             If Not System.IO.Directory.Exists(gl_sPathAllUserApplication) Then
                 dy_iErrLine = 120

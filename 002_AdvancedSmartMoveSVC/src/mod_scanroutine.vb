@@ -238,7 +238,7 @@ Module mod_scanroutine
                         ' which changes the count and returns 3.
                         If clsFU.INIRead(gl_sIniFile, dy_sSection, "ProjectActive", "") = "1" Then
 700:
-                            newListScanRoutineData.sProjectName = dy_sSection.ToString()
+                            newListScanRoutineData.sProjectName = dy_sSection
 710:
                             ' "1" becomes 1 and then True. A non-numeric value throws.
                             newListScanRoutineData.bProjectActive = Convert.ToBoolean(Convert.ToInt32(clsFU.INIRead(gl_sIniFile, dy_sSection, "ProjectActive", "")))
@@ -265,7 +265,7 @@ Module mod_scanroutine
 810:
                             gl_ListScanRoutineData.Add(newListScanRoutineData)
 820:
-                            dy_sLastRunHourListItem &= " >" & dy_sSection.ToString() & "<" & vbNewLine
+                            dy_sLastRunHourListItem &= " >" & dy_sSection & "<" & vbNewLine
 830:
                             dy_sLog.Append("------------------------------------------------------------").AppendLine()
 840:
