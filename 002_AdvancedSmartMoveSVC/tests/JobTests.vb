@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports Xunit
 
 ''' <summary>
-''' Issue 6: the service's jobs behind the licence gate, begun by the routines the service calls
+''' The service's jobs behind the licence gate, begun by the routines the service calls
 ''' after it.
 ''' </summary>
 Public Class JobTests

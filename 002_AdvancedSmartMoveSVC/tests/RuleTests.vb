@@ -2,7 +2,7 @@ Imports System.IO
 Imports Xunit
 
 ''' <summary>
-''' The rules the jobs of issue 6 rest on: load results, schedule matching, scan filters, duplicate
+''' The rules the service's jobs rest on: load results, schedule matching, scan filters, duplicate
 ''' queueing and the retry limit.
 ''' </summary>
 Public Class RuleTests

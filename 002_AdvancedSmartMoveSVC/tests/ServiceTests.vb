@@ -4,7 +4,7 @@ Imports System.Threading
 Imports Xunit
 
 ''' <summary>
-''' Issue 5: the service starts with its licence gate in force, and a stop ends all its threads.
+''' The service starts with its licence gate in force, and a stop ends all its threads.
 ''' </summary>
 Public Class ServiceTests
 
