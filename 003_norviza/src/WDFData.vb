@@ -79,7 +79,7 @@ End Structure
 ''' Default values for WDFAccessParam64: version 1, ppRate &amp;H20000 = 131072, and waveType,
 ''' dataType and compMode 0.
 ''' </summary>
-Friend Enum AnonymousEnum2
+Friend Enum WDFAccessParamDefault
     ' //////////////////////////////////////////////////////////////////////////
     ' /* Constants for WdfAccessParam */
     ' //////////////////////////////////////////////////////////////////////////

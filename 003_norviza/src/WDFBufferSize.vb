@@ -8,7 +8,7 @@ Imports System.Text                'BOM
 ''' Buffer sizes, each a maximum length plus one: 17 for trace, bit and unit names, 33 for date
 ''' and time strings.
 ''' </summary>
-Friend Enum AnonymousEnum
+Friend Enum WDFBufferSize
     '''<summary>Max trace name + 1</summary>
     MAX_WDF_TRACE_NAME = 16 + 1
     ''' <summary>Max bit name + 1</summary>
