@@ -33,12 +33,12 @@ Module mod_dl850
 130:        Dim t_x As UShort
 140:        Dim t_TraceCnt As UShort
 150:        '' Öffnen des File-Handle
-160:        DL850APIPublic.WdfOpenFileEx(t_fileHandle, sFileName, 0)
+160:        DL850APIPublic.WdfOpenFileEx(t_fileHandle, sFileName, WDFOpenModeKind.wdfOpenModeNormal)
 
 170:        t_TraceCnt = 99
 180:        DL850APIPublic.WdfGetTraceNumber(t_fileHandle, t_TraceCnt)
 
-190:        Dim t_sTraceName As New System.Text.StringBuilder(17) ' MAX_DATA_NAME ist 16, mit Nullzeichen am Schluss ==> +1
+190:        Dim t_sTraceName As New System.Text.StringBuilder(WDFBufferSize.MAX_WDF_TRACE_NAME) ' MAX_DATA_NAME ist 16, mit Nullzeichen am Schluss ==> +1
 200:        Dim t_iBlockCnt As UShort
 210:        Dim t_iDataType As Integer
 220:        Dim t_sVDataType As String = ""
@@ -46,11 +46,11 @@ Module mod_dl850
 240:        Dim t_dTraceVOffset As Double, t_dTraceHOffset As Double
 250:        Dim t_dTraceVResolution As Double, t_dTraceHResolution As Double
 260:        Dim t_dTraceVIllegalData As Double
-270:        Dim t_sBitName As New System.Text.StringBuilder(17)
-280:        Dim t_sTraceVUnit As New System.Text.StringBuilder(17)
-290:        Dim t_sTraceHUnit As New System.Text.StringBuilder(17)
-300:        Dim t_sTraceDate As New System.Text.StringBuilder(33)
-310:        Dim t_sTraceTime As New System.Text.StringBuilder(33)
+270:        Dim t_sBitName As New System.Text.StringBuilder(WDFBufferSize.MAX_WDF_BIT_NAME)
+280:        Dim t_sTraceVUnit As New System.Text.StringBuilder(WDFBufferSize.MAX_WDF_V_UNIT)
+290:        Dim t_sTraceHUnit As New System.Text.StringBuilder(WDFBufferSize.MAX_WDF_H_UNIT)
+300:        Dim t_sTraceDate As New System.Text.StringBuilder(WDFBufferSize.MAX_WDF_DATE)
+310:        Dim t_sTraceTime As New System.Text.StringBuilder(WDFBufferSize.MAX_WDF_TIME)
 320:        Dim fct_file_info(,) As String
 
 330:        For t_y = 0 To t_TraceCnt - 1
@@ -346,10 +346,10 @@ Module mod_dl850
 70:         Dim wdf_ch As UInt16 = 0 ', Channel/Trace
 80:         Dim wdf_bl As UInt16 = 0 ', Block
 
-90:         Dim wdf_sDate As New System.Text.StringBuilder(33)
-100:        Dim wdf_sTime As New System.Text.StringBuilder(33)
+90:         Dim wdf_sDate As New System.Text.StringBuilder(WDFBufferSize.MAX_WDF_DATE)
+100:        Dim wdf_sTime As New System.Text.StringBuilder(WDFBufferSize.MAX_WDF_TIME)
 
-110:        DL850APIPublic.WdfOpenFileEx(wdf_hd, sFileName, 0)
+110:        DL850APIPublic.WdfOpenFileEx(wdf_hd, sFileName, WDFOpenModeKind.wdfOpenModeNormal)
 
 120:        DL850APIPublic.WdfGetDate(wdf_hd, wdf_ch, wdf_bl, wdf_sDate)
 130:        Dim wdf_dtDate As DateTime = wdf_sDate.ToString
