@@ -34,49 +34,44 @@ Public Class cls_data
         Call sub_init()
     End Sub
     ''' <summary>
-    ''' The type parameter is named cls_ListMeasurementValues, so inside this function that name
-    ''' means the generic type constrained to ICloneable, not the class of the same name. Any
-    ''' ICloneable element type is accepted. Each element's Clone result goes into a new list in the
+    ''' Any ICloneable element type is accepted. Each element's Clone result goes into a new list in the
     ''' same order, and how deep the copy goes depends on that Clone. A Nothing list or Nothing
     ''' element throws.
     ''' </summary>
-    Public Shared Function CloneMeasurementValues(Of cls_ListMeasurementValues As ICloneable)(ByVal lst As IEnumerable(Of cls_ListMeasurementValues)) As IEnumerable(Of cls_ListMeasurementValues)
-        Dim cloneSequence As New List(Of cls_ListMeasurementValues)
-        For Each i As cls_ListMeasurementValues In lst
-            cloneSequence.Add(CType(i.Clone, cls_ListMeasurementValues))
+    Public Shared Function CloneMeasurementValues(Of T As ICloneable)(ByVal lst As IEnumerable(Of T)) As IEnumerable(Of T)
+        Dim cloneSequence As New List(Of T)
+        For Each i As T In lst
+            cloneSequence.Add(CType(i.Clone, T))
         Next
         Return cloneSequence
     End Function
     ''' <summary>
-    ''' Same pattern as CloneMeasurementValues; here the type parameter name hides the class
-    ''' cls_ListAlarmValues.
+    ''' Same pattern as CloneMeasurementValues, meant for lists of cls_ListAlarmValues.
     ''' </summary>
-    Public Shared Function CloneAlarmValues(Of cls_ListAlarmValues As ICloneable)(ByVal lst As IEnumerable(Of cls_ListAlarmValues)) As IEnumerable(Of cls_ListAlarmValues)
-        Dim cloneSequence As New List(Of cls_ListAlarmValues)
-        For Each i As cls_ListAlarmValues In lst
-            cloneSequence.Add(CType(i.Clone, cls_ListAlarmValues))
+    Public Shared Function CloneAlarmValues(Of T As ICloneable)(ByVal lst As IEnumerable(Of T)) As IEnumerable(Of T)
+        Dim cloneSequence As New List(Of T)
+        For Each i As T In lst
+            cloneSequence.Add(CType(i.Clone, T))
         Next
         Return cloneSequence
     End Function
     ''' <summary>
-    ''' Same pattern as CloneMeasurementValues; here the type parameter name hides the class
-    ''' cls_ListBatchData.
+    ''' Same pattern as CloneMeasurementValues, meant for lists of cls_ListBatchData.
     ''' </summary>
-    Public Shared Function CloneBatchData(Of cls_ListBatchData As ICloneable)(ByVal lst As IEnumerable(Of cls_ListBatchData)) As IEnumerable(Of cls_ListBatchData)
-        Dim cloneSequence As New List(Of cls_ListBatchData)
-        For Each i As cls_ListBatchData In lst
-            cloneSequence.Add(CType(i.Clone, cls_ListBatchData))
+    Public Shared Function CloneBatchData(Of T As ICloneable)(ByVal lst As IEnumerable(Of T)) As IEnumerable(Of T)
+        Dim cloneSequence As New List(Of T)
+        For Each i As T In lst
+            cloneSequence.Add(CType(i.Clone, T))
         Next
         Return cloneSequence
     End Function
     ''' <summary>
-    ''' Same pattern as CloneMeasurementValues; here the type parameter name hides the class
-    ''' cls_ListGroups.
+    ''' Same pattern as CloneMeasurementValues, meant for lists of cls_ListGroups.
     ''' </summary>
-    Public Shared Function CloneGroups(Of cls_ListGroups As ICloneable)(ByVal lst As IEnumerable(Of cls_ListGroups)) As IEnumerable(Of cls_ListGroups)
-        Dim cloneSequence As New List(Of cls_ListGroups)
-        For Each i As cls_ListGroups In lst
-            cloneSequence.Add(CType(i.Clone, cls_ListGroups))
+    Public Shared Function CloneGroups(Of T As ICloneable)(ByVal lst As IEnumerable(Of T)) As IEnumerable(Of T)
+        Dim cloneSequence As New List(Of T)
+        For Each i As T In lst
+            cloneSequence.Add(CType(i.Clone, T))
         Next
         Return cloneSequence
     End Function
