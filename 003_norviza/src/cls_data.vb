@@ -439,11 +439,11 @@ Public Class cls_data
                 End If
 360:            'Jetzt filtern
 370:            my_ListMeasurementValueFile = gl_ListMeasurementValueFile_GetMeasDataExSpeicher.FindAll(Function(Item) Item.ChannelIndex = filter)
-380:            Dim YValues As Double() = (From Item In my_ListMeasurementValueFile Select Item.ValueMin).ToArray
-390:            ReturnArrayYValue = YValues
+380:            ReturnArrayYValue = (From Item In my_ListMeasurementValueFile Select Item.ValueMin).ToArray
+390:
 400:
-410:            Dim XsTimeValues As String() = (From Item In my_ListMeasurementValueFile Select Item.sDateTime).ToArray
-420:            ReturnArrayXsTimeValue = XsTimeValues
+410:            ReturnArrayXsTimeValue = (From Item In my_ListMeasurementValueFile Select Item.sDateTime).ToArray
+420:
 430:            sChannelIndexName = my_ListMeasurementValueFile(0).sChannelName
 440:            iMeasurementCount = my_ListMeasurementValueFile.Count
 450:
@@ -533,11 +533,11 @@ Public Class cls_data
                 End If
 360:            'Jetzt filtern
 370:            my_ListMeasurementValueFile = gl_ListMeasurementValueFile_GetMeasDataExSpeicher.FindAll(Function(Item) Item.ChannelIndex = filter)
-380:            Dim YValues As Double() = (From Item In my_ListMeasurementValueFile Select Item.ValueMin).ToArray
-390:            ReturnArrayYValue = YValues
+380:            ReturnArrayYValue = (From Item In my_ListMeasurementValueFile Select Item.ValueMin).ToArray
+390:
 400:
-410:            Dim XdtTimeValues As DateTime() = (From Item In my_ListMeasurementValueFile Select Item.dtDateTime).ToArray
-420:            ReturnArrayXdtTimeValue = XdtTimeValues
+410:            ReturnArrayXdtTimeValue = (From Item In my_ListMeasurementValueFile Select Item.dtDateTime).ToArray
+420:
 430:            sChannelIndexName = my_ListMeasurementValueFile(0).sChannelName
 440:            iMeasurementCount = my_ListMeasurementValueFile.Count
 450:
