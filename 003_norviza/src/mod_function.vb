@@ -135,7 +135,7 @@ Module mod_function
 30:         Dim clsFileUtilities As New cls_FileUtilities
 
 
-40:         gl_sPathApplication = CStr(clsFU.AddBackSlash(clsThisApp.AppPath))    ' has to end by "\"
+40:         gl_sPathApplication = clsFU.AddBackSlash(clsThisApp.AppPath)    ' has to end by "\"
 
 50:         gl_sAppExeName = clsFileUtilities.FileOnly(clsThisApp.ExeName, True)    'its name
 60:         gl_sExeName = clsThisApp.ExeName                                        'its name + path
@@ -146,7 +146,7 @@ Module mod_function
 100:        gl_bAdmin = clsFileUtilities.isAdministrator
 
 110:        gl_sPathAllUserApplication = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)      'LogEvents: ..\C:\ProgramData
-120:        gl_sPathAllUserApplication = gl_sPathAllUserApplication.ToString & "\" & gl_sPrgName & "\"                 'Userverzeichnis Programmdaten anlegen
+120:        gl_sPathAllUserApplication = gl_sPathAllUserApplication & "\" & gl_sPrgName & "\"                 'Userverzeichnis Programmdaten anlegen
 
 
         Catch xExc As Exception
