@@ -242,8 +242,7 @@ ByVal nShowCmd As Integer) As Integer
     End Function
 
     Public Function GetSpecialFolder(ByVal mFolder As Environment.SpecialFolder) As String
-        Dim folder As String = Environment.GetFolderPath(mFolder)
-        Return folder
+        Return Environment.GetFolderPath(mFolder)
     End Function
 
     Public Function GetWindowsFolder(Optional ByVal LongPath As Boolean = False) As String
@@ -500,13 +499,11 @@ ByVal nShowCmd As Integer) As Integer
     End Function
 
     Public Function ImageFromResource(ByVal ResFileName As String) As Image
-        Dim result As Image
         Dim asm As Assembly = Assembly.GetExecutingAssembly()
         ResFileName = asm.GetName().Name & "." & ResFileName
         Dim resStream As Stream = asm.GetManifestResourceStream(ResFileName)
         ' The image reads from its stream as long as it lives, so the stream stays open.
-        result = System.Drawing.Image.FromStream(resStream)
-        Return result
+        Return System.Drawing.Image.FromStream(resStream)
     End Function
 
     Public Function IconFromResource(ByVal ResFileName As String) As Icon
@@ -584,9 +581,7 @@ ByVal nShowCmd As Integer) As Integer
         If mImg IsNot Nothing Then
             Dim ms As New MemoryStream()
             mImg.Save(ms, ImageFormat.Jpeg)
-            Dim bytes(CInt(ms.Length - 1)) As Byte
-            bytes = ms.ToArray()
-            result = bytes
+            result = ms.ToArray()
         End If
         Return result
     End Function
@@ -801,23 +796,19 @@ ByVal nShowCmd As Integer) As Integer
     End Function
 
     Private Function IsMatch(ByVal Source As String, ByVal FindStr As String) As Boolean
-        Dim result As Boolean = StrComp(Source, FindStr, CompareMethod.Text) = 0
-        Return result
+        Return StrComp(Source, FindStr, CompareMethod.Text) = 0
     End Function
 
     Private Function IsSelection(ByVal TempLine As String) As Boolean
-        Dim result As Boolean = TempLine.StartsWith("[") And TempLine.EndsWith("]")
-        Return result
+        Return TempLine.StartsWith("[") And TempLine.EndsWith("]")
     End Function
 
     Private Function RemoveBrackets(ByVal TempLine As String) As String
-        Dim result As String = TempLine.Substring(1, TempLine.Length - 2)
-        Return result
+        Return TempLine.Substring(1, TempLine.Length - 2)
     End Function
 
     Public Function ListviewFind(ByVal LV As ListView, ByVal FindWhat As String, Optional ByVal WholeItemText As Boolean = False) As Integer
         Dim info As LVFINDINFO
-        Dim index As Integer = -1
         If WholeItemText Then
             info.flags = LVFI_STRING
         Else
@@ -828,8 +819,7 @@ ByVal nShowCmd As Integer) As Integer
         info.pt.X = 0
         info.pt.Y = 0
         info.vkDirection = 0
-        index = SendMessage(LV.Handle, LVM_FINDITEM, -1, info)
-        Return index
+        Return SendMessage(LV.Handle, LVM_FINDITEM, -1, info)
     End Function
 
     Public Sub NoListviewHScrollbar(ByVal mLV As ListView)
@@ -900,8 +890,7 @@ ByVal nShowCmd As Integer) As Integer
 
     Public Function RandomNumber(ByVal Max As Double, ByVal min As Double) As Object
         Randomize()
-        Dim result As Object = CInt(Int((Max - min + 1) * Rnd() + min))
-        Return result
+        Return CInt(Int((Max - min + 1) * Rnd() + min))
     End Function
 
     Public Function PlainBoboIt(ByVal ToBobo As String) As String
