@@ -15,9 +15,7 @@ Public Module modString
     <Runtime.CompilerServices.Extension()> _
     Public Function Left(ByVal Text As String, ByVal Length As Integer) As String
 
-        Dim ret As String = ""
-        ret = Text.Substring(0, Length)
-        Return ret
+        Return Text.Substring(0, Length)
     End Function
 
     ''' <summary>
@@ -26,9 +24,7 @@ Public Module modString
     <Runtime.CompilerServices.Extension()> _
     Public Function Right(ByVal Text As String, ByVal Length As Integer) As String
 
-        Dim ret As String = ""
-        ret = Text.Substring(Text.Length - Length)
-        Return ret
+        Return Text.Substring(Text.Length - Length)
     End Function
 
     ''' <summary>
@@ -233,8 +229,7 @@ Public Module modString
     ''' </summary>
     <Runtime.CompilerServices.Extension()> _
     Public Function IsInteger(ByVal s As String) As Boolean
-        Dim myVar As Regex = New Regex("^-[0-9]+$|^[0-9]+$")
-        Return myVar.Match(s).Success
+        Return New Regex("^-[0-9]+$|^[0-9]+$").Match(s).Success
 
     End Function
 
@@ -366,7 +361,6 @@ Public Module modString
             objstring.Append(Mid(v_strKey, v_strKey.Length - intCount + 1, 1))
         Next
 
-        objstring.ToString()
         Return objstring.ToString()
     End Function
 
