@@ -768,17 +768,17 @@ ByVal nShowCmd As Integer) As Integer
                 If Section.Length > 0 Then
                     If Not IsSelection(line) Then
                         Dim parts() As String = line.Split("="c)
-                        entry = parts(0) & "€"
+                        entry = parts(0) & SplitChar
                         If parts.Length > 1 Then
                             entry &= parts(1)
                             For x As Integer = 2 To parts.Length - 1
-                                entry = entry & "=" & parts(x)
+                                entry = entry & AssignChar & parts(x)
                             Next
                         End If
                         IniData.Add(entry)
                     End If
                 Else
-                    IniData.Add(currentSection.ToUpper() & "€" & line)
+                    IniData.Add(currentSection.ToUpper() & SplitChar & line)
                 End If
             End If
         Loop
@@ -787,7 +787,7 @@ ByVal nShowCmd As Integer) As Integer
     End Function
 
     Private Function GetSelection(ByVal TmpLine As String) As String
-        Dim pos As Integer = TmpLine.IndexOf("€")
+        Dim pos As Integer = TmpLine.IndexOf(SplitChar)
         If pos = 0 Then
             Return ""
         Else
@@ -800,7 +800,7 @@ ByVal nShowCmd As Integer) As Integer
     End Function
 
     Private Function IsSelection(ByVal TempLine As String) As Boolean
-        Return TempLine.StartsWith("[") And TempLine.EndsWith("]")
+        Return TempLine.StartsWith(SelectionStart) And TempLine.EndsWith(SelectionEnd)
     End Function
 
     Private Function RemoveBrackets(ByVal TempLine As String) As String
