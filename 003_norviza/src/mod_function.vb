@@ -212,10 +212,10 @@ Module mod_function
         sCommaValue = String.Format("{0:F" & iNachKommastellen.ToString() & "}", dCommaValue)
         If iVorkommazahlen > 0 Then
             Dim sDeciSignal As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
-            Dim Separator As String() = sCommaValue.Split(sDeciSignal)
-            ' Always joined with ","; with no decimal places there is no Separator(1) and no ",".
+            Dim arParts As String() = sCommaValue.Split(sDeciSignal)
+            ' Always joined with ","; with no decimal places there is no arParts(1) and no ",".
             ' "-0" converts to 0, so its sign is put back by hand.
-            sCommaValue = If(Separator(0) = "-0", "-", "") & String.Format("{0:D" & iVorkommazahlen.ToString() & "}", Convert.ToInt32(Separator(0))) & If(Separator.Length > 1, "," & Separator(1), "")
+            sCommaValue = If(arParts(0) = "-0", "-", "") & String.Format("{0:D" & iVorkommazahlen.ToString() & "}", Convert.ToInt32(arParts(0))) & If(arParts.Length > 1, "," & arParts(1), "")
         End If
         Return sCommaValue
     End Function
@@ -224,9 +224,9 @@ Module mod_function
     ''' 12345 with 2 gives 123.45 as a binary Double, which may not be exact; a negative count
     ''' multiplies (5 with -2 gives 500).
     ''' </summary>
-    Friend Function AddDecimal(ByVal iValue As Double, ByVal iNachKommastellen As Integer) As Double
+    Friend Function AddDecimal(ByVal dValue As Double, ByVal iNachKommastellen As Integer) As Double
         Dim dCommaValue As Double
-        dCommaValue = iValue / Math.Pow(10, iNachKommastellen)
+        dCommaValue = dValue / Math.Pow(10, iNachKommastellen)
         Return dCommaValue
     End Function
 #End Region
