@@ -279,11 +279,11 @@ Module mod_dl850
                                                 {"lMeasChannelCount", t_TraceCnt.ToString}, _
                                                 {"lMathChannelCount", gl_lMathChannelCount.ToString}, _
                                                 {"lExtChannelCount", gl_lExtChannelCount.ToString}, _
-                                                {"lValidDataCount", CStr(Nothing)}, _
-                                                {CStr(Nothing), CStr(Nothing)}, _
-                                                {CStr(Nothing), CStr(Nothing)}, _
-                                                {CStr(Nothing), CStr(Nothing)}, _
-                                                {CStr(Nothing), CStr(Nothing)}}
+                                                {"lValidDataCount", Nothing}, _
+                                                {Nothing, Nothing}, _
+                                                {Nothing, Nothing}, _
+                                                {Nothing, Nothing}, _
+                                                {Nothing, Nothing}}
 
             ' Row 6 takes the size of trace 0 block 0, the same value stored in
             ' gl_iMeasurementcount. If no block was read at all, index 0 throws, the Catch logs
