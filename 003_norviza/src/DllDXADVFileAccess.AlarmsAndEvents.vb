@@ -104,7 +104,7 @@ Partial Module DllDXADVFileAccess
                 ' carries the name of its own channel.
                 DllDXADVGetChannelInfo(Handle, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
 220:
-                ListAlarmValue.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                ListAlarmValue.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(chname.Value, sTextChars, True)
 230:
                 ' The channel number is Val of the digit characters left by the filter. For
                 ' example, if "012" is left, the number is 12. If no digits are left, Val returns
@@ -321,9 +321,9 @@ Partial Module DllDXADVFileAccess
             ' The message number is reported as msgNo plus one. For example, 0 becomes 1.
             lEventMessageNo = msgNo + 1
 140:
-            sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(msgStr.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+            sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(msgStr.Value, sTextChars, True))
 150:
-            sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+            sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, sTextChars, True))
 160:
             lEventUserInfo = action
 
@@ -447,9 +447,9 @@ Partial Module DllDXADVFileAccess
 220:
                 EventListObject.lEventMessageNo = msgNo + 1
 230:
-                EventListObject.sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(msgStr.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+                EventListObject.sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(msgStr.Value, sTextChars, True))
 240:
-                EventListObject.sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+                EventListObject.sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, sTextChars, True))
 250:
                 EventListObject.lEventUserInfo = action
 

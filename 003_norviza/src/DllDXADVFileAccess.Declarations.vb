@@ -165,11 +165,11 @@ Partial Module DllDXADVFileAccess
 				lRow = 260
 
 				' Trim removes the space padding of the fixed-length buffer.
-				clsListSign.sSignComment = Trim(DllDXFileAccess.fkt_StrFilter(signComment.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+				clsListSign.sSignComment = Trim(DllDXFileAccess.fkt_StrFilter(signComment.Value, sTextChars, True))
 
 				lRow = 270
 
-				clsListSign.sSignUser = Trim(DllDXFileAccess.fkt_StrFilter(signUserName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+				clsListSign.sSignUser = Trim(DllDXFileAccess.fkt_StrFilter(signUserName.Value, sTextChars, True))
 
 				lRow = 280
 

@@ -199,7 +199,7 @@ Partial Module DllDXADVFileAccess
 550:
                     DllDXADVGetChannelInfo(lHandleFile, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
 560:
-                    strCH_ID = DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    strCH_ID = DllDXFileAccess.fkt_StrFilter(chname.Value, sTextChars, True)
 570:
                     ' The selection lists are matched against this number as a string, so list
                     ' entries must be plain numbers without leading zeros: "012" does not match
@@ -330,7 +330,7 @@ Partial Module DllDXADVFileAccess
 1110:
                     DllDXADVGetChannelInfo(lHandleFile, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
 1120:
-                    strCH_ID = DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    strCH_ID = DllDXFileAccess.fkt_StrFilter(chname.Value, sTextChars, True)
 1130:
                     intCH_ID = Val(DllDXFileAccess.fkt_StrFilter(strCH_ID, "0123456789", True))
 1140:
@@ -455,7 +455,7 @@ Partial Module DllDXADVFileAccess
 1690:
                     DllDXADVGetChannelInfo(lHandleFile, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
 1700:
-                    strCH_ID = DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    strCH_ID = DllDXFileAccess.fkt_StrFilter(chname.Value, sTextChars, True)
 1710:
                     intCH_ID = Val(DllDXFileAccess.fkt_StrFilter(strCH_ID, "0123456789", True))
 1720:

@@ -545,7 +545,7 @@ Partial Module DllDXADVFileAccess
                                      , stopUser.Value _
                                      , batchValidFlag)
 
-140:        sBatchStartUser = fkt_StrFilter(startUser.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+140:        sBatchStartUser = fkt_StrFilter(startUser.Value, sTextChars, True)
 
 150:        Select Case startAction
                 ' Action codes 1 to 5 map to fixed labels; any other code keeps its number, so 7
@@ -570,7 +570,7 @@ Partial Module DllDXADVFileAccess
 210:
             End Select
 
-220:        sBatchStopUser = fkt_StrFilter(stopUser.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+220:        sBatchStopUser = fkt_StrFilter(stopUser.Value, sTextChars, True)
 
 230:        Select Case stopAction
                 ' Same mapping as the start action, so both ends of a batch show alike and unknown
@@ -605,7 +605,7 @@ Partial Module DllDXADVFileAccess
                                           , lLotNo _
                                           , StringLaenge)
 
-330:            sBatchName = fkt_StrFilter(batchName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+330:            sBatchName = fkt_StrFilter(batchName.Value, sTextChars, True)
 340:            lBatchNo = lLotNo
 
                 'Batch comments
@@ -632,10 +632,10 @@ Partial Module DllDXADVFileAccess
 460:                ldata.sBatchName = sBatchName
 
 470:                ldata.lBatchCommentNo = lcommentNumber + 1
-480:                ldata.sbatchCoomentUser = fkt_StrFilter(userName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+480:                ldata.sbatchCoomentUser = fkt_StrFilter(userName.Value, sTextChars, True)
 490:                ldata.lBatchCommentTimeInSec = CmtTime
 500:                ldata.lBatchCommentTimeInMSec = Cmtmsec
-510:                ldata.sBatchComment = fkt_StrFilter(comment.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+510:                ldata.sBatchComment = fkt_StrFilter(comment.Value, sTextChars, True)
 
 520:                ldata.lBatchTextNo = 0
 530:                ldata.sbatchText = ""
@@ -647,18 +647,18 @@ Partial Module DllDXADVFileAccess
                         ' Comment index 0 to 2 fills outputs 1 to 3. The time string comes from
                         ' lCMMTTime.ToString, so its format follows the current culture.
                         Case 0
-570:                        sBatchComment1 = fkt_StrFilter(comment.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-580:                        sBatchCMMTusername1 = fkt_StrFilter(userName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+570:                        sBatchComment1 = fkt_StrFilter(comment.Value, sTextChars, True)
+580:                        sBatchCMMTusername1 = fkt_StrFilter(userName.Value, sTextChars, True)
 590:                        sBatchCMMTTime1 = lCMMTTime.ToString
 600:
                         Case 1
-610:                        sBatchComment2 = fkt_StrFilter(comment.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-620:                        sBatchCMMTusername2 = fkt_StrFilter(userName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+610:                        sBatchComment2 = fkt_StrFilter(comment.Value, sTextChars, True)
+620:                        sBatchCMMTusername2 = fkt_StrFilter(userName.Value, sTextChars, True)
 630:                        sBatchCMMTTime2 = lCMMTTime.ToString
 640:
                         Case 2
-650:                        sBatchComment3 = fkt_StrFilter(comment.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-660:                        sBatchCMMTusername3 = fkt_StrFilter(userName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+650:                        sBatchComment3 = fkt_StrFilter(comment.Value, sTextChars, True)
+660:                        sBatchCMMTusername3 = fkt_StrFilter(userName.Value, sTextChars, True)
 670:                        sBatchCMMTTime3 = lCMMTTime.ToString
 680:
                     End Select
@@ -687,8 +687,8 @@ Partial Module DllDXADVFileAccess
 830:                ldata.lBatchCommentTimeInMSec = 0
 840:                ldata.sBatchComment = ""
 850:                ldata.lBatchTextNo = i + 1
-860:                ldata.sbatchText = fkt_StrFilter(text.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-870:                ldata.sBatchTextTitel = fkt_StrFilter(title.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+860:                ldata.sbatchText = fkt_StrFilter(text.Value, sTextChars, True)
+870:                ldata.sBatchTextTitel = fkt_StrFilter(title.Value, sTextChars, True)
 880:                llistdata.Add(ldata)
 
 890:                Select Case i
@@ -697,29 +697,29 @@ Partial Module DllDXADVFileAccess
                         ' description doubles as sBatchApplication; other titles appear only in
                         ' the list.
                         Case 0
-                            sBatchText1 = fkt_StrFilter(text.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-900:                        sBatchApplication = fkt_StrFilter(title.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText1 = fkt_StrFilter(text.Value, sTextChars, True)
+900:                        sBatchApplication = fkt_StrFilter(title.Value, sTextChars, True)
 910:
                         Case 1
-                            sBatchText2 = fkt_StrFilter(text.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText2 = fkt_StrFilter(text.Value, sTextChars, True)
 920:
                         Case 2
-                            sBatchText3 = fkt_StrFilter(text.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText3 = fkt_StrFilter(text.Value, sTextChars, True)
 930:
                         Case 3
-                            sBatchText4 = fkt_StrFilter(text.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText4 = fkt_StrFilter(text.Value, sTextChars, True)
 940:
                         Case 4
-                            sBatchText5 = fkt_StrFilter(text.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText5 = fkt_StrFilter(text.Value, sTextChars, True)
 950:
                         Case 5
-                            sBatchText6 = fkt_StrFilter(text.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText6 = fkt_StrFilter(text.Value, sTextChars, True)
 960:
                         Case 6
-                            sBatchText7 = fkt_StrFilter(text.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText7 = fkt_StrFilter(text.Value, sTextChars, True)
 970:
                         Case 7
-                            sBatchText8 = fkt_StrFilter(text.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText8 = fkt_StrFilter(text.Value, sTextChars, True)
 980:
                     End Select
 990:
@@ -792,10 +792,10 @@ Partial Module DllDXADVFileAccess
                           , logMax)
 
 110:        lChannelType = chType
-120:        sChannelName = fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+120:        sChannelName = fkt_StrFilter(chname.Value, sTextChars, True)
 130:        iChannelNo = CShort(Val(fkt_StrFilter(sChannelName, "0123456789", True)))
-140:        sChannelTag = fkt_StrFilter(tag.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-150:        sChannelUnit = fkt_StrFilter(Unit.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+140:        sChannelTag = fkt_StrFilter(tag.Value, sTextChars, True)
+150:        sChannelUnit = fkt_StrFilter(Unit.Value, sTextChars, True)
 
 160:        lChannelDecPoint = decPnt
 
@@ -895,14 +895,14 @@ Partial Module DllDXADVFileAccess
 250:            lchannelInfo.dChannelMax = max
 260:            lchannelInfo.iChannelColor = Color
 
-270:            lchannelInfo.sChannelName = fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+270:            lchannelInfo.sChannelName = fkt_StrFilter(chname.Value, sTextChars, True)
 280:            lchannelInfo.iChannelNo = CInt(Val(fkt_StrFilter(lchannelInfo.sChannelName, "0123456789", True)))
-290:            lchannelInfo.sChannelTag = fkt_StrFilter(tag.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+290:            lchannelInfo.sChannelTag = fkt_StrFilter(tag.Value, sTextChars, True)
 300:            If lchannelInfo.sChannelTag.Trim.Length = 0 Then lchannelInfo.sChannelTag = lchannelInfo.sChannelName
-310:            lchannelInfo.sChannelTagComment = fkt_StrFilter(tag.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+310:            lchannelInfo.sChannelTagComment = fkt_StrFilter(tag.Value, sTextChars, True)
 320:            If lchannelInfo.sChannelTagComment.Trim.Length = 0 Then lchannelInfo.sChannelTagComment = lchannelInfo.sChannelTag
 
-330:            lchannelInfo.sChannelUnit = fkt_StrFilter(Unit.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+330:            lchannelInfo.sChannelUnit = fkt_StrFilter(Unit.Value, sTextChars, True)
 
 340:            lchannelInfo.iChannellogMin = logMin
 350:            lchannelInfo.iChannellogMax = logMax
