@@ -48,9 +48,9 @@ Partial Module DllDXADVFileAccess
             Dim dblActValue() As Double
             Dim dblActValue0() As Double
 
-            Dim strChTAG() As String
+            Dim strChIndex() As String
             Dim strCHNAME() As String
-            Dim iChData() As Integer
+            Dim iChNo() As Integer
             Dim iChType() As Integer
 
             Dim strCHTAG_1() As String
@@ -68,16 +68,16 @@ Partial Module DllDXADVFileAccess
             Dim iyAxis() As Integer
 
             Dim sDateTime() As String
-            Dim sIsDispOnOff() As Byte
+            Dim bAlarmStatus() As Byte
 
             Dim iTimeInSec() As Integer
             Dim iTimeInMSec() As Integer
 
-            Dim iStartIdx As Integer
-            Dim iEndIdx As Integer
+            Dim iStartTime As Integer
+            Dim iStartMsec As Integer
 
-            Dim iVal As Integer
-            Dim iTmp As Integer
+            Dim iFileChIndex As Integer
+            Dim iMinMax As Integer
 
             Dim strCH_ID As String
             Dim intCH_ID As Integer
@@ -108,8 +108,7 @@ Partial Module DllDXADVFileAccess
             Dim bTimeChange As Boolean = False
 
 180:
-            Dim ADVFileNumber As Integer = lHandleFile
-            DllDXADVGetCnctInfo(ADVFileNumber, serialNo.Value, startDataNo, endDataNo, iStartIdx, startmsec,
+            DllDXADVGetCnctInfo(lHandleFile, serialNo.Value, startDataNo, endDataNo, iStartTime, startmsec,
                               endTime, endmsec, fileType, timeChangeCnt, startFactor, endFactor, GUID(0), FileNo)
 
 190:
@@ -137,7 +136,7 @@ Partial Module DllDXADVFileAccess
 250:
             iChannelNum = channelNum
 260:
-            ReDim strChTAG(0)
+            ReDim strChIndex(0)
 270:
             ReDim iDec(0)
 280:
@@ -172,7 +171,7 @@ Partial Module DllDXADVFileAccess
 420:
             ' A negative extension-channel count is treated as 0, so it cannot shorten the channel
             ' loop.
-            Dim iExpmChNum As Integer = IIf(extChNum >= 0, extChNum, 0)
+            Dim iExtChNum As Integer = IIf(extChNum >= 0, extChNum, 0)
 430:
 
 440:
@@ -192,7 +191,7 @@ Partial Module DllDXADVFileAccess
                 lstMesurementChannelInfo.Clear()
 
 530:
-                For iChannelIndex = 0 To iMathChNum + iMeasChNum + iExpmChNum - 1
+                For iChannelIndex = 0 To iMathChNum + iMeasChNum + iExtChNum - 1
 540:
                     ' GetChannelInfo
                     chIndex = iChannelIndex
@@ -209,11 +208,11 @@ Partial Module DllDXADVFileAccess
                     iChIndex = iChIndex + 1
 
 590:
-                    ReDim Preserve strChTAG(iChIndex)
+                    ReDim Preserve strChIndex(iChIndex)
 600:
                     ' The file's channel index is stored as a string here; the data reads later
                     ' get it back through Val.
-                    strChTAG(iChIndex) = chIndex
+                    strChIndex(iChIndex) = chIndex
 610:
                     ReDim Preserve iDec(iChIndex)
 620:
@@ -223,9 +222,9 @@ Partial Module DllDXADVFileAccess
 640:
                     iChType(iChIndex) = dataType
 650:
-                    ReDim Preserve iChData(iChIndex)
+                    ReDim Preserve iChNo(iChIndex)
 660:
-                    iChData(iChIndex) = intCH_ID
+                    iChNo(iChIndex) = intCH_ID
 670:
                     ReDim Preserve iLinScl(iChIndex)
 680:
@@ -324,7 +323,7 @@ Partial Module DllDXADVFileAccess
 1090:
                 ' Runs 1 to total with chIndex one lower, which visits the same file indices as
                 ' the all-channel loop.
-                For iChannelIndex = 1 To iMathChNum + iMeasChNum + iExpmChNum
+                For iChannelIndex = 1 To iMathChNum + iMeasChNum + iExtChNum
 1100:
                     chIndex = iChannelIndex - 1
 1110:
@@ -338,17 +337,17 @@ Partial Module DllDXADVFileAccess
 1150:
                         iChIndex = iChIndex + 1
 1160:
-                        ReDim Preserve strChTAG(iChIndex)
+                        ReDim Preserve strChIndex(iChIndex)
 1170:
                         ReDim Preserve iDec(iChIndex)
 1180:
                         ReDim Preserve iChType(iChIndex)
 1190:
-                        ReDim Preserve iChData(iChIndex)
+                        ReDim Preserve iChNo(iChIndex)
 1200:
-                        iChData(iChIndex) = intCH_ID
+                        iChNo(iChIndex) = intCH_ID
 1210:
-                        strChTAG(iChIndex) = chIndex
+                        strChIndex(iChIndex) = chIndex
 1220:
                         iChType(iChIndex) = dataType
 1230:
@@ -449,7 +448,7 @@ Partial Module DllDXADVFileAccess
                 Dim lstChannels = clsConvert.ConvArray2ListObject(sExcludeChannel)
 
 1670:
-                For iChannelIndex = 1 To iMathChNum + iMeasChNum + iExpmChNum
+                For iChannelIndex = 1 To iMathChNum + iMeasChNum + iExtChNum
 1680:
                     chIndex = iChannelIndex - 1
 1690:
@@ -463,17 +462,17 @@ Partial Module DllDXADVFileAccess
 1730:
                         iChIndex = iChIndex + 1
 1740:
-                        ReDim Preserve strChTAG(iChIndex)
+                        ReDim Preserve strChIndex(iChIndex)
 1750:
                         ReDim Preserve iDec(iChIndex)
 1760:
                         ReDim Preserve iChType(iChIndex)
 1770:
-                        ReDim Preserve iChData(iChIndex)
+                        ReDim Preserve iChNo(iChIndex)
 1780:
-                        iChData(iChIndex) = intCH_ID
+                        iChNo(iChIndex) = intCH_ID
 1790:
-                        strChTAG(iChIndex) = chIndex
+                        strChIndex(iChIndex) = chIndex
 1800:
                         iChType(iChIndex) = dataType
 1810:
@@ -573,7 +572,7 @@ Partial Module DllDXADVFileAccess
 2250:
 
 2260:
-            ' From here on the channel count means the selected channels, indexed like strChTAG,
+            ' From here on the channel count means the selected channels, indexed like strChIndex,
             ' not the file's total.
             iChannelNum = iChIndex + 1
 
@@ -611,31 +610,31 @@ Partial Module DllDXADVFileAccess
             ReDim sDateTime(iDataNum)
 2410:
 2420:
-            ReDim sIsDispOnOff(iDataNum)
+            ReDim bAlarmStatus(iDataNum)
 
 2430:
-            Dim tSIondx As Integer = iStartIdx
+            Dim iSampleTime As Integer = iStartTime
 2440:
-            Dim tSIondxMSec As Integer = iEndIdx
+            Dim iSampleMsec As Integer = iStartMsec
 
 2450:
             ' Time stamps are read once, from the first selected channel, and are shared by every
             ' channel in the result.
-            iVal = Val(strChTAG(0))
+            iFileChIndex = Val(strChIndex(0))
 
 2460:
-            iTmp = 0
+            iMinMax = 0
 2470:
 2480:
             For i = 0 To iDataNum - 1
 2490:
-                ' Reads a single sample at index i only to get its time; tSIondx and tSIondxMSec
-                ' receive that sample's seconds and milliseconds.
-                DllDXADVGetShortData(lHandleFile, iVal, i, iTmp, 1, iData(0), tSIondx, tSIondxMSec)
+                ' Reads a single sample at index i only to get its time; iSampleTime and
+                ' iSampleMsec receive that sample's seconds and milliseconds.
+                DllDXADVGetShortData(lHandleFile, iFileChIndex, i, iMinMax, 1, iData(0), iSampleTime, iSampleMsec)
 2500:
-                ConvertRecorderTimeInSecToDateTime((tSIondx), (tSIondxMSec), Nothing, 0, timeChangeCnt, sDate(i), sTime(i), sTimeEasy(i), sDateTime(i), sTimeMsec(i), iTimeInSec(i))
+                ConvertRecorderTimeInSecToDateTime(iSampleTime, iSampleMsec, Nothing, 0, timeChangeCnt, sDate(i), sTime(i), sTimeEasy(i), sDateTime(i), sTimeMsec(i), iTimeInSec(i))
 2510:
-                iTimeInMSec(i) = tSIondxMSec
+                iTimeInMSec(i) = iSampleMsec
 2520:
             Next
 
@@ -649,13 +648,13 @@ Partial Module DllDXADVFileAccess
             For j = 0 To iChannelNum - 1
 
 2590:
-                iVal = Val(strChTAG(j))
+                iFileChIndex = Val(strChIndex(j))
 2600:
-                iTmp = 0
+                iMinMax = 0
 2610:
                 If iChType(j) = 0 Then
 2620:
-                    DllDXADVGetShortData(lHandleFile, iVal, 0, iTmp, iDataNum, iData(0), iStartIdx, iEndIdx)
+                    DllDXADVGetShortData(lHandleFile, iFileChIndex, 0, iMinMax, iDataNum, iData(0), iStartTime, iStartMsec)
 2630:
                     ' Scaling types 4 and 5 store the log exponent times 1000. For example, raw
                     ' 2000 with 1 decimal gives 10^2 / 10 = 10.
@@ -701,7 +700,7 @@ Partial Module DllDXADVFileAccess
 2800:
                     ' Any type other than 0 is read as long data into intData, with the decimal
                     ' shift only; the log scalings apply to short data alone.
-                    DllDXADVGetLongData(lHandleFile, iVal, 0, iTmp, iDataNum, intData(0), iStartIdx, iEndIdx)
+                    DllDXADVGetLongData(lHandleFile, iFileChIndex, 0, iMinMax, iDataNum, intData(0), iStartTime, iStartMsec)
 2810:
                     For i = 0 To iDataNum - 1
 2820:
@@ -715,13 +714,13 @@ Partial Module DllDXADVFileAccess
                 ' the array stored as ValueMax. The read with 0 fills ValueMin.
                 If bTimeChange = False Then
 2860:
-                    iTmp = 1
+                    iMinMax = 1
 
 
 2870:
                     If iChType(j) = 0 Then
 2880:
-                        DllDXADVGetShortData(lHandleFile, iVal, 0, iTmp, iDataNum, iData(0), iStartIdx, iEndIdx)
+                        DllDXADVGetShortData(lHandleFile, iFileChIndex, 0, iMinMax, iDataNum, iData(0), iStartTime, iStartMsec)
 2890:
                         If iLinScl(j) = 4 Or iLinScl(j) = 5 Then
 2900:
@@ -757,7 +756,7 @@ Partial Module DllDXADVFileAccess
 3050:
                     Else
 3060:
-                        DllDXADVGetLongData(lHandleFile, iVal, 0, iTmp, iDataNum, intData(0), iStartIdx, iEndIdx)
+                        DllDXADVGetLongData(lHandleFile, iFileChIndex, 0, iMinMax, iDataNum, intData(0), iStartTime, iStartMsec)
 3070:
                         For i = 0 To iDataNum - 1
 3080:
@@ -781,7 +780,7 @@ Partial Module DllDXADVFileAccess
 3160:
                 ' Alarm states are read per channel into the same array, so each channel
                 ' overwrites the previous channel's states.
-                DllDXADVGetAlarmData(lHandleFile, iVal, 0, iDataNum, sIsDispOnOff(0))
+                DllDXADVGetAlarmData(lHandleFile, iFileChIndex, 0, iDataNum, bAlarmStatus(0))
 3170:
                 For i = 0 To iDataNum - 1
 3180:
@@ -804,20 +803,20 @@ Partial Module DllDXADVFileAccess
 3250:
                         sTimeEasy(i) = "DEMO"
 3260:
-                        sIsDispOnOff(i) = 0
+                        bAlarmStatus(i) = 0
 3270:
 
                     End If
 3280:
 
-                    oData.AlarmStatus = sIsDispOnOff(i)
+                    oData.AlarmStatus = bAlarmStatus(i)
 3290:
-                    oData.Channel = iChData(j)
+                    oData.Channel = iChNo(j)
 3300:
                     ' ChannelIndex is the channel's position in the file, while Channel is the
                     ' number taken from its name; these differ whenever names are not numbered by
                     ' position.
-                    oData.ChannelIndex = iVal
+                    oData.ChannelIndex = iFileChIndex
 3310:
                     oData.ValueMin = dblActValue(i)
 3320:
