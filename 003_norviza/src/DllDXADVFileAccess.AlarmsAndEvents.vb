@@ -284,12 +284,12 @@ Partial Module DllDXADVFileAccess
 
         Dim Handle As Integer
 
-        Dim sSeconds As String
-        Dim sMilliseconds As String
+        Dim sEventTimeWithMsec As String
+        Dim sEventDateTime As String
         Dim dtDatetime As Date
 
-        Dim sEventActTimeMS As String
-        Dim sEventActDateMS As String
+        Dim sEventActDateTime As String
+        Dim sEventActTimeEasy As String
 
         Try
 50:
@@ -354,13 +354,13 @@ Partial Module DllDXADVFileAccess
 
 250:
 260:
-            ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtDatetime, 0, timeChangeCnt, sEventDate, sSeconds, sEventTime, _
-                                                              sMilliseconds, "", 0)
+            ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtDatetime, 0, timeChangeCnt, sEventDate, sEventTimeWithMsec, sEventTime, _
+                                                              sEventDateTime, "", 0)
 
 270:
 280:
-            ConvertRecorderTimeInSecToDateTime(actTime, actmsec, dtDatetime, 0, timeChangeCnt, sEventActDate, sEventActTime, sEventActDateMS, _
-                                                              sEventActTimeMS, "", 0)
+            ConvertRecorderTimeInSecToDateTime(actTime, actmsec, dtDatetime, 0, timeChangeCnt, sEventActDate, sEventActTime, sEventActTimeEasy, _
+                                                              sEventActDateTime, "", 0)
 
 290:
 
