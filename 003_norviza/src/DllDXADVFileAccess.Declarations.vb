@@ -180,7 +180,7 @@ Partial Module DllDXADVFileAccess
 				ConvertRecorderTimeInSecToDateTime(signTime, signmsec, Nothing, 0, timeChangeCnt, clsListSign.sSignDate, clsListSign.sSignTimeWithMsec, clsListSign.sSignTime)
 
 				lRow = 300
-				clsListSign.lTimeInSec = CLng(signTime)
+				clsListSign.lTimeInSec = signTime
 
 
 				lRow = 310
@@ -294,11 +294,11 @@ Partial Module DllDXADVFileAccess
 
 			lRowNumber = 190
 
-			sDate = Convert.ToDateTime(dDateTime).ToShortDateString
+			sDate = dDateTime.ToShortDateString
 
 			lRowNumber = 200
 
-			sTimeHHMMSS = Convert.ToDateTime(dDateTime).ToLongTimeString
+			sTimeHHMMSS = dDateTime.ToLongTimeString
 
 			lRowNumber = 210
 			Dim sTimeFormat As String = DateTimeFormatInfo.CurrentInfo.LongTimePattern

@@ -85,32 +85,32 @@ Partial Module DllDXADVFileAccess
 210:
             ' Channels are addressed from 1, and the last slot of sChIndex is not a channel:
             ' UBound 5 gives channels 1 to 4.
-            loc_CH_MAX = CInt(UBound(sChIndex) - 1)
+            loc_CH_MAX = UBound(sChIndex) - 1
 220:
             loc_vDataNum = iValidNum
 230:
 240:
             ' Each buffer holds exactly iValidNum entries, indices 0 to iValidNum-1, and its
             ' element 0 is handed to the native call as the start of the buffer.
-            ReDim loc_vDataLinScl(0 To CInt(1 + iValidNum - 1))
+            ReDim loc_vDataLinScl(0 To iValidNum)
 250:
 260:
-            ReDim loc_vDataLinSclFlag(0 To CInt(1 + iValidNum - 1))
+            ReDim loc_vDataLinSclFlag(0 To iValidNum)
 270:
 280:
-            ReDim loc_sData(0 To CInt(1 + iValidNum - 1))
+            ReDim loc_sData(0 To iValidNum)
 290:
-            ReDim intData(0 To CInt(1 + iValidNum - 1))
+            ReDim intData(0 To iValidNum)
 300:
 310:
-            ReDim loc_vData(0 To CInt(1 + iValidNum - 1))
+            ReDim loc_vData(0 To iValidNum)
 320:
 330:
-            ReDim loc_vDataTmp(0 To CInt(1 + iValidNum - 1))
+            ReDim loc_vDataTmp(0 To iValidNum)
 340:
 350:
 360:
-            ReDim loc_bDataAlarmStatus(0 To CInt(1 + iValidNum - 1))
+            ReDim loc_bDataAlarmStatus(0 To iValidNum)
 370:
             loc_hnd = CInt(lhandle)
 380:
@@ -131,7 +131,7 @@ Partial Module DllDXADVFileAccess
             For loc_CH_IDX = 1 To loc_CH_MAX Step +1
 420:
                 ' The native offset is zero-based while loc_CH_IDX starts at 1.
-                loc_vReadOffset = CInt(loc_CH_IDX - 1)
+                loc_vReadOffset = loc_CH_IDX - 1
 430:
                 'Get Min Value
                 loc_vminmax = 0
@@ -293,11 +293,11 @@ Partial Module DllDXADVFileAccess
 
                 For loc_CH_IDX = 1 To loc_CH_MAX
 1050:
-                    dDatamin(lCount + 1, loc_CH_IDX) = AddDecimal(dDatamin(lCount + 1, loc_CH_IDX), CInt(iDecPoint(loc_CH_IDX)))
+                    dDatamin(lCount + 1, loc_CH_IDX) = AddDecimal(dDatamin(lCount + 1, loc_CH_IDX), iDecPoint(loc_CH_IDX))
 1060:
                     If Not bEventFile Then
 1070:
-                        dDatamax(lCount + 1, loc_CH_IDX) = AddDecimal(dDatamax(lCount + 1, loc_CH_IDX), CInt(iDecPoint(loc_CH_IDX)))
+                        dDatamax(lCount + 1, loc_CH_IDX) = AddDecimal(dDatamax(lCount + 1, loc_CH_IDX), iDecPoint(loc_CH_IDX))
 1080:
                     End If
 

@@ -678,7 +678,7 @@ Partial Module DllDXADVFileAccess
 2700:
                             Dim logf2 = iMax(j) / (10 ^ iDec(j))
 2710:
-                            Dim logf3 = CDbl((iData(i) / (10 ^ iDec(j)) - logf1) / (logf2 - logf1))
+                            Dim logf3 = (iData(i) / (10 ^ iDec(j)) - logf1) / (logf2 - logf1)
 2720:
                             dblActValue(i) = (10 ^ (logf3 * (iLogMax(j) - iLogMin(j)))) * ((10 ^ iLogMin(j)))
 2730:
@@ -690,7 +690,7 @@ Partial Module DllDXADVFileAccess
                         ' decimals gives 12.34.
                         For i = 0 To iDataNum - 1
 2760:
-                            dblActValue(i) = CDbl(iData(i)) / (10 ^ iDec(j))
+                            dblActValue(i) = iData(i) / (10 ^ iDec(j))
 2770:
                         Next i
 2780:
@@ -704,7 +704,7 @@ Partial Module DllDXADVFileAccess
 2810:
                     For i = 0 To iDataNum - 1
 2820:
-                        dblActValue(i) = CDbl(intData(i)) / (10 ^ iDec(j))
+                        dblActValue(i) = intData(i) / (10 ^ iDec(j))
 2830:
                     Next i
 2840:
@@ -738,7 +738,7 @@ Partial Module DllDXADVFileAccess
 2960:
                                 Dim logf2 = iMax(j) / (10 ^ iDec(j))
 2970:
-                                Dim logf3 = CDbl((iData(i) / (10 ^ iDec(j)) - logf1) / (logf2 - logf1))
+                                Dim logf3 = (iData(i) / (10 ^ iDec(j)) - logf1) / (logf2 - logf1)
 2980:
                                 dblActValue0(i) = (10 ^ (logf3 * (iLogMax(j) - iLogMin(j)))) * ((10 ^ iLogMin(j)))
 2990:
@@ -748,7 +748,7 @@ Partial Module DllDXADVFileAccess
 3010:
                             For i = 0 To iDataNum - 1
 3020:
-                                dblActValue0(i) = CDbl(iData(i)) / (10 ^ iDec(j))
+                                dblActValue0(i) = iData(i) / (10 ^ iDec(j))
 3030:
                             Next i
 3040:
@@ -760,7 +760,7 @@ Partial Module DllDXADVFileAccess
 3070:
                         For i = 0 To iDataNum - 1
 3080:
-                            dblActValue0(i) = CDbl(intData(i)) / (10 ^ iDec(j))
+                            dblActValue0(i) = intData(i) / (10 ^ iDec(j))
 3090:
                         Next i
 3100:

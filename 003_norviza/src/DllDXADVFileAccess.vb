@@ -566,7 +566,7 @@ Partial Module DllDXADVFileAccess
                     sBatchstartAction = "[SYSTEM IN]"
 200:
                 Case Else
-                    sBatchstartAction = "[UNKNOWN-" & CStr(startAction) & "]"
+                    sBatchstartAction = "[UNKNOWN-" & startAction & "]"
 210:
             End Select
 
@@ -591,7 +591,7 @@ Partial Module DllDXADVFileAccess
                     sBatchstopAction = "[SYSTEM IN]"
 280:
                 Case Else
-                    sBatchstopAction = "[UNKNOWN-" & CStr(stopAction) & "]"
+                    sBatchstopAction = "[UNKNOWN-" & stopAction & "]"
 290:
             End Select
 
