@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.Text
-Imports yade_common
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 

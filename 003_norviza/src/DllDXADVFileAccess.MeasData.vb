@@ -35,7 +35,6 @@ Partial Module DllDXADVFileAccess
         Dim intJ As Integer
         Dim lDiffMsec As Long
         Dim lStartTime As Long
-        Dim linj As Integer
         Dim loc_hnd As Integer
         Dim loc_vReadOffset As Integer
         Dim loc_vStartTime As Integer
@@ -73,7 +72,6 @@ Partial Module DllDXADVFileAccess
             lStartTime = CLng(sTime(0))
 120:
 130:
-            linj = 9
 140:
             intJ = 9
 150:

@@ -67,7 +67,6 @@ Partial Module DllDXADVFileAccess
     Dim linScl As Int32
     Dim logMax As Int32
     Dim chIndex As Int32
-    Dim lChannelDecPoint As String
     ''' <summary>
     ''' Shared loop counter for both the description loop and the channel loop.
     ''' </summary>
