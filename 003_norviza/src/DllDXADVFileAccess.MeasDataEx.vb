@@ -45,8 +45,8 @@ Partial Module DllDXADVFileAccess
             Dim iDataNum As Integer
             Dim iChannelNum As Int16
 
-            Dim dblActValue() As Double
-            Dim dblActValue0() As Double
+            Dim dblValueMin() As Double
+            Dim dblValueMax() As Double
 
             Dim strChIndex() As String
             Dim strCHNAME() As String
@@ -582,9 +582,9 @@ Partial Module DllDXADVFileAccess
 2270:
             ' ReDim takes an upper bound, so each array has iDataNum + 1 slots; only 0 to iDataNum
             ' - 1 are used.
-            ReDim dblActValue(iDataNum)
+            ReDim dblValueMin(iDataNum)
 2280:
-            ReDim dblActValue0(iDataNum)
+            ReDim dblValueMax(iDataNum)
 2290:
 2300:
 2310:
@@ -662,7 +662,7 @@ Partial Module DllDXADVFileAccess
 2640:
                         For i = 0 To iDataNum - 1
 2650:
-                            dblActValue(i) = (10 ^ (iData(i) / 1000)) / (10 ^ iDec(j))
+                            dblValueMin(i) = (10 ^ (iData(i) / 1000)) / (10 ^ iDec(j))
 2660:
                         Next i
 2670:
@@ -680,7 +680,7 @@ Partial Module DllDXADVFileAccess
 2710:
                             Dim logf3 = (iData(i) / (10 ^ iDec(j)) - logf1) / (logf2 - logf1)
 2720:
-                            dblActValue(i) = (10 ^ (logf3 * (iLogMax(j) - iLogMin(j)))) * ((10 ^ iLogMin(j)))
+                            dblValueMin(i) = (10 ^ (logf3 * (iLogMax(j) - iLogMin(j)))) * ((10 ^ iLogMin(j)))
 2730:
                         Next i
 2740:
@@ -690,7 +690,7 @@ Partial Module DllDXADVFileAccess
                         ' decimals gives 12.34.
                         For i = 0 To iDataNum - 1
 2760:
-                            dblActValue(i) = iData(i) / (10 ^ iDec(j))
+                            dblValueMin(i) = iData(i) / (10 ^ iDec(j))
 2770:
                         Next i
 2780:
@@ -704,7 +704,7 @@ Partial Module DllDXADVFileAccess
 2810:
                     For i = 0 To iDataNum - 1
 2820:
-                        dblActValue(i) = intData(i) / (10 ^ iDec(j))
+                        dblValueMin(i) = intData(i) / (10 ^ iDec(j))
 2830:
                     Next i
 2840:
@@ -726,7 +726,7 @@ Partial Module DllDXADVFileAccess
 2900:
                             For i = 0 To iDataNum - 1
 2910:
-                                dblActValue0(i) = (10 ^ (iData(i) / 1000)) / (10 ^ iDec(j))
+                                dblValueMax(i) = (10 ^ (iData(i) / 1000)) / (10 ^ iDec(j))
 2920:
                             Next i
 2930:
@@ -740,7 +740,7 @@ Partial Module DllDXADVFileAccess
 2970:
                                 Dim logf3 = (iData(i) / (10 ^ iDec(j)) - logf1) / (logf2 - logf1)
 2980:
-                                dblActValue0(i) = (10 ^ (logf3 * (iLogMax(j) - iLogMin(j)))) * ((10 ^ iLogMin(j)))
+                                dblValueMax(i) = (10 ^ (logf3 * (iLogMax(j) - iLogMin(j)))) * ((10 ^ iLogMin(j)))
 2990:
                             Next i
 3000:
@@ -748,7 +748,7 @@ Partial Module DllDXADVFileAccess
 3010:
                             For i = 0 To iDataNum - 1
 3020:
-                                dblActValue0(i) = iData(i) / (10 ^ iDec(j))
+                                dblValueMax(i) = iData(i) / (10 ^ iDec(j))
 3030:
                             Next i
 3040:
@@ -760,7 +760,7 @@ Partial Module DllDXADVFileAccess
 3070:
                         For i = 0 To iDataNum - 1
 3080:
-                            dblActValue0(i) = intData(i) / (10 ^ iDec(j))
+                            dblValueMax(i) = intData(i) / (10 ^ iDec(j))
 3090:
                         Next i
 3100:
@@ -772,7 +772,7 @@ Partial Module DllDXADVFileAccess
                     ' ValueMin for every sample.
                     For i = 0 To iDataNum - 1
 3130:
-                        dblActValue0(i) = dblActValue(i)
+                        dblValueMax(i) = dblValueMin(i)
 3140:
                     Next i
 3150:
@@ -791,9 +791,9 @@ Partial Module DllDXADVFileAccess
                     ' channels and for the caller.
                     If bDemoVersion = True And i Mod 5 = 0 Then
 3200:
-                        dblActValue(i) = 0
+                        dblValueMin(i) = 0
 3210:
-                        dblActValue0(i) = 0
+                        dblValueMax(i) = 0
 3220:
                         sDate(i) = "DEMO"
 3230:
@@ -818,9 +818,9 @@ Partial Module DllDXADVFileAccess
                     ' position.
                     oData.ChannelIndex = iFileChIndex
 3310:
-                    oData.ValueMin = dblActValue(i)
+                    oData.ValueMin = dblValueMin(i)
 3320:
-                    oData.ValueMax = dblActValue0(i)
+                    oData.ValueMax = dblValueMax(i)
 3330:
                     oData.DecPoint = iDec(j)
 3340:
