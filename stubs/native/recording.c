@@ -1,5 +1,5 @@
-/* Reader of the made-up recordings that the recorder stand-ins of this folder (DllMXFileAccess.c
- * and the later ones) answer from, in place of the recorders' binary files, which are not rebuilt.
+/* Reader of the made-up recordings that every recorder stand-in of this folder answers from, in
+ * place of the recorders' binary files, which are not rebuilt.
  *
  * Layout of a made-up recording: plain text, one record per line, fields separated by ';' and
  * trimmed of blanks; empty lines and lines starting with '#' are skipped. The first field names the
