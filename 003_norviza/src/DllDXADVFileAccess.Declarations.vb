@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.Text
-Imports yade_common
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 
@@ -165,11 +164,11 @@ Partial Module DllDXADVFileAccess
 				lRow = 260
 
 				' Trim removes the space padding of the fixed-length buffer.
-				clsListSign.sSignComment = Trim(DllDXFileAccess.fkt_StrFilter(signComment.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+				clsListSign.sSignComment = Trim(DllDXFileAccess.fkt_StrFilter(signComment.Value, sTextChars, True))
 
 				lRow = 270
 
-				clsListSign.sSignUser = Trim(DllDXFileAccess.fkt_StrFilter(signUserName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+				clsListSign.sSignUser = Trim(DllDXFileAccess.fkt_StrFilter(signUserName.Value, sTextChars, True))
 
 				lRow = 280
 
@@ -180,7 +179,7 @@ Partial Module DllDXADVFileAccess
 				ConvertRecorderTimeInSecToDateTime(signTime, signmsec, Nothing, 0, timeChangeCnt, clsListSign.sSignDate, clsListSign.sSignTimeWithMsec, clsListSign.sSignTime)
 
 				lRow = 300
-				clsListSign.lTimeInSec = CLng(signTime)
+				clsListSign.lTimeInSec = signTime
 
 
 				lRow = 310
@@ -294,11 +293,11 @@ Partial Module DllDXADVFileAccess
 
 			lRowNumber = 190
 
-			sDate = Convert.ToDateTime(dDateTime).ToShortDateString
+			sDate = dDateTime.ToShortDateString
 
 			lRowNumber = 200
 
-			sTimeHHMMSS = Convert.ToDateTime(dDateTime).ToLongTimeString
+			sTimeHHMMSS = dDateTime.ToLongTimeString
 
 			lRowNumber = 210
 			Dim sTimeFormat As String = DateTimeFormatInfo.CurrentInfo.LongTimePattern

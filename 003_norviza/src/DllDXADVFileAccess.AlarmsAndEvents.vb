@@ -104,7 +104,7 @@ Partial Module DllDXADVFileAccess
                 ' carries the name of its own channel.
                 DllDXADVGetChannelInfo(Handle, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
 220:
-                ListAlarmValue.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                ListAlarmValue.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(chname.Value, sTextChars, True)
 230:
                 ' The channel number is Val of the digit characters left by the filter. For
                 ' example, if "012" is left, the number is 12. If no digits are left, Val returns
@@ -284,12 +284,12 @@ Partial Module DllDXADVFileAccess
 
         Dim Handle As Integer
 
-        Dim sSeconds As String
-        Dim sMilliseconds As String
+        Dim sEventTimeWithMsec As String
+        Dim sEventDateTime As String
         Dim dtDatetime As Date
 
-        Dim sEventActTimeMS As String
-        Dim sEventActDateMS As String
+        Dim sEventActDateTime As String
+        Dim sEventActTimeEasy As String
 
         Try
 50:
@@ -321,9 +321,9 @@ Partial Module DllDXADVFileAccess
             ' The message number is reported as msgNo plus one. For example, 0 becomes 1.
             lEventMessageNo = msgNo + 1
 140:
-            sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(msgStr.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+            sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(msgStr.Value, sTextChars, True))
 150:
-            sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+            sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, sTextChars, True))
 160:
             lEventUserInfo = action
 
@@ -354,13 +354,13 @@ Partial Module DllDXADVFileAccess
 
 250:
 260:
-            ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtDatetime, 0, timeChangeCnt, sEventDate, sSeconds, sEventTime, _
-                                                              sMilliseconds, "", 0)
+            ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtDatetime, 0, timeChangeCnt, sEventDate, sEventTimeWithMsec, sEventTime, _
+                                                              sEventDateTime, "", 0)
 
 270:
 280:
-            ConvertRecorderTimeInSecToDateTime(actTime, actmsec, dtDatetime, 0, timeChangeCnt, sEventActDate, sEventActTime, sEventActDateMS, _
-                                                              sEventActTimeMS, "", 0)
+            ConvertRecorderTimeInSecToDateTime(actTime, actmsec, dtDatetime, 0, timeChangeCnt, sEventActDate, sEventActTime, sEventActTimeEasy, _
+                                                              sEventActDateTime, "", 0)
 
 290:
 
@@ -447,9 +447,9 @@ Partial Module DllDXADVFileAccess
 220:
                 EventListObject.lEventMessageNo = msgNo + 1
 230:
-                EventListObject.sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(msgStr.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+                EventListObject.sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(msgStr.Value, sTextChars, True))
 240:
-                EventListObject.sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+                EventListObject.sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, sTextChars, True))
 250:
                 EventListObject.lEventUserInfo = action
 
