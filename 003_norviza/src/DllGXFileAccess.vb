@@ -601,7 +601,7 @@ Module DLLGXFileAccess
 	''' </summary>
 	Friend Declare Function DllGXFAGetAlarmInfo Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal index As Integer, ByRef serial As Integer, ByRef chIdx As Integer, ByRef status As Integer, ByRef level As Integer, ByRef alarmType As Integer, ByRef dataIndex As Integer, ByRef alarmTimeSec As GXFATime64, ByRef alarmTimeMsec As Integer, Optional ByRef mltBit As Integer = 0) As Integer
 	Friend Declare Function DllGXFAGetUnitNum Lib "DllGXFileAccess" (ByVal handle As Integer, ByRef num As Integer) As Integer
-	Friend Declare Function DllGXFAGetModuleNum Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal uintIndex As Integer, ByRef num As Integer) As Integer
+	Friend Declare Function DllGXFAGetModuleNum Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal unitIndex As Integer, ByRef num As Integer) As Integer
 	Friend Declare Function DllGXFAGetRecordInfo Lib "DllGXFileAccess" (ByVal handle As Integer, ByRef fileGuid As Byte, ByRef sampleId As GXFAInt64, ByRef fileNo As GXFAInt64) As Integer
 	Friend Declare Function DllGXFAGetCtrlAlarmNum Lib "DllGXFileAccess" (ByVal handle As Integer, ByRef num As Integer) As Integer
 	Friend Declare Function DllGXFAGetCtrlAlarmInfo Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal index As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef status As Integer, ByRef loopNo As Integer, ByRef level As Integer, ByRef alarmType As Integer, ByRef alarmTimeSec As GXFATime64, ByRef alarmTimeMsec As Integer) As Integer
@@ -646,25 +646,23 @@ Module DLLGXFileAccess
 	End Function
 	
 	Friend Function DllGXFAGetCommonInfo(ByVal handle As Integer, ByRef modeCode As String, ByRef fileHeader As String, ByRef dataNum As Integer, ByRef scanInterval As Integer, ByRef dstFlag As Integer, ByRef gxTimeZone As Integer, ByRef logDigit As Integer, ByRef crcStatus As Integer, ByRef trigIdx As Integer, ByRef trigTimeSec As GXFATime64, ByRef trigTimeMsec As Integer) As Integer
-		Dim ptr1 As IntPtr = AllocBuffer(DLLGXFA_CNUM_ModeCode)
-		Dim ptr2 As IntPtr = AllocBuffer(DLLGXFA_CNUM_FileHeader)
+		Dim mCode As IntPtr = AllocBuffer(DLLGXFA_CNUM_ModeCode)
+		Dim fHeader As IntPtr = AllocBuffer(DLLGXFA_CNUM_FileHeader)
 		' Both strings are read back whatever ret says. On a failing call they hold whatever the
 		' buffers contain, so check ret before using them.
-		Dim ret As Integer = GetCommonInfo(handle, ptr1, ptr2, dataNum, scanInterval, dstFlag, gxTimeZone, logDigit, crcStatus, trigIdx, trigTimeSec, trigTimeMsec)
-		modeCode = System.Runtime.InteropServices.Marshal.PtrToStringUni(ptr1)
-		fileHeader = System.Runtime.InteropServices.Marshal.PtrToStringUni(ptr2)
-		System.Runtime.InteropServices.Marshal.FreeHGlobal(ptr1)
-		System.Runtime.InteropServices.Marshal.FreeHGlobal(ptr2)
+		Dim ret As Integer = GetCommonInfo(handle, mCode, fHeader, dataNum, scanInterval, dstFlag, gxTimeZone, logDigit, crcStatus, trigIdx, trigTimeSec, trigTimeMsec)
+		modeCode = System.Runtime.InteropServices.Marshal.PtrToStringUni(mCode)
+		fileHeader = System.Runtime.InteropServices.Marshal.PtrToStringUni(fHeader)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(mCode)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(fHeader)
 		Return ret
 	End Function
 	
     Friend Function DllGXFAGetConnectInfo(ByVal handle As Integer, ByRef fileSerial As Integer, ByRef fileType As Integer, ByRef recordGuid As Byte, ByRef datafileGuid As Byte, ByRef hardwareID As String, ByRef timeChangeFlag As Integer, ByRef startSerial As GXFAInt64, ByRef endSerial As GXFAInt64, ByRef startTimeSec As GXFATime64, ByRef startTimeMsec As Integer, ByRef endTimeSec As GXFATime64, ByRef endTimeMsec As Integer, ByRef startFactor As Integer, ByRef endFactor As Integer) As Integer
         Dim hwID As IntPtr = AllocBuffer(DLLGXFA_CNUM_HardwareID)
-        Dim hdID As IntPtr = AllocBuffer(DLLGXFA_CNUM_HardwareID)
 		Dim ret As Integer = GetConnectInfo(handle, fileSerial, fileType, recordGuid, datafileGuid, hwID, timeChangeFlag, startSerial, endSerial, startTimeSec, startTimeMsec, endTimeSec, endTimeMsec, startFactor, endFactor)
         hardwareID = System.Runtime.InteropServices.Marshal.PtrToStringUni(hwID)
         System.Runtime.InteropServices.Marshal.FreeHGlobal(hwID)
-        System.Runtime.InteropServices.Marshal.FreeHGlobal(hdID)
         Return ret
 	End Function
 	
