@@ -108,19 +108,16 @@ Partial Module DLLGXFileAccessFkt
                 End If
 
                 Dim i As Int32
-                Dim k As Int32
 
-                Dim iTmp As Integer
                 ' The channel query takes the zero-based group position, not the group number the
                 ' library returned.
                 grpNo = j
                 iStep = 280
                 For i = 0 To DLLGXFileAccess.chNumInGrp - 1
                     iStep = 290
-                    k = i
                     iStep = 300
                     dy_iErrStatus = DLLGXFileAccess.DllGXFAGetGroupChInfo(iFileHandle, _
-                        grpNo, k, DLLGXFileAccess.chIdxInFile, DLLGXFileAccess.chShow, DLLGXFileAccess.chMin, _
+                        grpNo, i, DLLGXFileAccess.chIdxInFile, DLLGXFileAccess.chShow, DLLGXFileAccess.chMin, _
                         DLLGXFileAccess.chMax, DLLGXFileAccess.zoneMin, DLLGXFileAccess.zoneMax, _
                         DLLGXFileAccess.tripShow01, DLLGXFileAccess.tripColor01, DLLGXFileAccess.tripValue01, _
                         DLLGXFileAccess.tripShow02, DLLGXFileAccess.tripColor02, DLLGXFileAccess.tripValue02, _
@@ -133,7 +130,6 @@ Partial Module DLLGXFileAccessFkt
                     ' read and nothing is appended.
                     If DLLGXFileAccess.chIdxInFile >= 0 Then
                         iStep = 320
-                        iTmp = DLLGXFileAccess.chIdxInFile
 
                         iStep = 330
                         dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iFileHandle, DLLGXFileAccess.chIdxInFile, _
@@ -252,7 +248,6 @@ Partial Module DLLGXFileAccessFkt
                                                         "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
 
                     Dim i As Int32
-                    Dim k As Int32
 
                     Dim sTmpChannelName As String
                     grpNo = j
@@ -264,10 +259,9 @@ Partial Module DLLGXFileAccessFkt
                         sTmpChannelName = ""
                         chNo = 0
                         iStep = 290
-                        k = i
                         iStep = 300
                         dy_iErrStatus = DLLGXFileAccess.DllGXFAGetGroupChInfo(iFileHandle, _
-                            grpNo, k, DLLGXFileAccess.chIdxInFile, DLLGXFileAccess.chShow, DLLGXFileAccess.chMin, _
+                            grpNo, i, DLLGXFileAccess.chIdxInFile, DLLGXFileAccess.chShow, DLLGXFileAccess.chMin, _
                             DLLGXFileAccess.chMax, DLLGXFileAccess.zoneMin, DLLGXFileAccess.zoneMax, _
                             DLLGXFileAccess.tripShow01, DLLGXFileAccess.tripColor01, DLLGXFileAccess.tripValue01, _
                             DLLGXFileAccess.tripShow02, DLLGXFileAccess.tripColor02, DLLGXFileAccess.tripValue02, _
@@ -278,7 +272,6 @@ Partial Module DLLGXFileAccessFkt
                         iStep = 310
                         If DLLGXFileAccess.chIdxInFile >= 0 Then
                             iStep = 320
-                            Dim iTmp As Integer = DLLGXFileAccess.chIdxInFile
 
                             iStep = 330
                             dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iFileHandle, DLLGXFileAccess.chIdxInFile, _
