@@ -517,13 +517,13 @@ Partial Module DLLGXFileAccessFkt
 370:        Select Case DLLGXFileAccess.alarmStatus
                 ' Every status value, including unknown ones, assigns sAlarmAction, so it is
                 ' always set once this point is reached.
-                Case 0
+                Case DLLGXFileAccess.DLLGXFA_ALMSTS_On
                     sAlarmAction = "ON"
 380:
-                Case 1
+                Case DLLGXFileAccess.DLLGXFA_ALMSTS_Off
                     sAlarmAction = "OFF"
 390:
-                Case 2
+                Case DLLGXFileAccess.DLLGXFA_ALMSTS_Ack
                     sAlarmAction = "ACK"
 400:
                 Case Else
