@@ -11,7 +11,7 @@ Partial Module DLLGXFileAccessFkt
     ' it get every fifth alarm masked.
     Dim objListAlarmValues As cls_ListAlarmValues
     Dim lAlarmNum As Int32
-    Dim liItemIndex As List(Of cls_ListAlarmValues)
+    Dim liAlarmItemList As List(Of cls_ListAlarmValues)
     ' This local hides the module-level i.
     Dim i As Int32
     Dim dtAlarmTime As DateTime
@@ -31,7 +31,7 @@ Partial Module DLLGXFileAccessFkt
 20:   FileOutput.Append("DLLGXFileAccessFkt.GXGetAlarmInfoEx").AppendLine()
 30:   FileOutput.Append(sFileName).AppendLine()
 50:
-60:   liItemIndex = New List(Of cls_ListAlarmValues)
+60:   liAlarmItemList = New List(Of cls_ListAlarmValues)
 70:
 80:
 90:
@@ -54,7 +54,7 @@ Partial Module DLLGXFileAccessFkt
 140:    dy_iErrStatus = DLLGXFileAccess.DllGXFAGetAlarmNum(lhandle1, DLLGXFileAccess.alarmNum)
 150:    lAlarmNum = DLLGXFileAccess.alarmNum
 
-160:    liItemIndex.Clear()
+160:    liAlarmItemList.Clear()
 
         ' FileOutput reaches the event log only when an exception is caught, so these trace lines
         ' are seen only for a failed read.
@@ -186,7 +186,7 @@ Partial Module DLLGXFileAccessFkt
 690:
           End If
 
-700:      liItemIndex.Add(objListAlarmValues)
+700:      liAlarmItemList.Add(objListAlarmValues)
 
 710:
         Next
@@ -204,7 +204,7 @@ Partial Module DLLGXFileAccessFkt
         DLLGXFileAccess.DllGXFACloseFile(lhandle1)
       End If
 
-730:  Return liItemIndex
+730:  Return liAlarmItemList
     Finally
     End Try
   End Function
@@ -257,7 +257,7 @@ Partial Module DLLGXFileAccessFkt
                   DLLGXFileAccess.messageUser, DLLGXFileAccess.message, 0)
 90:     lEventMsgSerial = DLLGXFileAccess.msgSerial
 100:    lEventScanNo = DLLGXFileAccess.dataIndex
-110:    lEventMessageNo = CType(DLLGXFileAccess.msgNo + 1, Int32)
+110:    lEventMessageNo = DLLGXFileAccess.msgNo + 1
 120:    sEventStr = Trim$(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.message, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
 130:    sEventUser = Trim$(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.messageUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
 140:    lEventUserInfo = DLLGXFileAccess.action
@@ -358,7 +358,7 @@ Partial Module DLLGXFileAccessFkt
 190:      objListEvents.EventNo = i
 200:      objListEvents.lEventMsgSerial = DLLGXFileAccess.msgSerial
 210:      objListEvents.lEventScanNo = DLLGXFileAccess.dataIndex
-220:      objListEvents.lEventMessageNo = CType(DLLGXFileAccess.msgNo + 1, Int32)
+220:      objListEvents.lEventMessageNo = DLLGXFileAccess.msgNo + 1
 230:      objListEvents.sEventStr = Trim$(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.message))
 240:      objListEvents.sEventUser = Trim$(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.messageUser))
 250:      objListEvents.lEventUserInfo = DLLGXFileAccess.action
@@ -396,7 +396,7 @@ Partial Module DLLGXFileAccessFkt
               objListEvents.sEventActDataType = "unknown"
 360:
           End Select
-410:      objListEvents.lEventGroupID = CInt(DLLGXFileAccess.msgGroupID.low)
+410:      objListEvents.lEventGroupID = DLLGXFileAccess.msgGroupID.low
 
           ' Groups are matched on the low part of msgGroupID only.
           Dim objGrpItem As cls_ListGroups
