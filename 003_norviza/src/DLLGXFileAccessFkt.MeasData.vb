@@ -81,13 +81,13 @@ Partial Module DLLGXFileAccessFkt
                 ' sits at position iteration*2 and the max at iteration*2+1. Short and long values
                 ' are divided by 10 to the power iDecPoint, so a raw 1234 with 2 decimals gives
                 ' 12.34. Bool values are taken unscaled.
-                Case 1
+                Case DLLGXFileAccess.DLLGXFA_FTYPE_Display
                     bEventFile = False
 240:
                 ' File type 2 delivers one value per sample, and it is written to both dDatamin
                 ' and dDatamax. Any other file type keeps the value bEventFile had on entry, True
                 ' by default. The parameter is ByRef, so the caller sees the resulting value.
-                Case 2
+                Case DLLGXFileAccess.DLLGXFA_FTYPE_Event
                     bEventFile = True
 250:
             End Select
@@ -96,7 +96,7 @@ Partial Module DLLGXFileAccessFkt
 270:        lTimeSec = DLLGXFileAccess.startTimeSec.low
 280:        lTimeMsec_iLoop = iStartTimeMsec
 
-290:        Dim iMaxNumChannels As Short = CInt(UBound(sChIndex)) - 1
+290:        Dim iMaxNumChannels As Short = UBound(sChIndex) - 1
 
 300:        iValues = iValidNum
 310:
@@ -125,20 +125,20 @@ Partial Module DLLGXFileAccessFkt
                 ' mit GX Datei Zugriff 
 540:            DLLGXFileAccess.chIdxInFile = CInt(sChIndex(iloop))
 550:            If bEventFile Then
-560:                If lChannelDataType(iloop) = 1 Then
+560:                If lChannelDataType(iloop) = DLLGXFileAccess.DLLGXFA_DATATYPE_Bool Then
                         ' Bool-Data Typ
 570:                    Dim byteArrayTEMPEASY2 As Array = DllGXFAGetBoolDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
-                                                      CInt(iValues), DLLGXFileAccess.realNum, bEventFile)
+                                                      iValues, DLLGXFileAccess.realNum, bEventFile)
 580:                    For iteration = 0 To iValidNum - 1
 590:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(byteArrayTEMPEASY2(iteration))
 600:                        dDatamax(iteration + 1, iloop) = dDatamin(iteration + 1, iloop)
 610:
                         Next
 620:
-                    ElseIf lChannelDataType(iloop) = 2 Then
+                    ElseIf lChannelDataType(iloop) = DLLGXFileAccess.DLLGXFA_DATATYPE_Short Then
                         ' Short-Data Typ
 630:                    Dim intArrayTemp2 As Array = DllGXFAGetShortDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
-                                                      CInt(iValues), DLLGXFileAccess.realNum, bEventFile)
+                                                      iValues, DLLGXFileAccess.realNum, bEventFile)
 640:                    For iteration = 0 To iValidNum - 1
 650:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(intArrayTemp2(iteration)) / (10 ^ iDecPoint(iloop))
 660:                        dDatamax(iteration + 1, iloop) = dDatamin(iteration + 1, iloop)
@@ -148,7 +148,7 @@ Partial Module DLLGXFileAccessFkt
                     Else
                         ' Standard Long-Data Typ
 690:                    Dim longArrayTEMPEASY2 As Array = DllGXFAGetLongDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
-                                                      CInt(iValues), DLLGXFileAccess.realNum, bEventFile)
+                                                      iValues, DLLGXFileAccess.realNum, bEventFile)
 700:                    For iteration = 0 To iValidNum - 1
 710:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(longArrayTEMPEASY2(iteration)) / (10 ^ iDecPoint(iloop))
 720:                        dDatamax(iteration + 1, iloop) = dDatamin(iteration + 1, iloop)
@@ -162,9 +162,9 @@ Partial Module DLLGXFileAccessFkt
 
                     ' Doppelte Daten sind bei Dauer-, Online- und Remote-Files vorhanden.
 760:                Dim iDoubleValueOffset As Integer = 0
-770:                If lChannelDataType(iloop) = 1 Then
+770:                If lChannelDataType(iloop) = DLLGXFileAccess.DLLGXFA_DATATYPE_Bool Then
 780:                    Dim byteArrayTEMPEASY2 As Array = DllGXFAGetBoolDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
-                                                      CInt(iValues), DLLGXFileAccess.realNum, bEventFile)
+                                                      iValues, DLLGXFileAccess.realNum, bEventFile)
 790:                    For iteration = 0 To iValidNum - 1
 800:                        iDoubleValueOffset = iteration * 2
 810:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(byteArrayTEMPEASY2(iDoubleValueOffset))
@@ -173,9 +173,9 @@ Partial Module DLLGXFileAccessFkt
                         Next
 840:
 
-                    ElseIf lChannelDataType(iloop) = 2 Then
+                    ElseIf lChannelDataType(iloop) = DLLGXFileAccess.DLLGXFA_DATATYPE_Short Then
 850:                    Dim intArrayTemp2 As Array = DllGXFAGetShortDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
-                                                      CInt(iValues), DLLGXFileAccess.realNum, bEventFile)
+                                                      iValues, DLLGXFileAccess.realNum, bEventFile)
 860:                    For iteration = 0 To iValidNum - 1
 870:                        iDoubleValueOffset = iteration * 2
 880:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(intArrayTemp2(iDoubleValueOffset)) / (10 ^ iDecPoint(iloop))
@@ -186,7 +186,7 @@ Partial Module DLLGXFileAccessFkt
 
                     Else
 920:                    Dim longArrayTEMPEASY2 As Array = DllGXFAGetLongDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
-                                                      CInt(iValues), DLLGXFileAccess.realNum, bEventFile)
+                                                      iValues, DLLGXFileAccess.realNum, bEventFile)
 930:                    For iteration = 0 To iValidNum - 1
 940:                        iDoubleValueOffset = iteration * 2
 950:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(longArrayTEMPEASY2(iDoubleValueOffset)) / (10 ^ iDecPoint(iloop))
@@ -198,7 +198,7 @@ Partial Module DLLGXFileAccessFkt
 990:
                 End If
 1000:
-1010:           Dim sDA2C As Array = DllGXFAGetAlarmDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, CInt(iValues), DLLGXFileAccess.realNum, bEventFile) 'Alle Codes(Status) lesen
+1010:           Dim sDA2C As Array = DllGXFAGetAlarmDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, iValues, DLLGXFileAccess.realNum, bEventFile) 'Alle Codes(Status) lesen
 
 1020:           For iteration = 0 To iValidNum - 1
 1030:               sDataAlarmStatus(iteration + 1, iloop) = Convert.ToString(sDA2C(iteration))
@@ -210,7 +210,7 @@ Partial Module DLLGXFileAccessFkt
                 ' Status flags arrive one per sample starting at index 0 and are copied into
                 ' iMeasHead, which also starts at index 0, unlike the output arrays.
                 Dim sngDA2_P As Array
-1060:           sngDA2_P = DllGXFAGetStatusEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, CInt(iValues), _
+1060:           sngDA2_P = DllGXFAGetStatusEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, iValues, _
                                                       DLLGXFileAccess.realNum, bEventFile)
 
 1070:           For iteration = 0 To iValidNum - 1

@@ -177,12 +177,12 @@ Partial Module DLLGXFileAccessFkt
 240:        Select Case DLLGXFileAccess.fileType
                 ' Min/max data: for sample j, index 2 * j is the minimum and 2 * j + 1 is the
                 ' maximum. The reader must therefore deliver 2 * dataNum values.
-                Case 1
+                Case DLLGXFileAccess.DLLGXFA_FTYPE_Display
                     bChannelTypMeasAndMath = False
 250:
                 ' One value per sample: only the first realNum slots are filled, and the minimum
                 ' equals the maximum.
-                Case 2
+                Case DLLGXFileAccess.DLLGXFA_FTYPE_Event
                     bChannelTypMeasAndMath = True
 260:
             End Select
@@ -419,7 +419,7 @@ Partial Module DLLGXFileAccessFkt
 2070:           DLLGXFileAccess.chIdxInFile = CInt(Val(alchHandle(i)))
 
 2080:           If bChannelTypMeasAndMath Then
-2090:               If alchDataType(i) = 1 Then
+2090:               If alchDataType(i) = DLLGXFileAccess.DLLGXFA_DATATYPE_Bool Then
 2100:                   arrBoolValues = DllGXFAGetBoolDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
 2110:                   For j = 0 To DLLGXFileAccess.realNum - 1
 2120:                       dblResult_MinNormalized(j) = Convert.ToInt32(arrBoolValues.GetValue(j))
@@ -429,7 +429,7 @@ Partial Module DLLGXFileAccessFkt
 2160:
                         Next
 2170:
-                    ElseIf alchDataType(i) = 2 Then
+                    ElseIf alchDataType(i) = DLLGXFileAccess.DLLGXFA_DATATYPE_Short Then
 2180:                   arrShortValues = DllGXFAGetShortDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
 2190:                   For j = 0 To DLLGXFileAccess.realNum - 1
 2200:                       dblResult_MinNormalized(j) = Convert.ToInt32(arrShortValues.GetValue(j)) / 10 ^ alchDeciPos(i)
@@ -453,7 +453,7 @@ Partial Module DLLGXFileAccessFkt
 2340:
                 Else
 2350:               k = 0
-2360:               If alchDataType(i) = 1 Then
+2360:               If alchDataType(i) = DLLGXFileAccess.DLLGXFA_DATATYPE_Bool Then
 2370:                   arrBoolValues = DllGXFAGetBoolDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
 2380:                   For j = 0 To alldatasCSLevelX - 1
 2390:                       k = j * 2
@@ -464,7 +464,7 @@ Partial Module DLLGXFileAccessFkt
 2440:
                         Next
 2450:
-                    ElseIf alchDataType(i) = 2 Then
+                    ElseIf alchDataType(i) = DLLGXFileAccess.DLLGXFA_DATATYPE_Short Then
 2460:                   arrShortValues = DllGXFAGetShortDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
 2470:                   For j = 0 To alldatasCSLevelX - 1
 2480:                       k = j * 2
