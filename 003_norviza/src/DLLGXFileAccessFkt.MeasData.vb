@@ -127,30 +127,30 @@ Partial Module DLLGXFileAccessFkt
 550:            If bEventFile Then
 560:                If lChannelDataType(iloop) = DLLGXFileAccess.DLLGXFA_DATATYPE_Bool Then
                         ' Bool-Data Typ
-570:                    Dim byteArrayTEMPEASY2 As Array = DllGXFAGetBoolDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
+570:                    Dim arrBoolValues As Array = DllGXFAGetBoolDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
                                                       iValues, DLLGXFileAccess.realNum, bEventFile)
 580:                    For iteration = 0 To iValidNum - 1
-590:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(byteArrayTEMPEASY2(iteration))
+590:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(arrBoolValues(iteration))
 600:                        dDatamax(iteration + 1, iloop) = dDatamin(iteration + 1, iloop)
 610:
                         Next
 620:
                     ElseIf lChannelDataType(iloop) = DLLGXFileAccess.DLLGXFA_DATATYPE_Short Then
                         ' Short-Data Typ
-630:                    Dim intArrayTemp2 As Array = DllGXFAGetShortDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
+630:                    Dim arrShortValues As Array = DllGXFAGetShortDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
                                                       iValues, DLLGXFileAccess.realNum, bEventFile)
 640:                    For iteration = 0 To iValidNum - 1
-650:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(intArrayTemp2(iteration)) / (10 ^ iDecPoint(iloop))
+650:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(arrShortValues(iteration)) / (10 ^ iDecPoint(iloop))
 660:                        dDatamax(iteration + 1, iloop) = dDatamin(iteration + 1, iloop)
 670:
                         Next
 680:
                     Else
                         ' Standard Long-Data Typ
-690:                    Dim longArrayTEMPEASY2 As Array = DllGXFAGetLongDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
+690:                    Dim arrLongValues As Array = DllGXFAGetLongDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
                                                       iValues, DLLGXFileAccess.realNum, bEventFile)
 700:                    For iteration = 0 To iValidNum - 1
-710:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(longArrayTEMPEASY2(iteration)) / (10 ^ iDecPoint(iloop))
+710:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(arrLongValues(iteration)) / (10 ^ iDecPoint(iloop))
 720:                        dDatamax(iteration + 1, iloop) = dDatamin(iteration + 1, iloop)
 730:
                         Next
@@ -163,34 +163,34 @@ Partial Module DLLGXFileAccessFkt
                     ' Doppelte Daten sind bei Dauer-, Online- und Remote-Files vorhanden.
 760:                Dim iDoubleValueOffset As Integer = 0
 770:                If lChannelDataType(iloop) = DLLGXFileAccess.DLLGXFA_DATATYPE_Bool Then
-780:                    Dim byteArrayTEMPEASY2 As Array = DllGXFAGetBoolDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
+780:                    Dim arrBoolValues As Array = DllGXFAGetBoolDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
                                                       iValues, DLLGXFileAccess.realNum, bEventFile)
 790:                    For iteration = 0 To iValidNum - 1
 800:                        iDoubleValueOffset = iteration * 2
-810:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(byteArrayTEMPEASY2(iDoubleValueOffset))
-820:                        dDatamax(iteration + 1, iloop) = Convert.ToInt32(byteArrayTEMPEASY2(iDoubleValueOffset + 1))
+810:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(arrBoolValues(iDoubleValueOffset))
+820:                        dDatamax(iteration + 1, iloop) = Convert.ToInt32(arrBoolValues(iDoubleValueOffset + 1))
 830:
                         Next
 840:
 
                     ElseIf lChannelDataType(iloop) = DLLGXFileAccess.DLLGXFA_DATATYPE_Short Then
-850:                    Dim intArrayTemp2 As Array = DllGXFAGetShortDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
+850:                    Dim arrShortValues As Array = DllGXFAGetShortDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
                                                       iValues, DLLGXFileAccess.realNum, bEventFile)
 860:                    For iteration = 0 To iValidNum - 1
 870:                        iDoubleValueOffset = iteration * 2
-880:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(intArrayTemp2(iDoubleValueOffset)) / (10 ^ iDecPoint(iloop))
-890:                        dDatamax(iteration + 1, iloop) = Convert.ToInt32(intArrayTemp2(iDoubleValueOffset + 1)) / (10 ^ iDecPoint(iloop))
+880:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(arrShortValues(iDoubleValueOffset)) / (10 ^ iDecPoint(iloop))
+890:                        dDatamax(iteration + 1, iloop) = Convert.ToInt32(arrShortValues(iDoubleValueOffset + 1)) / (10 ^ iDecPoint(iloop))
 900:
                         Next
 910:
 
                     Else
-920:                    Dim longArrayTEMPEASY2 As Array = DllGXFAGetLongDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
+920:                    Dim arrLongValues As Array = DllGXFAGetLongDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, _
                                                       iValues, DLLGXFileAccess.realNum, bEventFile)
 930:                    For iteration = 0 To iValidNum - 1
 940:                        iDoubleValueOffset = iteration * 2
-950:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(longArrayTEMPEASY2(iDoubleValueOffset)) / (10 ^ iDecPoint(iloop))
-960:                        dDatamax(iteration + 1, iloop) = Convert.ToInt32(longArrayTEMPEASY2(iDoubleValueOffset + 1)) / (10 ^ iDecPoint(iloop))
+950:                        dDatamin(iteration + 1, iloop) = Convert.ToInt32(arrLongValues(iDoubleValueOffset)) / (10 ^ iDecPoint(iloop))
+960:                        dDatamax(iteration + 1, iloop) = Convert.ToInt32(arrLongValues(iDoubleValueOffset + 1)) / (10 ^ iDecPoint(iloop))
 970:
                         Next
 980:
@@ -198,10 +198,10 @@ Partial Module DLLGXFileAccessFkt
 990:
                 End If
 1000:
-1010:           Dim sDA2C As Array = DllGXFAGetAlarmDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, iValues, DLLGXFileAccess.realNum, bEventFile) 'Alle Codes(Status) lesen
+1010:           Dim arrAlarmValues As Array = DllGXFAGetAlarmDataEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, iValues, DLLGXFileAccess.realNum, bEventFile) 'Alle Codes(Status) lesen
 
 1020:           For iteration = 0 To iValidNum - 1
-1030:               sDataAlarmStatus(iteration + 1, iloop) = Convert.ToString(sDA2C(iteration))
+1030:               sDataAlarmStatus(iteration + 1, iloop) = Convert.ToString(arrAlarmValues(iteration))
 1040:
 
                 Next
@@ -209,12 +209,12 @@ Partial Module DLLGXFileAccessFkt
 
                 ' Status flags arrive one per sample starting at index 0 and are copied into
                 ' iMeasHead, which also starts at index 0, unlike the output arrays.
-                Dim sngDA2_P As Array
-1060:           sngDA2_P = DllGXFAGetStatusEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, iValues, _
+                Dim arrStatusValues As Array
+1060:           arrStatusValues = DllGXFAGetStatusEx(lhandleOPENED, DLLGXFileAccess.chIdxInFile, 0, iValues, _
                                                       DLLGXFileAccess.realNum, bEventFile)
 
 1070:           For iteration = 0 To iValidNum - 1
-1080:               iMeasHead(iteration) = Convert.ToInt32(sngDA2_P(iteration))
+1080:               iMeasHead(iteration) = Convert.ToInt32(arrStatusValues(iteration))
 1090:
 
                 Next
