@@ -29,7 +29,7 @@ Partial Module DLLGXFileAccessFkt
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        ' Zero-based position of the channel in the file. It is kept in alchHandle and later
+        ' Zero-based position of the channel in the file. It is kept in alchIndexInFile and later
         ' handed to the data readers as chIdxInFile.
         Dim iChannelIndexInFile As Integer
 
@@ -47,31 +47,31 @@ Partial Module DLLGXFileAccessFkt
 120:
         ' Takes dataNum from the common info. The per-sample arrays are dimensioned with this as
         ' upper bound, so they have dataNum + 1 slots, but the loops fill only 0 to dataNum - 1.
-        Dim alldatasCSLevelX As Integer
+        Dim iDataNum As Integer
         ' Millisecond part of the start time. It is formatted as three digits and appended to the
         ' start seconds to build the first combined time stamp.
         Dim lStartTimeMsec As Integer
-        Dim li_TotalCh As Integer           'number of measuring channels + number of math channels + number of comment channels.
+        Dim li_TotalCh As Integer           'number of measuring channels + number of math channels + number of communication channels.
         Dim li_MeasNum As Integer           'number of measuring channel
         Dim li_MathNum As Integer           'number of math channel
-        ' A negative comment count is clamped to 0 here, and the channel loops use this clamped
+        ' A negative communication count is clamped to 0 here, and the channel loops use this clamped
         ' value rather than commNum.
-        Dim li_CommNum As Integer           'number of comment channel
+        Dim li_CommNum As Integer           'number of communication channel
 
         ' Holds scanInterval. It is added to the combined seconds-plus-milliseconds number, so it
         ' counts in the units of that number's last three digits.
-        Dim iActSerialNode As Long
+        Dim iScanInterval As Long
         ' Only the low part of startTimeSec is used as the start seconds.
         Dim iStartTimeSecTotal As Long
-        Dim iMeasDataCycleNode As Long
+        Dim iStartTimeMsecTotal As Long
 
         ' True only for fileType 2, which gives one value per sample. FileType 1, or any other
         ' value, leaves it False, so the data is read as min/max pairs.
-        Dim bChannelTypMeasAndMath As Boolean
+        Dim bOneValuePerSample As Boolean
 
         ' Holds the channel's index in the file as text. The output loop turns it back into an
         ' integer with Val.
-        Dim alchHandle() As String
+        Dim alchIndexInFile() As String
         Dim alchDeciPos() As Integer
         Dim alchDataType() As Integer
         Dim alchType() As Integer
@@ -124,14 +124,14 @@ Partial Module DLLGXFileAccessFkt
         ' number. For example, 1000 and 500 give 1000500. Adding a scan interval of 1000 gives
         ' 1001500, which is split back into 1001 seconds and 500 ms. Millisecond overflow carries
         ' into the seconds through the addition: 1000900 + 200 = 1001100.
-        Dim objSmartDacDataInTimeStampANSI() As Long
+        Dim arrTimestampSecMsec() As Long
 
-        ' Despite its name, this array receives the date-time text from the time conversion. It
-        ' feeds sDateTime and is parsed into dtDateTime.
-        Dim objSmartDacArrayAlarmStatus() As String
+        ' Receives the date-time text from the time conversion. It feeds sDateTime and is parsed
+        ' into dtDateTime.
+        Dim strDateTime() As String
         ' Each alarm value is converted through its string form to Byte, so it must read as a
         ' whole number from 0 to 255.
-        Dim byteArray() As Byte
+        Dim byteAlarmStatus() As Byte
         Dim int_array_Status() As Integer
 
         Dim lActTimeInSec As Long
@@ -164,10 +164,10 @@ Partial Module DLLGXFileAccessFkt
 150:
 160:
 170:
-180:        iActSerialNode = 0
+180:        iScanInterval = 0
 190:        iStartTimeSecTotal = 0
-200:        iMeasDataCycleNode = 0
-210:        bChannelTypMeasAndMath = False
+200:        iStartTimeMsecTotal = 0
+210:        bOneValuePerSample = False
 
             'file connection information
 220:        dy_iErrStatus = DLLGXFileAccess.DllGXFAGetConnectInfo(lHandleX, DLLGXFileAccess.fileSerial, DLLGXFileAccess.fileType, DLLGXFileAccess.guid(0), DLLGXFileAccess.fileguid(0), DLLGXFileAccess.hardwareID, DLLGXFileAccess.timeChangeFlag, DLLGXFileAccess.startSerial, DLLGXFileAccess.endSerial, DLLGXFileAccess.startTimeSec, lStartTimeMsec, DLLGXFileAccess.endTimeSec, DLLGXFileAccess.endTimeMsec, DLLGXFileAccess.startFactor, DLLGXFileAccess.endFactor)
@@ -178,18 +178,18 @@ Partial Module DLLGXFileAccessFkt
                 ' Min/max data: for sample j, index 2 * j is the minimum and 2 * j + 1 is the
                 ' maximum. The reader must therefore deliver 2 * dataNum values.
                 Case DLLGXFileAccess.DLLGXFA_FTYPE_Display
-                    bChannelTypMeasAndMath = False
+                    bOneValuePerSample = False
 250:
                 ' One value per sample: only the first realNum slots are filled, and the minimum
                 ' equals the maximum.
                 Case DLLGXFileAccess.DLLGXFA_FTYPE_Event
-                    bChannelTypMeasAndMath = True
+                    bOneValuePerSample = True
 260:
             End Select
 
-270:        iActSerialNode = DLLGXFileAccess.scanInterval
+270:        iScanInterval = DLLGXFileAccess.scanInterval
 280:        iStartTimeSecTotal = DLLGXFileAccess.startTimeSec.low
-290:        iMeasDataCycleNode = lStartTimeMsec
+290:        iStartTimeMsecTotal = lStartTimeMsec
 
             'files channel information per channel type
 300:        dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelNumInfo(lHandleX, DLLGXFileAccess.measNum, DLLGXFileAccess.mathNum, DLLGXFileAccess.commNum)
@@ -197,10 +197,10 @@ Partial Module DLLGXFileAccessFkt
 310:        li_MeasNum = DLLGXFileAccess.measNum
 320:        li_MathNum = DLLGXFileAccess.mathNum
 330:        li_CommNum = IIf(DLLGXFileAccess.commNum >= 0, DLLGXFileAccess.commNum, 0)
-340:        alldatasCSLevelX = DLLGXFileAccess.dataNum
+340:        iDataNum = DLLGXFileAccess.dataNum
 350:        li_TotalCh = DLLGXFileAccess.measNum + DLLGXFileAccess.mathNum + DLLGXFileAccess.commNum
 
-360:        ReDim alchHandle(0)
+360:        ReDim alchIndexInFile(0)
 370:        ReDim alchDeciPos(0)
 380:        ReDim alchDataType(0)
 390:        ReDim alchType(0)
@@ -237,12 +237,12 @@ Partial Module DLLGXFileAccessFkt
                     End If
 
 630:                iIndex = iIndex + 1
-640:                ReDim Preserve alchHandle(iIndex)
+640:                ReDim Preserve alchIndexInFile(iIndex)
 650:                ReDim Preserve alchDeciPos(iIndex)
 660:                ReDim Preserve alchDataType(iIndex)
 670:                ReDim Preserve alchChannel(iIndex)
 680:                alchChannel(iIndex) = lngChan
-690:                alchHandle(iIndex) = iChannelIndexInFile
+690:                alchIndexInFile(iIndex) = iChannelIndexInFile
 700:                alchDataType(iIndex) = DLLGXFileAccess.dataType
 710:                alchDeciPos(iIndex) = DLLGXFileAccess.deciPos
 720:                ReDim Preserve alchType(iIndex)
@@ -287,12 +287,12 @@ Partial Module DLLGXFileAccessFkt
 
 1000:               If includeList.Contains(lngChan.ToString) Then
 1010:                   iIndex = iIndex + 1
-1020:                   ReDim Preserve alchHandle(iIndex)
+1020:                   ReDim Preserve alchIndexInFile(iIndex)
 1030:                   ReDim Preserve alchDeciPos(iIndex)
 1040:                   ReDim Preserve alchDataType(iIndex)
 1050:                   ReDim Preserve alchChannel(iIndex)
 1060:                   alchChannel(iIndex) = lngChan
-1070:                   alchHandle(iIndex) = iChannelIndexInFile
+1070:                   alchIndexInFile(iIndex) = iChannelIndexInFile
 1080:                   alchDataType(iIndex) = DLLGXFileAccess.dataType
 1090:                   alchDeciPos(iIndex) = DLLGXFileAccess.deciPos
 1100:                   ReDim Preserve alchType(iIndex)
@@ -337,12 +337,12 @@ Partial Module DLLGXFileAccessFkt
 
 1370:               If Not excludeList.Contains(lngChan.ToString) Then
 1380:                   iIndex = iIndex + 1
-1390:                   ReDim Preserve alchHandle(iIndex)
+1390:                   ReDim Preserve alchIndexInFile(iIndex)
 1400:                   ReDim Preserve alchDeciPos(iIndex)
 1410:                   ReDim Preserve alchDataType(iIndex)
 1420:                   ReDim Preserve alchChannel(iIndex)
 1430:                   alchChannel(iIndex) = lngChan
-1440:                   alchHandle(iIndex) = iChannelIndexInFile
+1440:                   alchIndexInFile(iIndex) = iChannelIndexInFile
 1450:                   alchDataType(iIndex) = DLLGXFileAccess.dataType
 1460:                   alchDeciPos(iIndex) = DLLGXFileAccess.deciPos
 1470:                   ReDim Preserve alchType(iIndex)
@@ -364,40 +364,40 @@ Partial Module DLLGXFileAccessFkt
 
 1600:
 1610:
-1620:       iRealNumOfMainMeasValues = alldatasCSLevelX
+1620:       iRealNumOfMainMeasValues = iDataNum
 1630:
 1640:       lMaxArrayLength = iIndex + 1
 
-1650:       ReDim dblResult_MinNormalized(alldatasCSLevelX)
-1660:       ReDim dblResult_MaxNormalized(alldatasCSLevelX)
-1670:       ReDim strResult_MinNormalized(alldatasCSLevelX)
-1680:       ReDim strResult_MaxNormalized(alldatasCSLevelX)
-1690:       ReDim arrTimestampUTC(alldatasCSLevelX)
-1700:       ReDim obArrayTimeStampMSec(alldatasCSLevelX)
-1710:       ReDim objSmartDacDataInTimeStampANSI(alldatasCSLevelX)
-1720:       ReDim sDate(alldatasCSLevelX)
-1730:       ReDim sTime(alldatasCSLevelX)
-1740:       ReDim sTimeEasy(alldatasCSLevelX)
-1750:       ReDim sTimeMsec(alldatasCSLevelX)
+1650:       ReDim dblResult_MinNormalized(iDataNum)
+1660:       ReDim dblResult_MaxNormalized(iDataNum)
+1670:       ReDim strResult_MinNormalized(iDataNum)
+1680:       ReDim strResult_MaxNormalized(iDataNum)
+1690:       ReDim arrTimestampUTC(iDataNum)
+1700:       ReDim obArrayTimeStampMSec(iDataNum)
+1710:       ReDim arrTimestampSecMsec(iDataNum)
+1720:       ReDim sDate(iDataNum)
+1730:       ReDim sTime(iDataNum)
+1740:       ReDim sTimeEasy(iDataNum)
+1750:       ReDim sTimeMsec(iDataNum)
 1760:
-1770:       ReDim objSmartDacArrayAlarmStatus(alldatasCSLevelX)
-1780:       ReDim byteArray(alldatasCSLevelX)
-1790:       ReDim int_array_Status(alldatasCSLevelX)
+1770:       ReDim strDateTime(iDataNum)
+1780:       ReDim byteAlarmStatus(iDataNum)
+1790:       ReDim int_array_Status(iDataNum)
 1800:
 1810:
 1820:
 1830:
-1840:       objSmartDacDataInTimeStampANSI(0) = iStartTimeSecTotal.ToString() & iMeasDataCycleNode.ToString("000")
-1850:       obArrayTimeStampMSec(0) = iMeasDataCycleNode
+1840:       arrTimestampSecMsec(0) = iStartTimeSecTotal.ToString() & iStartTimeMsecTotal.ToString("000")
+1850:       obArrayTimeStampMSec(0) = iStartTimeMsecTotal
 1860:       lActTimeInSec = iStartTimeSecTotal
-1870:       lActTimeInMSec = iMeasDataCycleNode
-1880:       Call ConvertSmartDacRecorderTimeInSecToDateTime(lActTimeInSec, lActTimeInMSec, dtActDateTime, DLLGXFileAccess.dstFlag, DLLGXFileAccess.gxTimeZone, sDate(0), sTime(0), sTimeEasy(0), objSmartDacArrayAlarmStatus(0), sTimeMsec(0), arrTimestampUTC(0))
+1870:       lActTimeInMSec = iStartTimeMsecTotal
+1880:       Call ConvertSmartDacRecorderTimeInSecToDateTime(lActTimeInSec, lActTimeInMSec, dtActDateTime, DLLGXFileAccess.dstFlag, DLLGXFileAccess.gxTimeZone, sDate(0), sTime(0), sTimeEasy(0), strDateTime(0), sTimeMsec(0), arrTimestampUTC(0))
 
-1890:       For i = 1 To alldatasCSLevelX - 1
-1900:           objSmartDacDataInTimeStampANSI(i) = objSmartDacDataInTimeStampANSI(i - 1) + iActSerialNode
-1910:           lActTimeInSec = Left(objSmartDacDataInTimeStampANSI(i).ToString, objSmartDacDataInTimeStampANSI(i).ToString.Length - 3)
-1920:           lActTimeInMSec = Right(objSmartDacDataInTimeStampANSI(i).ToString, 3)
-1930:           Call ConvertSmartDacRecorderTimeInSecToDateTime(lActTimeInSec, lActTimeInMSec, dtActDateTime, DLLGXFileAccess.dstFlag, DLLGXFileAccess.gxTimeZone, sDate(i), sTime(i), sTimeEasy(i), objSmartDacArrayAlarmStatus(i), sTimeMsec(i), arrTimestampUTC(i))
+1890:       For i = 1 To iDataNum - 1
+1900:           arrTimestampSecMsec(i) = arrTimestampSecMsec(i - 1) + iScanInterval
+1910:           lActTimeInSec = Left(arrTimestampSecMsec(i).ToString, arrTimestampSecMsec(i).ToString.Length - 3)
+1920:           lActTimeInMSec = Right(arrTimestampSecMsec(i).ToString, 3)
+1930:           Call ConvertSmartDacRecorderTimeInSecToDateTime(lActTimeInSec, lActTimeInMSec, dtActDateTime, DLLGXFileAccess.dstFlag, DLLGXFileAccess.gxTimeZone, sDate(i), sTime(i), sTimeEasy(i), strDateTime(i), sTimeMsec(i), arrTimestampUTC(i))
 1940:           obArrayTimeStampMSec(i) = lActTimeInMSec
 1950:
             Next
@@ -412,15 +412,15 @@ Partial Module DLLGXFileAccessFkt
 2060:       For i = 0 To lMaxArrayLength - 1
                 ' Cleared per channel, so slots that a channel's reader leaves unfilled hold no
                 ' value of the channel before.
-2020:           ReDim dblResult_MinNormalized(alldatasCSLevelX)
-2030:           ReDim dblResult_MaxNormalized(alldatasCSLevelX)
-2040:           ReDim strResult_MinNormalized(alldatasCSLevelX)
-2050:           ReDim strResult_MaxNormalized(alldatasCSLevelX)
-2070:           DLLGXFileAccess.chIdxInFile = CInt(Val(alchHandle(i)))
+2020:           ReDim dblResult_MinNormalized(iDataNum)
+2030:           ReDim dblResult_MaxNormalized(iDataNum)
+2040:           ReDim strResult_MinNormalized(iDataNum)
+2050:           ReDim strResult_MaxNormalized(iDataNum)
+2070:           DLLGXFileAccess.chIdxInFile = CInt(Val(alchIndexInFile(i)))
 
-2080:           If bChannelTypMeasAndMath Then
+2080:           If bOneValuePerSample Then
 2090:               If alchDataType(i) = DLLGXFileAccess.DLLGXFA_DATATYPE_Bool Then
-2100:                   arrBoolValues = DllGXFAGetBoolDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
+2100:                   arrBoolValues = DllGXFAGetBoolDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bOneValuePerSample)
 2110:                   For j = 0 To DLLGXFileAccess.realNum - 1
 2120:                       dblResult_MinNormalized(j) = Convert.ToInt32(arrBoolValues.GetValue(j))
 2130:                       dblResult_MaxNormalized(j) = dblResult_MinNormalized(j)
@@ -430,7 +430,7 @@ Partial Module DLLGXFileAccessFkt
                         Next
 2170:
                     ElseIf alchDataType(i) = DLLGXFileAccess.DLLGXFA_DATATYPE_Short Then
-2180:                   arrShortValues = DllGXFAGetShortDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
+2180:                   arrShortValues = DllGXFAGetShortDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bOneValuePerSample)
 2190:                   For j = 0 To DLLGXFileAccess.realNum - 1
 2200:                       dblResult_MinNormalized(j) = Convert.ToInt32(arrShortValues.GetValue(j)) / 10 ^ alchDeciPos(i)
 2210:                       dblResult_MaxNormalized(j) = dblResult_MinNormalized(j)
@@ -440,7 +440,7 @@ Partial Module DLLGXFileAccessFkt
                         Next
 2250:
                     Else
-2260:                   arrLongValues = DllGXFAGetLongDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
+2260:                   arrLongValues = DllGXFAGetLongDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bOneValuePerSample)
 2270:                   For j = 0 To DLLGXFileAccess.realNum - 1
 2280:                       dblResult_MinNormalized(j) = Convert.ToInt32(arrLongValues.GetValue(j)) / 10 ^ alchDeciPos(i)
 2290:                       dblResult_MaxNormalized(j) = dblResult_MinNormalized(j)
@@ -454,8 +454,8 @@ Partial Module DLLGXFileAccessFkt
                 Else
 2350:               k = 0
 2360:               If alchDataType(i) = DLLGXFileAccess.DLLGXFA_DATATYPE_Bool Then
-2370:                   arrBoolValues = DllGXFAGetBoolDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
-2380:                   For j = 0 To alldatasCSLevelX - 1
+2370:                   arrBoolValues = DllGXFAGetBoolDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bOneValuePerSample)
+2380:                   For j = 0 To iDataNum - 1
 2390:                       k = j * 2
 2400:                       dblResult_MinNormalized(j) = Convert.ToInt32(arrBoolValues.GetValue(k))
 2410:                       dblResult_MaxNormalized(j) = Convert.ToInt32(arrBoolValues.GetValue(k + 1))
@@ -465,8 +465,8 @@ Partial Module DLLGXFileAccessFkt
                         Next
 2450:
                     ElseIf alchDataType(i) = DLLGXFileAccess.DLLGXFA_DATATYPE_Short Then
-2460:                   arrShortValues = DllGXFAGetShortDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
-2470:                   For j = 0 To alldatasCSLevelX - 1
+2460:                   arrShortValues = DllGXFAGetShortDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bOneValuePerSample)
+2470:                   For j = 0 To iDataNum - 1
 2480:                       k = j * 2
 2490:                       dblResult_MinNormalized(j) = Convert.ToInt32(arrShortValues.GetValue(k)) / 10 ^ alchDeciPos(i)
 2500:                       dblResult_MaxNormalized(j) = Convert.ToInt32(arrShortValues.GetValue(k + 1)) / 10 ^ alchDeciPos(i)
@@ -476,8 +476,8 @@ Partial Module DLLGXFileAccessFkt
                         Next
 2540:
                     Else
-2550:                   arrLongValues = DllGXFAGetLongDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
-2560:                   For j = 0 To alldatasCSLevelX - 1
+2550:                   arrLongValues = DllGXFAGetLongDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bOneValuePerSample)
+2560:                   For j = 0 To iDataNum - 1
 2570:                       k = j * 2
 2580:                       dblResult_MinNormalized(j) = Convert.ToInt32(arrLongValues.GetValue(k)) / 10 ^ alchDeciPos(i)
 2590:                       dblResult_MaxNormalized(j) = Convert.ToInt32(arrLongValues.GetValue(k + 1)) / 10 ^ alchDeciPos(i)
@@ -491,20 +491,20 @@ Partial Module DLLGXFileAccessFkt
                 End If
 2650:
 
-2660:           arrAlarmValues = DllGXFAGetAlarmDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
-2670:           For j = 0 To alldatasCSLevelX - 1
-2680:               byteArray(j) = CByte(Convert.ToString(arrAlarmValues.GetValue(j)))
+2660:           arrAlarmValues = DllGXFAGetAlarmDataEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bOneValuePerSample)
+2670:           For j = 0 To iDataNum - 1
+2680:               byteAlarmStatus(j) = CByte(Convert.ToString(arrAlarmValues.GetValue(j)))
 2690:
                 Next
 2700:
 
-2710:           arrStatusValues = DllGXFAGetStatusEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bChannelTypMeasAndMath)
-2720:           For j = 0 To alldatasCSLevelX - 1
+2710:           arrStatusValues = DllGXFAGetStatusEx(lHandleX, DLLGXFileAccess.chIdxInFile, 0, iRealNumOfMainMeasValues, DLLGXFileAccess.realNum, bOneValuePerSample)
+2720:           For j = 0 To iDataNum - 1
 2730:               int_array_Status(j) = Convert.ToInt32(arrStatusValues.GetValue(j))
 2740:
                 Next
 
-2750:           For j = 0 To alldatasCSLevelX - 1
+2750:           For j = 0 To iDataNum - 1
 2760:               dynMeasValues = New cls_ListMeasurementValues
 2770:               dynMeasValues.lSerial = DLLGXFileAccess.startSerial.low + j
 
@@ -532,10 +532,10 @@ Partial Module DLLGXFileAccessFkt
 2950:                   strResult_MinNormalized(j) = "DEMO"
 2960:                   strResult_MaxNormalized(j) = "DEMO"
 2970:                   sDate(j) = "DEMO"
-2980:                   objSmartDacArrayAlarmStatus(j) = "DEMO"
+2980:                   strDateTime(j) = "DEMO"
 2990:                   sTime(j) = "DEMO"
 3000:                   sTimeEasy(j) = "DEMO"
-3010:                   byteArray(j) = 0
+3010:                   byteAlarmStatus(j) = 0
 3020:
                     End If
 
@@ -548,7 +548,7 @@ Partial Module DLLGXFileAccessFkt
 3090:
                     End If
 
-3100:               dynMeasValues.AlarmStatus = byteArray(j)
+3100:               dynMeasValues.AlarmStatus = byteAlarmStatus(j)
 3110:               dynMeasValues.Channel = alchChannel(i)
 3120:               dynMeasValues.ChannelIndex = DLLGXFileAccess.chIdxInFile
 3130:               dynMeasValues.ValueMin = dblResult_MinNormalized(j)
@@ -558,10 +558,10 @@ Partial Module DLLGXFileAccessFkt
 3170:               dynMeasValues.DecPoint = alchDeciPos(i)
 3180:               dynMeasValues.lTimeInSec = arrTimestampUTC(j)
 3190:               dynMeasValues.lTimeInMSec = obArrayTimeStampMSec(j)
-3200:               dynMeasValues.lTimeInSecMsec = objSmartDacDataInTimeStampANSI(j)
+3200:               dynMeasValues.lTimeInSecMsec = arrTimestampSecMsec(j)
 3210:               dynMeasValues.sDate = sDate(j)
-3220:               dynMeasValues.sDateTime = objSmartDacArrayAlarmStatus(j)
-3221:               If Date.TryParse(objSmartDacArrayAlarmStatus(j), dtParsedDateTime) Then
+3220:               dynMeasValues.sDateTime = strDateTime(j)
+3221:               If Date.TryParse(strDateTime(j), dtParsedDateTime) Then
                         ' dtDateTime is not set when the text does not parse, as in demo rows
                         ' holding "DEMO".
                         dynMeasValues.dtDateTime = dtParsedDateTime
