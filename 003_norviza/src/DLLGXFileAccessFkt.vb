@@ -1,7 +1,6 @@
 Imports System
 Imports System.Text
 
-Imports norviza.Sessiondata
 Imports System.Reflection
 Imports System.Runtime.InteropServices
 
