@@ -381,20 +381,20 @@ Module DllMXFileAccess
 190:        Dim lColor As Integer
 200:
 210:
-220:        Dim i As Integer = CInt(lhandle)
+220:        Dim lReadHandle As Integer = CInt(lhandle)
 230:        If lhandle = 0 Then
                 ' A zero handle makes this method open the file and close it at the end. The
                 ' handle arrives as Long, and CInt throws outside the Integer range.
-                DllMXOpenReadFile(sFileName, i)
+                DllMXOpenReadFile(sFileName, lReadHandle)
             End If
-240:        DllMXGetFileHeader(i, fileType, fileStatus, dst, timezonesec, post, creator, GUID(0), FileNo, startReason, _
+240:        DllMXGetFileHeader(lReadHandle, fileType, fileStatus, dst, timezonesec, post, creator, GUID(0), FileNo, startReason, _
                                stopReason, startPCTime, endPCTime, startTime, startmsec, endTime, endmsec, timeChg, _
                                commentSize, channelNum, alarmPerCh, groupNum, dispChNumPerGroup, markNum, refGUID(0), _
                                refFileNum, unitNum)
             'groups
 250:        For j As Integer = 0 To groupNum - 1
 260:            groupName.Value = ""
-270:            DllMXGetFileGroupName(i, j, groupName.Value)
+270:            DllMXGetFileGroupName(lReadHandle, j, groupName.Value)
 280:            ReDim Preserve arGroupName(j)
 290:            ReDim Preserve arGroupChannelCount(j)
 300:            ReDim Preserve arGroupChannel(j)
@@ -405,11 +405,11 @@ Module DllMXFileAccess
                 ' CShort(channelNo) throws an OverflowException above 32767, which ends the whole
                 ' read through the Catch.
                 For k As Integer = 0 To 19
-340:                DllMXGetFileGroupChInfo(i, groupIndex, k, show, channelNo, yaxisShow, yaxisType, dispFormat, meterType, min, max, minPos, maxPos, tripAShow, tripBShow, tripA, tripB, lColor)
+340:                DllMXGetFileGroupChInfo(lReadHandle, groupIndex, k, show, channelNo, yaxisShow, yaxisType, dispFormat, meterType, min, max, minPos, maxPos, tripAShow, tripBShow, tripA, tripB, lColor)
 350:                localChIndex = channelNo
 360:                If localChIndex >= 0 Then
 370:                    chIndex = localChIndex
-380:                    DllMXGetFileChannelInfo(i, chIndex, chType, channelNo, tagNo.Value, tagComment.Value, Unit.Value, unitNo, fifoNo, fifoChNo, decimalPoint, originMin, originMax, min, max, rangeMin, rangeMax)
+380:                    DllMXGetFileChannelInfo(lReadHandle, chIndex, chType, channelNo, tagNo.Value, tagComment.Value, Unit.Value, unitNo, fifoNo, fifoChNo, decimalPoint, originMin, originMax, min, max, rangeMin, rangeMax)
 390:                    shortChNo = CShort(channelNo)
 400:                    arGroupChannel(j) &= shortChNo & ","
                         arGroupChannelCount(j) += 1
@@ -421,7 +421,7 @@ Module DllMXFileAccess
             Next j
             'close handle
 440:        If lhandle = 0 Then
-                DllMXCloseReadFile(i)
+                DllMXCloseReadFile(lReadHandle)
             End If
 450:
         Catch ex As Exception
@@ -857,13 +857,13 @@ Module DllMXFileAccess
 20:
 30:
             'create and read handle
-40:         Dim i As Integer = lHandle
+40:         Dim lReadHandle As Integer = lHandle
 50:         If lHandle = 0 Then
-                DllMXOpenReadFile(sFileName, i)
+                DllMXOpenReadFile(sFileName, lReadHandle)
             End If
-60:         DllMXGetFileAlarmInfo(i, chIndex, alarmNo, alarmType, onValue, offValue)
+60:         DllMXGetFileAlarmInfo(lReadHandle, chIndex, alarmNo, alarmType, onValue, offValue)
 70:         If lHandle = 0 Then
-                DllMXCloseReadFile(i)
+                DllMXCloseReadFile(lReadHandle)
             End If
 80:         lAlarmChannelNo = chIndex + 1
 90:         Select Case alarmType
@@ -938,11 +938,11 @@ Module DllMXFileAccess
 20:
 30:
             'create and read handle
-40:         Dim i As Integer = lHandle
+40:         Dim lReadHandle As Integer = lHandle
 50:         If lHandle = 0 Then
-                returnValue = DllMXOpenReadFile(sFileName, i)
+                returnValue = DllMXOpenReadFile(sFileName, lReadHandle)
             End If
-60:         returnValue = DllMXGetFileMarkData(i, MarkNo, markType, markGroup, markColor, markPCTime, markString.Value)
+60:         returnValue = DllMXGetFileMarkData(lReadHandle, MarkNo, markType, markGroup, markColor, markPCTime, markString.Value)
 70:         Select Case markType
                 Case DllMX_MXMARK_None
                     sMarkDataType = "None"
@@ -998,7 +998,7 @@ Module DllMXFileAccess
             '*******************************************************************************
             'close handle
 260:        If lHandle = 0 Then
-                DllMXCloseReadFile(i)
+                DllMXCloseReadFile(lReadHandle)
             End If
 270:
         Catch ex As Exception
