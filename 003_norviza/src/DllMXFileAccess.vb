@@ -1041,7 +1041,7 @@ Module DllMXFileAccess
 140:
 150:        Dim dataPCTime(dataNums) As MXInt64
 160:
-170:        Dim datammxtime(dataNums) As Integer
+170:        Dim dataMXTime(dataNums) As Integer
 180:
 190:        Dim datamxmsec(dataNums) As Integer
 200:
@@ -1065,7 +1065,7 @@ Module DllMXFileAccess
 360:            Dim mxShChNo As Short = CShort(i - 1)
                 'Check for ShortData (Type 2) (MX100)
 370:            If (lChannelDataType(i) And DllMX_MXCHTYPE_SizeMask) = DllMX_MXCHTYPE_Short Then
-380:                DllMXGetFileFifoShortData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), shortData(0))
+380:                DllMXGetFileFifoShortData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), shortData(0))
 390:                For k = 0 To iValidNum - 1
 400:                    dDatamin(k + 1, i) = AddDecimal(shortData(k), iDecPoint(i))
 410:
@@ -1074,14 +1074,14 @@ Module DllMXFileAccess
                 ElseIf (lChannelDataType(i) And DllMX_MXCHTYPE_SizeMask) = DllMX_MXCHTYPE_Long Then
                     'IF this is NOT a FLOAT measurement
 430:                If (lChannelDataType(i) And DllMX_MXCHTYPE_FloatMask) <> DllMX_MXCHTYPE_FloatMask Then
-440:                    DllMXGetFileFifoLongData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), intData(0))
+440:                    DllMXGetFileFifoLongData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), intData(0))
 450:                    For k = 0 To iValidNum - 1
 460:                        dDatamin(k + 1, i) = AddDecimal(intData(k), iDecPoint(i))
 470:
                         Next k
 480:
                     Else
-490:                    DllMXGetFileFifoFloatData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), floatData(0))
+490:                    DllMXGetFileFifoFloatData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), floatData(0))
 500:                    For k = 0 To iValidNum - 1
 510:                        dDatamin(k + 1, i) = AddDecimal(CInt(floatData(k)), iDecPoint(i))
 520:
@@ -1661,7 +1661,7 @@ Module DllMXFileAccess
 1050:
 1060:       Dim dataPCTime(dataNums) As MXInt64
 1070:
-1080:       Dim datammxtime(dataNums) As Integer
+1080:       Dim dataMXTime(dataNums) As Integer
 1090:
 1100:       Dim datamxmsec(dataNums) As Integer
 1110:
@@ -1733,16 +1733,16 @@ Module DllMXFileAccess
 1690:           Dim shChIndex As Short = CShort(sChIndex(i))
 1700:           DllMXGetFileChannelInfo(mxHandle, shChIndex, chType, channelNo, tagNo.Value, tagComment.Value, Unit.Value, unitNo, fifoNo, fifoChNo, decimalPoint, originMin, originMax, min, max, rangeMin, rangeMax)
 1710:           If (lChDataType(i) And DllMX_MXCHTYPE_SizeMask) = DllMX_MXCHTYPE_Short Then
-1720:               DllMXGetFileFifoShortData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), shortData(0))
+1720:               DllMXGetFileFifoShortData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), shortData(0))
 1730:               iDataType = 0
 1740:
                 ElseIf (lChDataType(i) And DllMX_MXCHTYPE_SizeMask) = DllMX_MXCHTYPE_Long Then
 1750:               If (lChDataType(i) And DllMX_MXCHTYPE_FloatMask) <> DllMX_MXCHTYPE_FloatMask Then
-1760:                   DllMXGetFileFifoLongData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), intData(0))
+1760:                   DllMXGetFileFifoLongData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), intData(0))
 1770:                   iDataType = 1
 1780:
                     Else
-1790:                   DllMXGetFileFifoFloatData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), floatData(0))
+1790:                   DllMXGetFileFifoFloatData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), floatData(0))
 1800:                   iDataType = 2
 1810:
                     End If
