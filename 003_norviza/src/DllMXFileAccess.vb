@@ -531,8 +531,8 @@ Module DllMXFileAccess
 280:
             End Select
 290:        Select Case creator
-                ' MX and STDLogger both show "MX100". MXGetFileElements repeats this table with
-                ' the literal numbers 0 to 6, so change both together.
+                ' MX and STDLogger both show "MX100". MXGetFileElements repeats this table, so
+                ' change both together.
                 Case DllMX_MXFCREATOR_None
                     sCreator = "Unknown"
 300:
@@ -758,27 +758,26 @@ Module DllMXFileAccess
 110:        ti_F = fkt_StrFilter(comment.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
 120:
 130:        Select Case creator
-                ' Literal numbers mirror the DllMX_MXFCREATOR constants and the texts in
-                ' MXGetInfo.
-                Case 0
+                ' The same texts as in MXGetInfo.
+                Case DllMX_MXFCREATOR_None
                     sTIF = "Unknown"
 140:
-                Case 1
+                Case DllMX_MXFCREATOR_MX
                     sTIF = "MX100"
 150:
-                Case 2
+                Case DllMX_MXFCREATOR_STDLogger
                     sTIF = "MX100"
 160:
-                Case 3
+                Case DllMX_MXFCREATOR_EXTLogger
                     sTIF = "MXLOGGER"
 170:
-                Case 4
+                Case DllMX_MXFCREATOR_Composer
                     sTIF = "File Composer"
 180:
-                Case 5
+                Case DllMX_MXFCREATOR_Viewer
                     sTIF = "Data Viewer"
 190:
-                Case 6
+                Case DllMX_MXFCREATOR_MW
                     sTIF = "MW100"
 200:
                 Case Else
@@ -1566,19 +1565,19 @@ Module DllMXFileAccess
             '***********************************************************
 320:        DllMXGetFileHeader(mxHandle, fileType, fileStatus, dst, timezonesec, post, creator, GUID(0), FileNo, startReason, stopReason, startPCTime, endPCTime, startTime, startmsec, endTime, endmsec, timeChg, commentSize, channelNum, alarmPerCh, groupNum, dispChNumPerGroup, markNum, refGUID(0), refFileNum, unitNum)
 330:        Select Case creator
-                Case 0
+                Case DllMX_MXFCREATOR_None
 340:
-                Case 1
+                Case DllMX_MXFCREATOR_MX
 350:
-                Case 2
+                Case DllMX_MXFCREATOR_STDLogger
 360:
-                Case 3
+                Case DllMX_MXFCREATOR_EXTLogger
 370:
-                Case 4
+                Case DllMX_MXFCREATOR_Composer
 380:
-                Case 5
+                Case DllMX_MXFCREATOR_Viewer
 390:
-                Case 6
+                Case DllMX_MXFCREATOR_MW
 400:
                 Case Else
 410:
