@@ -733,7 +733,7 @@ Module DllMXFileAccess
     Friend Function MXGetFileElements(ByVal lHandle As Integer, _
                                       ByVal sFileName As String) As Array
 10:     Dim arData(,) As String
-20:     Dim sTIF As String
+20:     Dim sCreator As String
         ' Filled by DllMXtoDateTime from startTime. ti_YY keeps the last two digits of the year
         ' (2023 gives "23", 5 gives "05"). ti_YYYY rebuilds the century with a pivot at 70, so
         ' years 1970 to 2069 come back unchanged.
@@ -760,31 +760,31 @@ Module DllMXFileAccess
 130:        Select Case creator
                 ' The same texts as in MXGetInfo.
                 Case DllMX_MXFCREATOR_None
-                    sTIF = "Unknown"
+                    sCreator = "Unknown"
 140:
                 Case DllMX_MXFCREATOR_MX
-                    sTIF = "MX100"
+                    sCreator = "MX100"
 150:
                 Case DllMX_MXFCREATOR_STDLogger
-                    sTIF = "MX100"
+                    sCreator = "MX100"
 160:
                 Case DllMX_MXFCREATOR_EXTLogger
-                    sTIF = "MXLOGGER"
+                    sCreator = "MXLOGGER"
 170:
                 Case DllMX_MXFCREATOR_Composer
-                    sTIF = "File Composer"
+                    sCreator = "File Composer"
 180:
                 Case DllMX_MXFCREATOR_Viewer
-                    sTIF = "Data Viewer"
+                    sCreator = "Data Viewer"
 190:
                 Case DllMX_MXFCREATOR_MW
-                    sTIF = "MW100"
+                    sCreator = "MW100"
 200:
                 Case Else
-                    sTIF = "-" & Trim(Str(creator)) & "-"
+                    sCreator = "-" & Trim(Str(creator)) & "-"
 210:
             End Select
-220:        ti_R = sTIF
+220:        ti_R = sCreator
             'Unit 0  fifo 0  Read to get original FileNo
 230:        DllMXGetFileUnitHeader(handle, 0, unitType, serialNo, sessionNo, fifoNum)
 240:        DllMXSerialToString(serialNo, serialNoStr.Value)
