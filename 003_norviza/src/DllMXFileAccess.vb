@@ -1095,35 +1095,34 @@ Module DllMXFileAccess
 560:            If lAlarmPerCh > 0 Then
 570:                For k = 0 To (iValidNum - 1)
 580:                    Select Case dataStatus(k)
-                            ' Codes 1 to 6 are the DllMX_MXALARM values, and 7 and 8 are the delay
-                            ' types also mapped in MXGetAlarmInfo. sBuff keeps its last text,
-                            ' starting from "", so a status outside 0 to 8, such as &H101, repeats
-                            ' the previous record's text.
-                            Case 0
+                            ' The alarm types as in MXGetAlarmInfo, with the delay types 7 and 8.
+                            ' sBuff keeps its last text, starting from "", so a status outside 0
+                            ' to 8, such as &H101, repeats the previous record's text.
+                            Case DllMX_MXALARM_None
 590:
 600:                            sBuff = "OFF"
 610:
-                            Case 1
+                            Case DllMX_MXALARM_High
 620:
 630:                            sBuff = "H"
 640:
-                            Case 2
+                            Case DllMX_MXALARM_Low
 650:
 660:                            sBuff = "L"
 670:
-                            Case 3
+                            Case DllMX_MXALARM_DiffHigh
 680:
 690:                            sBuff = "dH"
 700:
-                            Case 4
+                            Case DllMX_MXALARM_DiffLow
 710:
 720:                            sBuff = "dL"
 730:
-                            Case 5
+                            Case DllMX_MXALARM_RateHigh
 740:
 750:                            sBuff = "rH"
 760:
-                            Case 6
+                            Case DllMX_MXALARM_RateLow
 770:
 780:                            sBuff = "rL"
 790:
