@@ -1168,7 +1168,7 @@ Module DllMXFileAccess
 1110:       sDate(iDummy) = d1.ToShortDateString
 1120:       sTimeEasy(iDummy) = d1.ToLongTimeString
 1130:       sTimeMsec(iDummy) = PCTimeEasy.ToString("000")
-1140:       sTime(iDummy) = sTimeEasy(iDummy).ToString & "." & PCTimeEasy.ToString("000")
+1140:       sTime(iDummy) = sTimeEasy(iDummy) & "." & PCTimeEasy.ToString("000")
 1150:       For iDummy = 1 To iValidNum - 1
 1160:           PCTime = PCTime + mxTimeSec
 1170:           PCTimeEasy = PCTimeEasy + mxTimeMSec
@@ -1180,7 +1180,7 @@ Module DllMXFileAccess
 1190:           sDate(iDummy) = d2.ToShortDateString
 1200:           sTimeEasy(iDummy) = d2.ToLongTimeString
 1210:           sTimeMsec(iDummy) = PCTimeEasy.ToString("000")
-1220:           sTime(iDummy) = sTimeEasy(iDummy).ToString & "." & PCTimeEasy.ToString("000")
+1220:           sTime(iDummy) = sTimeEasy(iDummy) & "." & PCTimeEasy.ToString("000")
 1230:
             Next
             'close handle
@@ -1325,7 +1325,7 @@ Module DllMXFileAccess
         'fkt converts MX format of time in msec to formated hh:mm:ss.msec
         Dim hourHH, minuteMM, secSS As Integer
         Dim dateDD, dateMM, dateYY As Integer
-        Dim d As Object 'Date
+        Dim d As Date
         DllMXtoDateTime(timeSec, dateYY, dateMM, dateDD, hourHH, minuteMM, secSS)
 
         'create formatted tags
@@ -1479,7 +1479,7 @@ Module DllMXFileAccess
                 ' AppendLine writes CR LF, and splitting on LF alone leaves each item with a
                 ' trailing carriage return.
                 For Each sLine As String In Split(sbDebug.ToString, vbLf)
-1470:               .Add(sLine.ToString)
+1470:               .Add(sLine)
                 Next
 1480:
             End With
