@@ -381,20 +381,20 @@ Module DllMXFileAccess
 190:        Dim lColor As Integer
 200:
 210:
-220:        Dim i As Integer = CInt(lhandle)
+220:        Dim lReadHandle As Integer = CInt(lhandle)
 230:        If lhandle = 0 Then
                 ' A zero handle makes this method open the file and close it at the end. The
                 ' handle arrives as Long, and CInt throws outside the Integer range.
-                DllMXOpenReadFile(sFileName, i)
+                DllMXOpenReadFile(sFileName, lReadHandle)
             End If
-240:        DllMXGetFileHeader(i, fileType, fileStatus, dst, timezonesec, post, creator, GUID(0), FileNo, startReason, _
+240:        DllMXGetFileHeader(lReadHandle, fileType, fileStatus, dst, timezonesec, post, creator, GUID(0), FileNo, startReason, _
                                stopReason, startPCTime, endPCTime, startTime, startmsec, endTime, endmsec, timeChg, _
                                commentSize, channelNum, alarmPerCh, groupNum, dispChNumPerGroup, markNum, refGUID(0), _
                                refFileNum, unitNum)
             'groups
 250:        For j As Integer = 0 To groupNum - 1
 260:            groupName.Value = ""
-270:            DllMXGetFileGroupName(i, j, groupName.Value)
+270:            DllMXGetFileGroupName(lReadHandle, j, groupName.Value)
 280:            ReDim Preserve arGroupName(j)
 290:            ReDim Preserve arGroupChannelCount(j)
 300:            ReDim Preserve arGroupChannel(j)
@@ -405,11 +405,11 @@ Module DllMXFileAccess
                 ' CShort(channelNo) throws an OverflowException above 32767, which ends the whole
                 ' read through the Catch.
                 For k As Integer = 0 To 19
-340:                DllMXGetFileGroupChInfo(i, groupIndex, k, show, channelNo, yaxisShow, yaxisType, dispFormat, meterType, min, max, minPos, maxPos, tripAShow, tripBShow, tripA, tripB, lColor)
+340:                DllMXGetFileGroupChInfo(lReadHandle, groupIndex, k, show, channelNo, yaxisShow, yaxisType, dispFormat, meterType, min, max, minPos, maxPos, tripAShow, tripBShow, tripA, tripB, lColor)
 350:                localChIndex = channelNo
 360:                If localChIndex >= 0 Then
 370:                    chIndex = localChIndex
-380:                    DllMXGetFileChannelInfo(i, chIndex, chType, channelNo, tagNo.Value, tagComment.Value, Unit.Value, unitNo, fifoNo, fifoChNo, decimalPoint, originMin, originMax, min, max, rangeMin, rangeMax)
+380:                    DllMXGetFileChannelInfo(lReadHandle, chIndex, chType, channelNo, tagNo.Value, tagComment.Value, Unit.Value, unitNo, fifoNo, fifoChNo, decimalPoint, originMin, originMax, min, max, rangeMin, rangeMax)
 390:                    shortChNo = CShort(channelNo)
 400:                    arGroupChannel(j) &= shortChNo & ","
                         arGroupChannelCount(j) += 1
@@ -421,7 +421,7 @@ Module DllMXFileAccess
             Next j
             'close handle
 440:        If lhandle = 0 Then
-                DllMXCloseReadFile(i)
+                DllMXCloseReadFile(lReadHandle)
             End If
 450:
         Catch ex As Exception
@@ -531,8 +531,8 @@ Module DllMXFileAccess
 280:
             End Select
 290:        Select Case creator
-                ' MX and STDLogger both show "MX100". MXGetFileElements repeats this table with
-                ' the literal numbers 0 to 6, so change both together.
+                ' MX and STDLogger both show "MX100". MXGetFileElements repeats this table, so
+                ' change both together.
                 Case DllMX_MXFCREATOR_None
                     sCreator = "Unknown"
 300:
@@ -733,7 +733,7 @@ Module DllMXFileAccess
     Friend Function MXGetFileElements(ByVal lHandle As Integer, _
                                       ByVal sFileName As String) As Array
 10:     Dim arData(,) As String
-20:     Dim sTIF As String
+20:     Dim sCreator As String
         ' Filled by DllMXtoDateTime from startTime. ti_YY keeps the last two digits of the year
         ' (2023 gives "23", 5 gives "05"). ti_YYYY rebuilds the century with a pivot at 70, so
         ' years 1970 to 2069 come back unchanged.
@@ -758,34 +758,33 @@ Module DllMXFileAccess
 110:        ti_F = fkt_StrFilter(comment.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
 120:
 130:        Select Case creator
-                ' Literal numbers mirror the DllMX_MXFCREATOR constants and the texts in
-                ' MXGetInfo.
-                Case 0
-                    sTIF = "Unknown"
+                ' The same texts as in MXGetInfo.
+                Case DllMX_MXFCREATOR_None
+                    sCreator = "Unknown"
 140:
-                Case 1
-                    sTIF = "MX100"
+                Case DllMX_MXFCREATOR_MX
+                    sCreator = "MX100"
 150:
-                Case 2
-                    sTIF = "MX100"
+                Case DllMX_MXFCREATOR_STDLogger
+                    sCreator = "MX100"
 160:
-                Case 3
-                    sTIF = "MXLOGGER"
+                Case DllMX_MXFCREATOR_EXTLogger
+                    sCreator = "MXLOGGER"
 170:
-                Case 4
-                    sTIF = "File Composer"
+                Case DllMX_MXFCREATOR_Composer
+                    sCreator = "File Composer"
 180:
-                Case 5
-                    sTIF = "Data Viewer"
+                Case DllMX_MXFCREATOR_Viewer
+                    sCreator = "Data Viewer"
 190:
-                Case 6
-                    sTIF = "MW100"
+                Case DllMX_MXFCREATOR_MW
+                    sCreator = "MW100"
 200:
                 Case Else
-                    sTIF = "-" & Trim(Str(creator)) & "-"
+                    sCreator = "-" & Trim(Str(creator)) & "-"
 210:
             End Select
-220:        ti_R = sTIF
+220:        ti_R = sCreator
             'Unit 0  fifo 0  Read to get original FileNo
 230:        DllMXGetFileUnitHeader(handle, 0, unitType, serialNo, sessionNo, fifoNum)
 240:        DllMXSerialToString(serialNo, serialNoStr.Value)
@@ -857,13 +856,13 @@ Module DllMXFileAccess
 20:
 30:
             'create and read handle
-40:         Dim i As Integer = lHandle
+40:         Dim lReadHandle As Integer = lHandle
 50:         If lHandle = 0 Then
-                DllMXOpenReadFile(sFileName, i)
+                DllMXOpenReadFile(sFileName, lReadHandle)
             End If
-60:         DllMXGetFileAlarmInfo(i, chIndex, alarmNo, alarmType, onValue, offValue)
+60:         DllMXGetFileAlarmInfo(lReadHandle, chIndex, alarmNo, alarmType, onValue, offValue)
 70:         If lHandle = 0 Then
-                DllMXCloseReadFile(i)
+                DllMXCloseReadFile(lReadHandle)
             End If
 80:         lAlarmChannelNo = chIndex + 1
 90:         Select Case alarmType
@@ -938,11 +937,11 @@ Module DllMXFileAccess
 20:
 30:
             'create and read handle
-40:         Dim i As Integer = lHandle
+40:         Dim lReadHandle As Integer = lHandle
 50:         If lHandle = 0 Then
-                returnValue = DllMXOpenReadFile(sFileName, i)
+                returnValue = DllMXOpenReadFile(sFileName, lReadHandle)
             End If
-60:         returnValue = DllMXGetFileMarkData(i, MarkNo, markType, markGroup, markColor, markPCTime, markString.Value)
+60:         returnValue = DllMXGetFileMarkData(lReadHandle, MarkNo, markType, markGroup, markColor, markPCTime, markString.Value)
 70:         Select Case markType
                 Case DllMX_MXMARK_None
                     sMarkDataType = "None"
@@ -998,7 +997,7 @@ Module DllMXFileAccess
             '*******************************************************************************
             'close handle
 260:        If lHandle = 0 Then
-                DllMXCloseReadFile(i)
+                DllMXCloseReadFile(lReadHandle)
             End If
 270:
         Catch ex As Exception
@@ -1041,7 +1040,7 @@ Module DllMXFileAccess
 140:
 150:        Dim dataPCTime(dataNums) As MXInt64
 160:
-170:        Dim datammxtime(dataNums) As Integer
+170:        Dim dataMXTime(dataNums) As Integer
 180:
 190:        Dim datamxmsec(dataNums) As Integer
 200:
@@ -1065,7 +1064,7 @@ Module DllMXFileAccess
 360:            Dim mxShChNo As Short = CShort(i - 1)
                 'Check for ShortData (Type 2) (MX100)
 370:            If (lChannelDataType(i) And DllMX_MXCHTYPE_SizeMask) = DllMX_MXCHTYPE_Short Then
-380:                DllMXGetFileFifoShortData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), shortData(0))
+380:                DllMXGetFileFifoShortData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), shortData(0))
 390:                For k = 0 To iValidNum - 1
 400:                    dDatamin(k + 1, i) = AddDecimal(shortData(k), iDecPoint(i))
 410:
@@ -1074,14 +1073,14 @@ Module DllMXFileAccess
                 ElseIf (lChannelDataType(i) And DllMX_MXCHTYPE_SizeMask) = DllMX_MXCHTYPE_Long Then
                     'IF this is NOT a FLOAT measurement
 430:                If (lChannelDataType(i) And DllMX_MXCHTYPE_FloatMask) <> DllMX_MXCHTYPE_FloatMask Then
-440:                    DllMXGetFileFifoLongData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), intData(0))
+440:                    DllMXGetFileFifoLongData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), intData(0))
 450:                    For k = 0 To iValidNum - 1
 460:                        dDatamin(k + 1, i) = AddDecimal(intData(k), iDecPoint(i))
 470:
                         Next k
 480:
                     Else
-490:                    DllMXGetFileFifoFloatData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), floatData(0))
+490:                    DllMXGetFileFifoFloatData(lReadHandle, unitNo, fifoNo, mxShChNo, dataNums, 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), floatData(0))
 500:                    For k = 0 To iValidNum - 1
 510:                        dDatamin(k + 1, i) = AddDecimal(CInt(floatData(k)), iDecPoint(i))
 520:
@@ -1096,35 +1095,34 @@ Module DllMXFileAccess
 560:            If lAlarmPerCh > 0 Then
 570:                For k = 0 To (iValidNum - 1)
 580:                    Select Case dataStatus(k)
-                            ' Codes 1 to 6 are the DllMX_MXALARM values, and 7 and 8 are the delay
-                            ' types also mapped in MXGetAlarmInfo. sBuff keeps its last text,
-                            ' starting from "", so a status outside 0 to 8, such as &H101, repeats
-                            ' the previous record's text.
-                            Case 0
+                            ' The alarm types as in MXGetAlarmInfo, with the delay types 7 and 8.
+                            ' sBuff keeps its last text, starting from "", so a status outside 0
+                            ' to 8, such as &H101, repeats the previous record's text.
+                            Case DllMX_MXALARM_None
 590:
 600:                            sBuff = "OFF"
 610:
-                            Case 1
+                            Case DllMX_MXALARM_High
 620:
 630:                            sBuff = "H"
 640:
-                            Case 2
+                            Case DllMX_MXALARM_Low
 650:
 660:                            sBuff = "L"
 670:
-                            Case 3
+                            Case DllMX_MXALARM_DiffHigh
 680:
 690:                            sBuff = "dH"
 700:
-                            Case 4
+                            Case DllMX_MXALARM_DiffLow
 710:
 720:                            sBuff = "dL"
 730:
-                            Case 5
+                            Case DllMX_MXALARM_RateHigh
 740:
 750:                            sBuff = "rH"
 760:
-                            Case 6
+                            Case DllMX_MXALARM_RateLow
 770:
 780:                            sBuff = "rL"
 790:
@@ -1170,7 +1168,7 @@ Module DllMXFileAccess
 1110:       sDate(iDummy) = d1.ToShortDateString
 1120:       sTimeEasy(iDummy) = d1.ToLongTimeString
 1130:       sTimeMsec(iDummy) = PCTimeEasy.ToString("000")
-1140:       sTime(iDummy) = sTimeEasy(iDummy).ToString & "." & PCTimeEasy.ToString("000")
+1140:       sTime(iDummy) = sTimeEasy(iDummy) & "." & PCTimeEasy.ToString("000")
 1150:       For iDummy = 1 To iValidNum - 1
 1160:           PCTime = PCTime + mxTimeSec
 1170:           PCTimeEasy = PCTimeEasy + mxTimeMSec
@@ -1182,7 +1180,7 @@ Module DllMXFileAccess
 1190:           sDate(iDummy) = d2.ToShortDateString
 1200:           sTimeEasy(iDummy) = d2.ToLongTimeString
 1210:           sTimeMsec(iDummy) = PCTimeEasy.ToString("000")
-1220:           sTime(iDummy) = sTimeEasy(iDummy).ToString & "." & PCTimeEasy.ToString("000")
+1220:           sTime(iDummy) = sTimeEasy(iDummy) & "." & PCTimeEasy.ToString("000")
 1230:
             Next
             'close handle
@@ -1327,7 +1325,7 @@ Module DllMXFileAccess
         'fkt converts MX format of time in msec to formated hh:mm:ss.msec
         Dim hourHH, minuteMM, secSS As Integer
         Dim dateDD, dateMM, dateYY As Integer
-        Dim d As Object 'Date
+        Dim d As Date
         DllMXtoDateTime(timeSec, dateYY, dateMM, dateDD, hourHH, minuteMM, secSS)
 
         'create formatted tags
@@ -1481,7 +1479,7 @@ Module DllMXFileAccess
                 ' AppendLine writes CR LF, and splitting on LF alone leaves each item with a
                 ' trailing carriage return.
                 For Each sLine As String In Split(sbDebug.ToString, vbLf)
-1470:               .Add(sLine.ToString)
+1470:               .Add(sLine)
                 Next
 1480:
             End With
@@ -1566,19 +1564,19 @@ Module DllMXFileAccess
             '***********************************************************
 320:        DllMXGetFileHeader(mxHandle, fileType, fileStatus, dst, timezonesec, post, creator, GUID(0), FileNo, startReason, stopReason, startPCTime, endPCTime, startTime, startmsec, endTime, endmsec, timeChg, commentSize, channelNum, alarmPerCh, groupNum, dispChNumPerGroup, markNum, refGUID(0), refFileNum, unitNum)
 330:        Select Case creator
-                Case 0
+                Case DllMX_MXFCREATOR_None
 340:
-                Case 1
+                Case DllMX_MXFCREATOR_MX
 350:
-                Case 2
+                Case DllMX_MXFCREATOR_STDLogger
 360:
-                Case 3
+                Case DllMX_MXFCREATOR_EXTLogger
 370:
-                Case 4
+                Case DllMX_MXFCREATOR_Composer
 380:
-                Case 5
+                Case DllMX_MXFCREATOR_Viewer
 390:
-                Case 6
+                Case DllMX_MXFCREATOR_MW
 400:
                 Case Else
 410:
@@ -1661,7 +1659,7 @@ Module DllMXFileAccess
 1050:
 1060:       Dim dataPCTime(dataNums) As MXInt64
 1070:
-1080:       Dim datammxtime(dataNums) As Integer
+1080:       Dim dataMXTime(dataNums) As Integer
 1090:
 1100:       Dim datamxmsec(dataNums) As Integer
 1110:
@@ -1733,16 +1731,16 @@ Module DllMXFileAccess
 1690:           Dim shChIndex As Short = CShort(sChIndex(i))
 1700:           DllMXGetFileChannelInfo(mxHandle, shChIndex, chType, channelNo, tagNo.Value, tagComment.Value, Unit.Value, unitNo, fifoNo, fifoChNo, decimalPoint, originMin, originMax, min, max, rangeMin, rangeMax)
 1710:           If (lChDataType(i) And DllMX_MXCHTYPE_SizeMask) = DllMX_MXCHTYPE_Short Then
-1720:               DllMXGetFileFifoShortData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), shortData(0))
+1720:               DllMXGetFileFifoShortData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), shortData(0))
 1730:               iDataType = 0
 1740:
                 ElseIf (lChDataType(i) And DllMX_MXCHTYPE_SizeMask) = DllMX_MXCHTYPE_Long Then
 1750:               If (lChDataType(i) And DllMX_MXCHTYPE_FloatMask) <> DllMX_MXCHTYPE_FloatMask Then
-1760:                   DllMXGetFileFifoLongData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), intData(0))
+1760:                   DllMXGetFileFifoLongData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), intData(0))
 1770:                   iDataType = 1
 1780:
                     Else
-1790:                   DllMXGetFileFifoFloatData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), datammxtime(0), datamxmsec(0), dataStatus(0), floatData(0))
+1790:                   DllMXGetFileFifoFloatData(mxHandle, unitNo, fifoNo, fifoChNo, CInt(dataNums), 0, dataPCTime(0), dataMXTime(0), datamxmsec(0), dataStatus(0), floatData(0))
 1800:                   iDataType = 2
 1810:
                     End If
