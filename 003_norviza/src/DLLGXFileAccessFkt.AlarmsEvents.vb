@@ -66,7 +66,7 @@ Partial Module DLLGXFileAccessFkt
 200:      objListAlarmValues.lAlarmSerial = DLLGXFileAccess.alarmSerial
 210:      dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(lhandle1, DLLGXFileAccess.alarmChIdx, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos, DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor, DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
 
-220:      objListAlarmValues.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+220:      objListAlarmValues.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sTextChars, True)
 
           ' Records the status of the channel-info call for this alarm index, so a logged failure
           ' shows how far the loop got.
@@ -258,8 +258,8 @@ Partial Module DLLGXFileAccessFkt
 90:     lEventMsgSerial = DLLGXFileAccess.msgSerial
 100:    lEventScanNo = DLLGXFileAccess.dataIndex
 110:    lEventMessageNo = DLLGXFileAccess.msgNo + 1
-120:    sEventStr = Trim$(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.message, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
-130:    sEventUser = Trim$(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.messageUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+120:    sEventStr = Trim$(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.message, sTextChars, True))
+130:    sEventUser = Trim$(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.messageUser, sTextChars, True))
 140:    lEventUserInfo = DLLGXFileAccess.action
 150:    Select Case DLLGXFileAccess.action
           ' The same labels as GXGetEventInfoEx gives for the action codes.

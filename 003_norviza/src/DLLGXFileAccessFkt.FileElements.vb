@@ -80,7 +80,7 @@ Partial Module DLLGXFileAccessFkt
 160:        ti_F = Trim(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.fileHeader, _
                      "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß-+.,", True))
 170:        ti_R = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.modeCode, _
-                     "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                     sTextChars, True)
             'Beginn DATA-Saving
 180:        DllDXADVFileAccess.DllDXADVtoDateTime(DLLGXFileAccess.startTimeSec.low, lYear, lMonth, lDay, lHour, lMinute, lSecond)
 190:        ti_DD = lDay.ToString("00")

@@ -223,7 +223,7 @@ Partial Module DLLGXFileAccessFkt
 540:                dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(lHandleX, iChannelIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos, DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor, DLLGXFileAccess.channelName,
                                    DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
 
-550:                actChan = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+550:                actChan = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sTextChars, True)
 
 560:                If actChan.StartsWith("CHA") Then
 570:                    lngChan = 1000 + Val(DllDXFileAccess.fkt_StrFilter(actChan, "0123456789", True))
@@ -272,7 +272,7 @@ Partial Module DLLGXFileAccessFkt
 910:                dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(lHandleX, iChannelIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos, DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor, DLLGXFileAccess.channelName,
                                              DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
 
-920:                actChan = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+920:                actChan = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sTextChars, True)
 
 930:                If actChan.StartsWith("CHA") Then
 940:                    lngChan = 1000 + Val(DllDXFileAccess.fkt_StrFilter(actChan, "0123456789", True))
@@ -322,7 +322,7 @@ Partial Module DLLGXFileAccessFkt
 1280:               dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(lHandleX, iChannelIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos, DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor, DLLGXFileAccess.channelName,
                                             DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
 
-1290:               actChan = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+1290:               actChan = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sTextChars, True)
 
 1300:               If actChan.StartsWith("CHA") Then
 1310:                   lngChan = 1000 + Val(DllDXFileAccess.fkt_StrFilter(actChan, "0123456789", True))

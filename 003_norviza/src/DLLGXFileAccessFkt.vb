@@ -90,7 +90,7 @@ Partial Module DLLGXFileAccessFkt
 
                     iStep = 220
                     arGroupName(j) = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.groupName, _
-                                            "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                                            sTextChars, True)
 
                     iStep = 230
                     arGroupChannelCount(j) = DLLGXFileAccess.chNumInGrp
@@ -140,7 +140,7 @@ Partial Module DLLGXFileAccessFkt
 
                         iStep = 340
                         DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, _
-                                                "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                                                sTextChars, True)
                         iStep = 350
                         ' Val reads the leading number of the filtered text and yields 0 when
                         ' there is none. Assigning to Short throws an OverflowException above
@@ -244,7 +244,7 @@ Partial Module DLLGXFileAccessFkt
                     clGrp.lGroupNo = DLLGXFileAccess.grpNo
                     iStep = 250
                     clGrp.sGroupName = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.groupName, _
-                                                        "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                                                        sTextChars, True)
 
                     Dim i As Int32
 
@@ -282,7 +282,7 @@ Partial Module DLLGXFileAccessFkt
 
                             iStep = 340
                             sTmpChannelName = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, _
-                                                    "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                                                    sTextChars, True)
                             iStep = 350
                             chNo = Val(DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, _
                                                     "0123456789", True))
